@@ -1,0 +1,12 @@
+Namespace RecordingManager
+''' <summary>
+''' Selectable recording modes; members implicitly take Integer values 0 through 3, in declaration
+''' order.
+''' </summary>
+Public Enum RecordingType
+	NORMAL_RECORDING
+	TIME_LAPSE
+	SIZE_SEGMENTATION
+	AUDIO_RECORDING
+End Enum
+End Namespace

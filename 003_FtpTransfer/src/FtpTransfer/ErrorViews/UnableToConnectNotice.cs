@@ -1,0 +1,18 @@
+using SettingsContract;
+using seVUZEMhgSSTZoE1QC;
+using FtpTransferCore.StringResources;
+
+namespace FtpTransfer.ErrorViews
+{
+    /// <summary>
+    /// Notice shown when connecting fails, asking the user to allow both sign-in methods.
+    /// </summary>
+    class UnableToConnectNotice : NoticeBase
+    {
+        internal UnableToConnectNotice()
+        {
+            this.Text = Strings.UnableToConnectToFTPAccount;
+            this.LinkText = Strings.PleaseSelectBothAuthenticationMethods;
+        }
+    }
+}

@@ -1,0 +1,185 @@
+Option Strict On
+Option Explicit On
+
+
+Namespace ResourceBitmaps
+
+    '''<summary>
+    '''  A strongly-typed resource class, for looking up localized strings, etc.
+    '''</summary>
+    <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
+     Global.System.CodeDom.Compiler.GeneratedCodeAttribute("System.Resources.Tools.StronglyTypedResourceBuilder", "4.0.0.0")> _
+    Friend Class Pictures
+
+        Private Shared resourceMan As Global.System.Resources.ResourceManager
+
+        Private Shared resourceCulture As Global.System.Globalization.CultureInfo
+
+        <Global.System.Diagnostics.CodeAnalysis.SuppressMessageAttribute("Microsoft.Performance", "CA1811:AvoidUncalledPrivateCode")> _
+        Friend Sub New()
+            MyBase.New()
+        End Sub
+
+        '''<summary>
+        '''  Returns the cached ResourceManager instance used by this class.
+        '''</summary>
+        <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)> _
+        Friend Shared ReadOnly Property Resources() As Global.System.Resources.ResourceManager
+            Get
+                If Object.ReferenceEquals(resourceMan, Nothing) Then
+                    Dim temp As Global.System.Resources.ResourceManager = New Global.System.Resources.ResourceManager("DSMediaPlayer.Resources", GetType(Pictures).Assembly)
+                    resourceMan = temp
+                End If
+                Return resourceMan
+            End Get
+        End Property
+
+        '''<summary>
+        '''  Overrides the current thread's CurrentUICulture property for all
+        '''  resource lookups using this strongly typed resource class.
+        '''</summary>
+        <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)> _
+        Friend Shared Property Culture() As Global.System.Globalization.CultureInfo
+            Get
+                Return resourceCulture
+            End Get
+            Set(ByVal value As Global.System.Globalization.CultureInfo)
+                resourceCulture = value
+            End Set
+        End Property
+
+        Friend Shared ReadOnly Property Picture01() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = Resources.GetObject("backward", resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
+            End Get
+        End Property
+
+        Friend Shared ReadOnly Property Picture02() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = Resources.GetObject("browse", resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
+            End Get
+        End Property
+
+        Friend Shared ReadOnly Property Picture03() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = Resources.GetObject("forward", resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
+            End Get
+        End Property
+
+        Friend Shared ReadOnly Property Picture04() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = Resources.GetObject("close", resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
+            End Get
+        End Property
+
+        Friend Shared ReadOnly Property Picture05() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = Resources.GetObject("max", resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
+            End Get
+        End Property
+
+        Friend Shared ReadOnly Property Picture06() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = Resources.GetObject("min", resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
+            End Get
+        End Property
+
+        Friend Shared ReadOnly Property Picture07() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = Resources.GetObject("normal", resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
+            End Get
+        End Property
+
+        Friend Shared ReadOnly Property Picture08() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = Resources.GetObject("pause", resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
+            End Get
+        End Property
+
+        Friend Shared ReadOnly Property Picture09() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = Resources.GetObject("play", resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
+            End Get
+        End Property
+
+        Friend Shared ReadOnly Property Picture10() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = Resources.GetObject("right", resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
+            End Get
+        End Property
+
+        Friend Shared ReadOnly Property Picture11() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = Resources.GetObject("togglefullscreen", resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
+            End Get
+        End Property
+
+        Friend Shared ReadOnly Property Picture12() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = Resources.GetObject("pause2", resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
+            End Get
+        End Property
+
+        Friend Shared ReadOnly Property Picture13() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = Resources.GetObject("maximize", resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
+            End Get
+        End Property
+
+        Friend Shared ReadOnly Property Picture14() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = Resources.GetObject("eye", resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
+            End Get
+        End Property
+
+        Friend Shared ReadOnly Property Picture15() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = Resources.GetObject("skullmark", resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
+            End Get
+        End Property
+
+        Friend Shared ReadOnly Property Picture16() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = Resources.GetObject("pencil", resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
+            End Get
+        End Property
+
+        Friend Shared ReadOnly Property Picture17() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = Resources.GetObject("hook", resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
+            End Get
+        End Property
+
+        Friend Shared ReadOnly Property Picture18() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = Resources.GetObject("arrowsmove", resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
+            End Get
+        End Property
+
+        Friend Shared ReadOnly Property Picture19() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = Resources.GetObject("glass", resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
+            End Get
+        End Property
+
+    End Class
+End Namespace

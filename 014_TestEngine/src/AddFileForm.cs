@@ -1,0 +1,80 @@
+namespace TestEngine {
+    using System;
+    using Microsoft.VisualBasic;
+    using System.Windows.Forms;
+
+    public partial class AddFileForm {
+
+        public AddFileForm() {
+            this.Activated += this.AddFileForm_Activated;
+            this.FormClosing += this.AddFileForm_FormClosing;
+            this.Load += this.AddFileForm_Load;
+
+			GlobalsMod.ApplyCurrentCulture(GlobalsMod.Culture.Name);
+			
+            // This call is required by the designer.
+			this.InitializeComponent();
+			threadSafeSetter = new ThreadSafePropertySetter(this);
+
+        }
+
+        public event EventHandler<EventArgs> AddingCompleteOrCanceled;
+
+        public event EventHandler<EventArgs> StartAddingFiles;
+
+		internal ThreadSafePropertySetter threadSafeSetter;
+        private void btnCancelAddingFiles_Click(object o, EventArgs s) {
+			DialogResult = DialogResult.Abort;
+			Close();
+        }
+
+        private void AddFileForm_Activated(object o, EventArgs s) {
+			pbxMarqueeProgress.Refresh();
+        }
+
+        private void AddFileForm_FormClosing(object o, FormClosingEventArgs s) {
+			if (DialogResult == DialogResult.Abort|(DialogResult == DialogResult.Cancel)) {
+				DialogResult = DialogResult.Abort;
+				Application.DoEvents();
+				EventHandler<EventArgs> t = this.AddingCompleteOrCanceled;
+				if (t != null) {
+					t(this, new EventArgs());
+				}
+			}
+			//Disposes of the marqueeProgress Image if it exists, otherwise, the resources are kept locked until the program closes.
+			if (!(pbxMarqueeProgress.Image == null)) {
+				pbxMarqueeProgress.Image.Dispose();
+				pbxMarqueeProgress.Image = null;
+			}
+        }
+
+        private void AddFileForm_Load(object o, EventArgs s) {
+			getDpiSetting();
+			btnCancelAddingFiles.Focus();
+			pbxMarqueeProgress.Refresh();
+			EventHandler<EventArgs> t = this.StartAddingFiles;
+			if (t != null) {
+				t(this, new EventArgs());
+			}
+        }
+
+        private void getDpiSetting() {
+			//This gets the current scaling; on some systems the resolution may not be integer-divisible by 100, so we need to check explicitly.
+			//This works by taking the label width (or height) and dividing it by the baseline 200 (@100% DPI, the width of the label is 200px).
+			try {
+				GlobalsMod.ElapsedSeconds = lblDpiCheck.Width / 200d;
+				GlobalsMod.TotalSeconds = lblDpiCheck.Height / 200d;
+				
+				//Sometimes we may get a size of 0 at launch; set the scaling factor back to baseline if this happens.
+				if ((GlobalsMod.ElapsedSeconds == 0d) | (GlobalsMod.TotalSeconds == 0d)) {
+					GlobalsMod.ElapsedSeconds = 1d;
+					GlobalsMod.TotalSeconds = 1d;
+				}
+			}
+			catch (ArithmeticException) {
+				GlobalsMod.ElapsedSeconds = 1d;
+				GlobalsMod.TotalSeconds = 1d;
+			}
+        }
+    }
+}

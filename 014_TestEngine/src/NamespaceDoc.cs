@@ -1,0 +1,6 @@
+namespace TestEngine {
+    /// \mainpage TestEngine Documentation
+    ///
+    internal class NamespaceDoc {
+    }
+}
