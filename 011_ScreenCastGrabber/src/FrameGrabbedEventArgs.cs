@@ -1,0 +1,11 @@
+/*
+ * Event data of a grabbed frame.
+ */
+using System;
+
+namespace ScreenCastGrabber
+{
+    public class FrameGrabbedEventArgs : EventArgs
+    {
+    }
+}
