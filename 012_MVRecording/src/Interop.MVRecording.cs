@@ -165,7 +165,7 @@ namespace MVRecording
     [TypeLibType(TypeLibTypeFlags.FCanCreate)]
     [ClassInterface(ClassInterfaceType.None)]
     
-    public class CMVRecordingClass : IMVRecording, CMVRecording, IMVFilterEvents_Event
+    public partial class CMVRecordingClass : IMVRecording, CMVRecording, IMVFilterEvents_Event
     {
         [MethodImpl(MethodImplOptions.InternalCall)]
         public virtual extern void Snapshot();
