@@ -13,6 +13,7 @@ using System.ComponentModel;
 
 using MediaCompatibility;
 using ErrorReporter;
+using MCore;
 
 namespace TestEngine
 {
@@ -587,11 +588,17 @@ namespace TestEngine
             {
                 int result = InvokeFunction();
 
-                if (xmlMgr.ProcessCase(result) == XmlManager.CaseOutcome.DefaultBreak)
+                if (xmlMgr.ProcessCase(result) == XmlManager.CaseOutcome.FunctionSuccess)
                 {
                     Invoke_ShowMediaInfo();
                 }
             }
+        }
+
+        // Binds a script step's name to the validator's step of that name; null when there is none.
+        private ScanStepHandler GetDelegate(string functionName)
+        {
+            return (ScanStepHandler)Delegate.CreateDelegate(typeof(ScanStepHandler), mediaValidator, functionName, false, false);
         }
 
         #region DlgAddFileSupportingMethod

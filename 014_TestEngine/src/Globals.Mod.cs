@@ -34,7 +34,7 @@ namespace TestEngine
 			{
 				if (MediaInfoOpened)
 				{
-					Height2 = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(jRTuxxRt5g("Height", GlobalsMod.InfoKindSelector._1_VideoStream));
+					Height2 = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(ReadMediaValue("Height", GlobalsMod.InfoKindSelector._1_VideoStream));
 					// A probed height of zero or above 2500 counts as invalid, e.g. 2160 passes
 					// and 4320 fails.
 					if ((Height2 == 0 | Height2 > 2500))
@@ -82,12 +82,8 @@ namespace TestEngine
 			catch (System.Exception ex)
 			{
 				Microsoft.VisualBasic.CompilerServices.ProjectData.SetProjectError(ex);
-				// Guards the catch path, where record may be the cause of the exception; when
-				// ScanType is empty, Interlaced keeps its earlier value.
-				if (!((record == null)))
-				{
-					record.Interlaced = false;
-				}
+				// When ScanType is empty, Interlaced keeps its earlier value.
+				record.Interlaced = false;
 				Microsoft.VisualBasic.CompilerServices.ProjectData.ClearProjectError();
 			}
 		}
@@ -101,7 +97,7 @@ namespace TestEngine
 				if (TestEngine.GlobalsMod.VideoHeader.BitRate == 0)
 				{
 					bitrateText = string.Empty;
-					bitrateText = Microsoft.VisualBasic.CompilerServices.Conversions.ToString(jRTuxxRt5g("Bitrate", GlobalsMod.InfoKindSelector._1_VideoStream));
+					bitrateText = Microsoft.VisualBasic.CompilerServices.Conversions.ToString(ReadMediaValue("Bitrate", GlobalsMod.InfoKindSelector._1_VideoStream));
 					if (!string.IsNullOrEmpty(bitrateText) && int.TryParse(bitrateText, out bitrate))
 					{
 						// The probe reports bits per second and the header stores kbps, e.g.
@@ -122,12 +118,12 @@ namespace TestEngine
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		private static void ReadAspectRatio(ref GlobalsMod.MediaInfoRecord record)
 		{
-			decimal aspectRatio = Microsoft.VisualBasic.CompilerServices.Conversions.ToDecimal(jRTuxxRt5g("DISPLAY_ASPECT_RATIO", GlobalsMod.InfoKindSelector._1_VideoStream));
+			decimal aspectRatio = Microsoft.VisualBasic.CompilerServices.Conversions.ToDecimal(ReadMediaValue("DISPLAY_ASPECT_RATIO", GlobalsMod.InfoKindSelector._1_VideoStream));
 			if (decimal.Compare(aspectRatio, decimal.Zero) == 0)
 			{
 				// Falls back to the other stream kind when the video stream yields zero for the
 				// aspect ratio.
-				aspectRatio = Microsoft.VisualBasic.CompilerServices.Conversions.ToDecimal(jRTuxxRt5g("DISPLAY_ASPECT_RATIO", GlobalsMod.InfoKindSelector._0_AudioStream));
+				aspectRatio = Microsoft.VisualBasic.CompilerServices.Conversions.ToDecimal(ReadMediaValue("DISPLAY_ASPECT_RATIO", GlobalsMod.InfoKindSelector._0_AudioStream));
 			}
 			record.DisplayAspectRatio = aspectRatio;
 		}
@@ -143,7 +139,7 @@ namespace TestEngine
 			{
 				if (MediaInfoOpened)
 				{
-					probedChannels = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(jRTuxxRt5g("Channel(s)", GlobalsMod.InfoKindSelector._1_VideoStream));
+					probedChannels = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(ReadMediaValue("Channel(s)", GlobalsMod.InfoKindSelector._1_VideoStream));
 				}
 				if ((probedChannels != 0) && (probedChannels > ChannelCount))
 				{
@@ -170,7 +166,7 @@ namespace TestEngine
 			int sampleRate = Convert.ToInt32(Math.Round(TestEngine.GlobalsMod.AudioFormat.nSamplesPerSec / 1000.0));
 			if ((sampleRate == 0) && MediaInfoOpened)
 			{
-				sampleRate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(jRTuxxRt5g("SamplingRate", GlobalsMod.InfoKindSelector._1_VideoStream));
+				sampleRate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(ReadMediaValue("SamplingRate", GlobalsMod.InfoKindSelector._1_VideoStream));
 			}
 			return sampleRate;
 		}
@@ -180,7 +176,7 @@ namespace TestEngine
 			int bitrate = default(int);
 			if (MediaInfoOpened)
 			{
-				bitrate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(jRTuxxRt5g(StringResources.ResourceStrings.ibDlAA8CF5(22808), GlobalsMod.InfoKindSelector._1_VideoStream));
+				bitrate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(ReadMediaValue(StringResources.ResourceStrings.ibDlAA8CF5(22808), GlobalsMod.InfoKindSelector._1_VideoStream));
 			}
 			if (bitrate == 0)
 			{
@@ -315,7 +311,7 @@ namespace TestEngine
 			{
 				if ((AllowFallbackProbe) & (VideoHeader != null))
 				{
-					Width2 = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(gU2uk1gDPi("Width", GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
+					Width2 = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue("Width", GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
 					if (Width2 <= 0)
 					{
 						failed = true;
@@ -339,7 +335,7 @@ namespace TestEngine
 				{
 					if ((AllowFallbackProbe) & (VideoHeader != null))
 					{
-						Width2 = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(gU2uk1gDPi("Width", GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
+						Width2 = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue("Width", GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
 						if (Width2 <= 0)
 						{
 							failed = true;
@@ -374,7 +370,7 @@ namespace TestEngine
 			{
 				if (AllowFallbackProbe & (VideoHeader != null))
 				{
-					Height2 = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(gU2uk1gDPi("Height", GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
+					Height2 = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue("Height", GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
 					if (Height2 == 0)
 					{
 						failed = true;
@@ -398,7 +394,7 @@ namespace TestEngine
 				{
 					if ((AllowFallbackProbe) & (VideoHeader != null))
 					{
-						Height2 = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(gU2uk1gDPi("Height", GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
+						Height2 = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue("Height", GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
 						if (Height2 == 0)
 						{
 							failed = true;
@@ -448,7 +444,7 @@ namespace TestEngine
 						{
 							if ((AllowFallbackProbe) & (VideoHeader != null))
 							{
-								BitRate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(gU2uk1gDPi(StringResources.ResourceStrings.ibDlAA8CF5(22538), GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
+								BitRate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.ibDlAA8CF5(22538), GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
 							}
 						}
 						else
@@ -467,7 +463,7 @@ namespace TestEngine
 								Microsoft.VisualBasic.CompilerServices.ProjectData.SetProjectError(parseError);
 								if ((AllowFallbackProbe) & (VideoHeader != null))
 								{
-									BitRate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(gU2uk1gDPi(StringResources.ResourceStrings.ibDlAA8CF5(22538), GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
+									BitRate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.ibDlAA8CF5(22538), GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
 								}
 								Microsoft.VisualBasic.CompilerServices.ProjectData.ClearProjectError();
 							}
@@ -490,7 +486,7 @@ namespace TestEngine
 						{
 							if (AllowFallbackProbe & (VideoHeader != null))
 							{
-								BitRate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(gU2uk1gDPi(StringResources.ResourceStrings.ibDlAA8CF5(22538), GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
+								BitRate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.ibDlAA8CF5(22538), GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
 							}
 						}
 						else
@@ -504,7 +500,7 @@ namespace TestEngine
 						Microsoft.VisualBasic.CompilerServices.ProjectData.SetProjectError(fallbackError);
 						if ((AllowFallbackProbe) & (VideoHeader != null))
 						{
-							BitRate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(gU2uk1gDPi(StringResources.ResourceStrings.ibDlAA8CF5(22538), GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
+							BitRate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.ibDlAA8CF5(22538), GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
 						}
 						Microsoft.VisualBasic.CompilerServices.ProjectData.ClearProjectError();
 					}
@@ -520,7 +516,7 @@ namespace TestEngine
 				if ((VideoHeader != null) && VideoHeader.BitRate == 0)
 				{
 					bitrateText = string.Empty;
-					bitrateText = Microsoft.VisualBasic.CompilerServices.Conversions.ToString(jRTuxxRt5g("Bitrate", GlobalsMod.InfoKindSelector._1_VideoStream));
+					bitrateText = Microsoft.VisualBasic.CompilerServices.Conversions.ToString(ReadMediaValue("Bitrate", GlobalsMod.InfoKindSelector._1_VideoStream));
 					if (!string.IsNullOrEmpty(bitrateText))
 					{
 						if (int.TryParse(bitrateText, out bitrate))
@@ -536,7 +532,7 @@ namespace TestEngine
 					// read.
 					VideoHeader = new DirectShowLib.VideoInfoHeader();
 					bitrateText = string.Empty;
-					bitrateText = Microsoft.VisualBasic.CompilerServices.Conversions.ToString(jRTuxxRt5g("Bitrate", GlobalsMod.InfoKindSelector._1_VideoStream));
+					bitrateText = Microsoft.VisualBasic.CompilerServices.Conversions.ToString(ReadMediaValue("Bitrate", GlobalsMod.InfoKindSelector._1_VideoStream));
 					if (!string.IsNullOrEmpty(bitrateText) && int.TryParse(bitrateText, out bitrate))
 					{
 						VideoHeader.BitRate = Convert.ToInt32(Math.Round(bitrate / 1000.0));

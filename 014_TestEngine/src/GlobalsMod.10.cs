@@ -37,7 +37,7 @@ namespace TestEngine
                 // case the first matching branch wins.
                 if (MatchesAny(key, 11044, 23288, 23300, 23310))
                 {
-                    return wihutKViM1(filePath, ref fileType, extension);
+                    return TryMatchAviCodec(filePath, ref fileType, extension);
                 }
 
                 if (MatchesAny(key, 23318))
@@ -67,13 +67,13 @@ namespace TestEngine
                     // it leaves handled false, the result is true whatever detected says. So true
                     // here does not guarantee that fileType was set. The same pattern repeats in
                     // every branch below.
-                    bool detected = KG7urZHLXQ(ref fileType, extension, ref handled);
+                    bool detected = TryMatchPcmAudio(ref fileType, extension, ref handled);
                     return !handled || detected;
                 }
 
                 if (MatchesAny(key, 23400))
                 {
-                    bool detected = rEYu87bB2G(ref fileType, extension, ref handled);
+                    bool detected = TryMatchAc3Audio(ref fileType, extension, ref handled);
                     return !handled || detected;
                 }
 
@@ -103,49 +103,49 @@ namespace TestEngine
 
                 if (MatchesAny(key, 10558, 10568, 10548, 8512))
                 {
-                    bool detected = XPVuKiHtLM(ref fileType, extension, ref handled);
+                    bool detected = TryMatchAsfVideo(ref fileType, extension, ref handled);
                     return !handled || detected;
                 }
 
                 if (MatchesAny(key, 21718))
                 {
-                    bool detected = vdQuSh2m1g(filePath, ref fileType, extension, ref handled);
+                    bool detected = TryMatchFileHeader(filePath, ref fileType, extension, ref handled);
                     return !handled || detected;
                 }
 
                 if (MatchesAny(key, 23042, 23462, 23034, 23050))
                 {
-                    bool detected = KYeuARoC79(ref fileType, extension, ref handled);
+                    bool detected = TryMatchMediaFormat(ref fileType, extension, ref handled);
                     return !handled || detected;
                 }
 
                 if (MatchesAny(key, 10650))
                 {
-                    bool detected = k53uN5qmr2(ref fileType, extension, ref handled);
+                    bool detected = TryMatchAudioCodec(ref fileType, extension, ref handled);
                     return !handled || detected;
                 }
 
                 if (MatchesAny(key, 10640))
                 {
-                    bool detected = rOpuqJXreX(ref fileType, extension, ref handled);
+                    bool detected = TryMatchGeneralCodec(ref fileType, extension, ref handled);
                     return !handled || detected;
                 }
 
                 if (MatchesAny(key, 23474, 23484))
                 {
-                    bool detected = Q6euTy6JyO(ref fileType, extension, ref handled);
+                    bool detected = TryMatchAudioCodecAlias(ref fileType, extension, ref handled);
                     return !handled || detected;
                 }
 
                 if (MatchesAny(key, 23494, 19048, 8502))
                 {
-                    bool detected = qinu9yU0dY(ref fileType, extension, ref handled);
+                    bool detected = TryResolveVideoFamily(ref fileType, extension, ref handled);
                     return !handled || detected;
                 }
 
                 if (MatchesAny(key, 10280, 10290, 10300))
                 {
-                    bool detected = PpnuEfPUYi(ref fileType, extension, ref handled);
+                    bool detected = TryResolveVideoFamilyDirect(ref fileType, extension, ref handled);
                     return !handled || detected;
                 }
 
@@ -287,15 +287,15 @@ namespace TestEngine
 
                         // The HRESULT is kept in a shared field rather than a local, so its last
                         // value stays visible after this method returns.
-                        c3LFYX3F7H = graph.RenderFile(filePath, null);
+                        LastHResult = graph.RenderFile(filePath, null);
 
                         // The render result is logged before it is checked, so failed renders also
                         // appear in the log.
-                        WriteIntoLog(string.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.ibDlAA8CF5(23556), StringResources.ResourceStrings.ibDlAA8CF5(3220), DsError.GetErrorText(c3LFYX3F7H)));
+                        WriteIntoLog(string.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.ibDlAA8CF5(23556), StringResources.ResourceStrings.ibDlAA8CF5(3220), DsError.GetErrorText(LastHResult)));
 
                         // A negative HRESULT means failure. Success codes such as partial-render
                         // warnings are positive and continue.
-                        if (c3LFYX3F7H < 0)
+                        if (LastHResult < 0)
                         {
                             try
                             {
@@ -310,16 +310,16 @@ namespace TestEngine
                             return false;
                         }
 
-                        c3LFYX3F7H = graph.EnumFilters(out filterEnum);
+                        LastHResult = graph.EnumFilters(out filterEnum);
 
-                        if (c3LFYX3F7H < 0)
+                        if (LastHResult < 0)
                         {
                             return false;
                         }
 
-                        c3LFYX3F7H = filterEnum.Next(30, filters, out filterCount);
+                        LastHResult = filterEnum.Next(30, filters, out filterCount);
 
-                        if (c3LFYX3F7H < 0)
+                        if (LastHResult < 0)
                         {
                             return false;
                         }
@@ -328,9 +328,9 @@ namespace TestEngine
 
                         for (int filterIndex = 0; filterIndex < filterCount; filterIndex++)
                         {
-                            c3LFYX3F7H = filters[filterIndex].QueryFilterInfo(out filterInfo);
+                            LastHResult = filters[filterIndex].QueryFilterInfo(out filterInfo);
 
-                            if (c3LFYX3F7H >= 0)
+                            if (LastHResult >= 0)
                             {
                                 // The source filter added by RenderFile is identified by its name
                                 // equalling the path, compared case-insensitively. If no filter
@@ -343,18 +343,18 @@ namespace TestEngine
                                     {
                                         IPin connectedPin = null;
 
-                                        c3LFYX3F7H = sourcePin.ConnectedTo(out connectedPin);
+                                        LastHResult = sourcePin.ConnectedTo(out connectedPin);
 
-                                        if (c3LFYX3F7H < 0)
+                                        if (LastHResult < 0)
                                         {
                                             break;
                                         }
 
                                         PinInfo pinInfo = default(PinInfo);
 
-                                        c3LFYX3F7H = connectedPin.QueryPinInfo(out pinInfo);
+                                        LastHResult = connectedPin.QueryPinInfo(out pinInfo);
 
-                                        if (c3LFYX3F7H < 0)
+                                        if (LastHResult < 0)
                                         {
                                             return false;
                                         }
@@ -365,9 +365,9 @@ namespace TestEngine
 
                                         IPin downstreamPin = null;
 
-                                        c3LFYX3F7H = pinInfo.filter.EnumPins(out pinEnum);
+                                        LastHResult = pinInfo.filter.EnumPins(out pinEnum);
 
-                                        if (c3LFYX3F7H < 0)
+                                        if (LastHResult < 0)
                                         {
                                             return false;
                                         }
@@ -377,9 +377,9 @@ namespace TestEngine
                                         IPin[] pins = new IPin[11];
                                         int pinCount;
 
-                                        c3LFYX3F7H = pinEnum.Next(10, pins, out pinCount);
+                                        LastHResult = pinEnum.Next(10, pins, out pinCount);
 
-                                        if (c3LFYX3F7H < 0)
+                                        if (LastHResult < 0)
                                         {
                                             return false;
                                         }
@@ -393,9 +393,9 @@ namespace TestEngine
                                             {
                                                 PinDirection pinDirection;
 
-                                                c3LFYX3F7H = pins[pinIndex].QueryDirection(out pinDirection);
+                                                LastHResult = pins[pinIndex].QueryDirection(out pinDirection);
 
-                                                if (c3LFYX3F7H >= 0 && pinDirection == direction)
+                                                if (LastHResult >= 0 && pinDirection == direction)
                                                 {
                                                     // mediaType is nulled after each pin's format block
                                                     // is freed, so it has to be recreated before the
@@ -405,9 +405,9 @@ namespace TestEngine
                                                         mediaType = new AMMediaType();
                                                     }
 
-                                                    c3LFYX3F7H = pins[pinIndex].ConnectionMediaType(mediaType);
+                                                    LastHResult = pins[pinIndex].ConnectionMediaType(mediaType);
 
-                                                    if (c3LFYX3F7H < 0)
+                                                    if (LastHResult < 0)
                                                     {
                                                         break;
                                                     }
@@ -475,7 +475,7 @@ namespace TestEngine
             else
             {
                 // For a non-default selector, the result comes entirely from this call.
-                mjdueH2HQ5(filePath, ref found);
+                CheckMpegFormat(filePath, ref found);
             }
 
             return found;

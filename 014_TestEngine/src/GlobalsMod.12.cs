@@ -10,7 +10,6 @@ using WindowsMediaLib;
 
 namespace TestEngine
 {
-	[StandardModule()]
 	public sealed partial class GlobalsMod
 	{
 		[MethodImpl(MethodImplOptions.NoInlining)]

@@ -99,7 +99,7 @@ namespace TestEngine
 						streamCount = checked(videoCount + audioCount);
 						// When the stream query reports more streams than MediaInfo counted, the
 						// MediaInfo path is dropped and DirectShow is used instead.
-						if (Conversions.ToInteger(QueryStreamProperty(StringResources.ResourceStrings.GetString(22662), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat)) > streamCount)
+						if (Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22662), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat)) > streamCount)
 						{
 							probeMediaInfo = false;
 							probeDirectShow = true;
@@ -137,7 +137,7 @@ namespace TestEngine
 					// string 16412.
 					if (fileInfoAnalysis1.Extension.ToLower(CultureInfo.InvariantCulture) == StringResources.ResourceStrings.GetString(16412))
 					{
-						BitRate = Conversions.ToInteger(QueryMediaProperty(StringResources.ResourceStrings.GetString(22538), GlobalsMod.InfoKindSelector.ByRef));
+						BitRate = Conversions.ToInteger(ReadMediaValue(StringResources.ResourceStrings.GetString(22538), GlobalsMod.InfoKindSelector.ByRef));
 						if (!string.IsNullOrEmpty(stationName))
 						{
 							if (lowerStationName.Contains(StringResources.ResourceStrings.GetString(24570)) || lowerStationName.Contains(StringResources.ResourceStrings.GetString(24584)))
@@ -164,8 +164,8 @@ namespace TestEngine
 							// once and no later step runs.
 							checked
 							{
-								InitializeVideoProbe();
-								bool result = ValidateWidth(ref record, ref messages, fileInfoAnalysis1, ref abort);
+								LoadFrameRate();
+								bool result = ResolveVideoWidth(ref record, ref messages, fileInfoAnalysis1, ref abort);
 								if (abort)
 								{
 									return result;
@@ -175,14 +175,14 @@ namespace TestEngine
 								{
 									return result;
 								}
-								result = ValidateResolution(record.Width, record.Height, ref messages, ref abort);
+								result = ValidateDimensions(record.Width, record.Height, ref messages, ref abort);
 								if (abort)
 								{
 									return result;
 								}
 								if (MediaInfoOpened)
 								{
-									record.VideoCodecName = Conversions.ToString(QueryMediaProperty(StringResources.ResourceStrings.GetString(17810), GlobalsMod.InfoKindSelector.ByRef));
+									record.VideoCodecName = Conversions.ToString(ReadMediaValue(StringResources.ResourceStrings.GetString(17810), GlobalsMod.InfoKindSelector.ByRef));
 								}
 								ReadInterlaced(ref record);
 								ReadVideoBitrate(ref record, ref bitrateText, streamIndex);
@@ -208,7 +208,7 @@ namespace TestEngine
 						ReadAudioBitrate(ref record);
 						if (MediaInfoOpened)
 						{
-							record.AudioCodecName = Conversions.ToString(QueryMediaProperty(StringResources.ResourceStrings.GetString(17244), GlobalsMod.InfoKindSelector.ByRef));
+							record.AudioCodecName = Conversions.ToString(ReadMediaValue(StringResources.ResourceStrings.GetString(17244), GlobalsMod.InfoKindSelector.ByRef));
 						}
 						audioSummary = String.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(24670), sampleRateKhz, channelLayout);
 						record.Audio = audioSummary;
@@ -222,7 +222,7 @@ namespace TestEngine
 					string s2 = String.Empty;
 					// Also fills s2, which nothing here reads. The returned format string is
 					// stored as MediaFormatType only once the checks below pass.
-					string @string = DetectMediaFormat(ref record, fileInfoAnalysis1, ref s2);
+					string @string = ReadContainerCodec(ref record, fileInfoAnalysis1, ref s2);
 					// Fills IsPlayable and AudioPresent, which decide the two blocks that follow.
 					ScanStreamPresence(streamCount);
 					if (string.IsNullOrEmpty(record.VideoCodecName))
@@ -253,7 +253,7 @@ namespace TestEngine
 								// or less counts as unread.
 								if (AllowFallbackProbe & Information.IsNothing(VideoHeader) == false)
 								{
-									Width2 = Conversions.ToInteger(QueryStreamProperty(StringResources.ResourceStrings.GetString(22548), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
+									Width2 = Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22548), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
 									if (Width2 <= 0)
 									{
 										dimensionsRead = false;
@@ -286,7 +286,7 @@ namespace TestEngine
 									// Same fallback rule as for the width.
 									if (AllowFallbackProbe & Information.IsNothing(VideoHeader) == false)
 									{
-										Height2 = Conversions.ToInteger(QueryStreamProperty(StringResources.ResourceStrings.GetString(22562), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
+										Height2 = Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22562), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
 										if (Height2 <= 0)
 										{
 											dimensionsRead = false;
@@ -307,7 +307,7 @@ namespace TestEngine
 							{
 								// Only the resolution check is repeated on this path; width and
 								// height have no separate validators here.
-								bool result = ValidateResolution(record.Width, record.Height, ref messages, ref abort);
+								bool result = ValidateDimensions(record.Width, record.Height, ref messages, ref abort);
 								if (abort)
 								{
 									return result;
@@ -420,7 +420,7 @@ namespace TestEngine
 											{
 												if (AllowFallbackProbe & Information.IsNothing(AudioFormat) == false)
 												{
-													sampleRate = Conversions.ToInteger(QueryStreamProperty(StringResources.ResourceStrings.GetString(22578), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
+													sampleRate = Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22578), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
 													if (sampleRate <= 0)
 													{
 														AudioPresent = false;
@@ -445,7 +445,7 @@ namespace TestEngine
 												{
 													if (AllowFallbackProbe & Information.IsNothing(AudioFormat) == false)
 													{
-														sampleRate = Conversions.ToInteger(QueryStreamProperty(StringResources.ResourceStrings.GetString(22578), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
+														sampleRate = Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22578), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
 														if (sampleRate <= 0)
 														{
 															AudioPresent = false;
@@ -481,7 +481,7 @@ namespace TestEngine
 										{
 											if (AllowFallbackProbe & Information.IsNothing(AudioFormat) == false)
 											{
-												sampleRate = Conversions.ToInteger(QueryStreamProperty(StringResources.ResourceStrings.GetString(22578), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
+												sampleRate = Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22578), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
 												if (sampleRate <= 0)
 												{
 													AudioPresent = false;
@@ -502,7 +502,7 @@ namespace TestEngine
 											{
 												if (AllowFallbackProbe & Information.IsNothing(AudioFormat) == false)
 												{
-													sampleRate = Conversions.ToInteger(QueryStreamProperty(StringResources.ResourceStrings.GetString(22578), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
+													sampleRate = Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22578), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
 													if (sampleRate <= 0)
 													{
 														AudioPresent = false;
@@ -522,7 +522,7 @@ namespace TestEngine
 										ProjectData.SetProjectError(ex9);
 										if (AllowFallbackProbe & Information.IsNothing(AudioFormat) == false)
 										{
-											sampleRate = Conversions.ToInteger(QueryStreamProperty(StringResources.ResourceStrings.GetString(22578), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
+											sampleRate = Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22578), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
 											if (sampleRate <= 0)
 											{
 												AudioPresent = false;
@@ -591,7 +591,7 @@ namespace TestEngine
 										{
 											if (AllowFallbackProbe & Information.IsNothing(AudioFormat) == false)
 											{
-												audioSample = Conversions.ToString(QueryStreamProperty(StringResources.ResourceStrings.GetString(22602), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
+												audioSample = Conversions.ToString(GetInfoValue(StringResources.ResourceStrings.GetString(22602), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
 												if (string.IsNullOrEmpty(audioSample))
 												{
 													AudioPresent = false;
@@ -616,7 +616,7 @@ namespace TestEngine
 										ProjectData.SetProjectError(ex8);
 										if (AllowFallbackProbe & Information.IsNothing(AudioFormat) == false)
 										{
-											audioSample = Conversions.ToString(QueryStreamProperty(StringResources.ResourceStrings.GetString(22602), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
+											audioSample = Conversions.ToString(GetInfoValue(StringResources.ResourceStrings.GetString(22602), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
 											if (string.IsNullOrEmpty(audioSample))
 											{
 												AudioPresent = false;
@@ -754,7 +754,7 @@ namespace TestEngine
 				}
 				// VideoCount is set from SwfCompressionMode.
 				record.VideoCount = SwfCompressionMode;
-				record.AudioCount = AudioStreamCount;
+				record.AudioCount = audioStreamCount;
 				record.Name = fileInfoAnalysis1.Name;
 				record.Path = fileInfoAnalysis1.FullName;
 				record.MediaType = fileInfoAnalysis1.Extension.Remove(0, 1).ToUpperInvariant();
@@ -787,9 +787,9 @@ namespace TestEngine
 				{
 					AudioFormat = null;
 				}
-				if (!Information.IsNothing(MediaDetector))
+				if (!Information.IsNothing(DirectShowSource))
 				{
-					MediaDetector.Close();
+					DirectShowSource.Close();
 				}
 				if (!Information.IsNothing(CurrentMediaType))
 				{

@@ -11,7 +11,7 @@ using Microsoft.VisualBasic.CompilerServices;
 
 namespace TestEngine
 {
-	public static partial class GlobalsMod
+	public sealed partial class GlobalsMod
 	{
 		internal struct FilterKey
 		{
@@ -22,6 +22,28 @@ namespace TestEngine
 			private string label;
 
 			private string path;
+
+			// What MoreInfoForm's download asks for: the file to fetch, and where the setup goes.
+			public string downloadedFileName;
+
+			public string Extension;
+
+			public string installDir;
+
+			[MethodImpl(MethodImplOptions.NoInlining)]
+			public string UpdateFileName()
+			{
+				return downloadedFileName;
+			}
+
+			/// <summary>
+			/// The file's address under the download address of the settings.
+			/// </summary>
+			[MethodImpl(MethodImplOptions.NoInlining)]
+			public string DownloadURL()
+			{
+				return My.MySettings.Default.DownloadAddress + UpdateFileName();
+			}
 
 			[MethodImpl(MethodImplOptions.NoInlining)]
 			public string GetNumber()
@@ -877,7 +899,7 @@ namespace TestEngine
 			{
 				FileFindData fileInfo = default(FileFindData);
 				NativeMethods.SHGetFileInfo(ref fileName, 128, ref fileInfo, Marshal.SizeOf(fileInfo), 1409);
-				displayName = fileInfo.DisplayName;
+				displayName = fileInfo.TypeName;
 				icon = (Icon)Icon.FromHandle((IntPtr)fileInfo.FileAttributes).Clone();
 				try
 				{

@@ -403,7 +403,7 @@ namespace TestEngine
 				}
 				else if (MediaInfoHandle != null)
 				{
-					object formatList = GetMediaInfoValue(StringResources.ResourceStrings.GetString(17244), GlobalsMod.InfoKindSelector.Text);
+					object formatList = ReadMediaValue(StringResources.ResourceStrings.GetString(17244), GlobalsMod.InfoKindSelector.Text);
 					string text = Conversions.ToString(formatList);
 					if (string.IsNullOrEmpty(text))
 					{
@@ -606,7 +606,7 @@ namespace TestEngine
 			if (!Information.IsNothing(MediaInfoHandle))
 			{
 				string encodedLibrary = string.Empty;
-				encodedLibrary = Conversions.ToString(GetMediaInfoValue(StringResources.ResourceStrings.GetString(17810), GlobalsMod.InfoKindSelector.Text));
+				encodedLibrary = Conversions.ToString(ReadMediaValue(StringResources.ResourceStrings.GetString(17810), GlobalsMod.InfoKindSelector.Text));
 				if (string.IsNullOrEmpty(encodedLibrary))
 				{
 					result = StringResources.ResourceStrings.GetString(17048);

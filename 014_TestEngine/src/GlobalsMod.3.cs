@@ -137,7 +137,7 @@ namespace TestEngine
                 WriteIntoLog(StringResources.ResourceStrings.GetString(3220) + string.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(18048), filePath));
                 try
                 {
-                    result = InspectMediaFile(filePath, ref error, ref probeResult, ref handled);
+                    result = ProcessFile(filePath, ref error, ref probeResult, ref handled);
                     if (handled)
                     {
                         return result;
@@ -196,7 +196,7 @@ namespace TestEngine
             // successfully.
             if (MediaInfoOpened && !Information.IsNothing(MediaInfoHandle))
             {
-                result = ReadMediaInfo(ref error, ref handled);
+                result = ReadStreamCounts(ref error, ref handled);
                 if (handled)
                 {
                     return result;

@@ -10,6 +10,7 @@ using System.Security.Permissions;
 using TestEngine.MediaInfoLib;
 
 using ErrorReporter;
+using MCore;
 
 using File = System.IO.File;
 using PathName = System.IO.Path;

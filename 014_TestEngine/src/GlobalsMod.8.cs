@@ -2,10 +2,11 @@ using System;
 using System.Globalization;
 using System.Security.Permissions;
 using DirectShowLib;
+using MCore;
 
 namespace TestEngine
 {
-    public static partial class GlobalsMod
+    public sealed partial class GlobalsMod
     {
         #region "Methods"
 
@@ -117,7 +118,7 @@ namespace TestEngine
                     case InfoKindSelector.MediaInfo:
                         if (key == Res(22522))
                         {
-                            string ratioText = GetAspectRatioFromMediaInfo();
+                            string ratioText = GetAspectRatio();
                             if (!string.IsNullOrEmpty(ratioText))
                             {
                                 if (decimal.MaxValue.ToString(CultureInfo.InvariantCulture).Length >= ratioText.Length)

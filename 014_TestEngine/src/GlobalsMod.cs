@@ -5,6 +5,7 @@ using System.Runtime.CompilerServices;
 using System.Security.Permissions;
 using System.Text;
 using System.Text.RegularExpressions;
+using MCore;
 
 namespace TestEngine
 {
@@ -290,7 +291,7 @@ namespace TestEngine
 
         internal static bool HasFormatError;
 
-        internal static object[] ErrorArguments;
+        internal static object[] ErrorArguments = new object[3];
 
         internal static bool IsErrorRaised;
 
@@ -307,6 +308,16 @@ namespace TestEngine
         internal static bool IsMediaInfoLoaded;
 
         internal static bool IsCancelRequested;
+
+        /// <summary>
+        /// True while VerifyFile waits for the adding thread; "File abort" and the last file clear it.
+        /// </summary>
+        internal static bool m_StayInLoop;
+
+        /// <summary>
+        /// Set while an MPEG-4 file's decoder probe failed; ShowMoreInfo then offers no continue.
+        /// </summary>
+        internal static bool sOjFRFpvl2;
 
         internal static System.Windows.Forms.Control ParentControl;
 
@@ -431,6 +442,15 @@ namespace TestEngine
         internal static bool HasAudioStream;
 
         private static bool IsStreamProbed;
+
+        private static bool VideoStreamFound;
+
+        private static bool OverflowRetryEnabled;
+
+        /// <summary>
+        /// Set for an ASF file whose audio is WMA v2 or WMA Pro.
+        /// </summary>
+        private static bool dDiFnoliFU;
 
         private static int BitRate;
 
@@ -613,6 +633,29 @@ namespace TestEngine
                 }
             }
             return result;
+        }
+
+        /// <summary>
+        /// Which reader GetInfoValue uses: 0 reads the DirectShow headers, 1 MediaInfo. Callers name
+        /// the two values under several names (the stream checks take 0 for audio and 1 for video,
+        /// also as Name and Text); PS asks InspectGraphPins for the MPEG format probe instead of the
+        /// graph.
+        /// </summary>
+        internal enum InfoKindSelector
+        {
+            DirectShow = 0,
+            MediaInfo = 1,
+            DirectShowLib_AM_MPEGSTREAMTYPE_PS = 2,
+            _0_AudioStream = DirectShow,
+            _1_VideoStream = MediaInfo,
+            MediaDetType = DirectShow,
+            BypassObjProperties = DirectShow,
+            FileDecoderType = MediaInfo,
+            ByRef = MediaInfo,
+            Audio = _0_AudioStream,
+            Video = _1_VideoStream,
+            Name = Audio,
+            Text = Video
         }
     }
 }

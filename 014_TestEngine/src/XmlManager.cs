@@ -54,6 +54,14 @@ namespace TestEngine {
 
         #endregion //Variables
 
+        //What ProcessCase made of a step's result: nothing found, a command raised, or the next function chosen
+        internal enum CaseOutcome
+        {
+            InitFailed,
+            DoFcn,
+            FunctionSuccess
+        }
+
         public string CurrentTestName
         {
             [MethodImpl(MethodImplOptions.NoInlining)]
@@ -193,20 +201,20 @@ namespace TestEngine {
                 {
                     status = XmlManager.CaseOutcome.DoFcn;
                     action = functionNodeList[functionIndex - 1].Attributes[1].Value;
-                    if ((string.CompareOrdinal(action, "Pause") == 0))
+                    if ((string.CompareOrdinal(action, "File pass") == 0))
                     {
                         if (CommandCalled != null)
-                            CommandCalled(this, new CommandEventArgs("Pause"));
+                            CommandCalled(this, new CommandEventArgs("File pass"));
                     }
-                    else if ((string.CompareOrdinal(action, "Abort") == 0))
+                    else if ((string.CompareOrdinal(action, "File abort") == 0))
                     {
                         if (CommandCalled != null)
-                            CommandCalled(this, new CommandEventArgs("Abort"));
+                            CommandCalled(this, new CommandEventArgs("File abort"));
                     }
-                    else if ((string.CompareOrdinal(action, "Retest") == 0))
+                    else if ((string.CompareOrdinal(action, "File fail") == 0))
                     {
                         if (CommandCalled != null)
-                            CommandCalled(this, new CommandEventArgs("Retest"));
+                            CommandCalled(this, new CommandEventArgs("File fail"));
                     }
                   
                 }

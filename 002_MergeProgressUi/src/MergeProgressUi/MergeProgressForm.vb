@@ -19,6 +19,8 @@ Friend Class MergeProgressForm
     Private Function OsNameContains(ByVal text As String) As Boolean
         Dim valueText As String
         Dim key As Object = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(j36cKVotx2DukOe8tUG.ResourceLookup.GDDczct0Cl(280))
+        ' Without the key (no such registry key on this system) no line is drawn.
+        If key Is Nothing Then Return False
         valueText = DirectCast(CallByName(key, j36cKVotx2DukOe8tUG.ResourceLookup.GDDczct0Cl(372), CallType.Get, j36cKVotx2DukOe8tUG.ResourceLookup.GDDczct0Cl(392)), String)
         Return valueText.Contains(text)
     End Function

@@ -867,19 +867,19 @@ Friend Class RecordingController
     ''' </summary>
     Private Sub SetImageOverlayDetailsInDSRecorder()
         Dim objImageSettings As New Globals.ImageOverlaySettings()
-        Dim objTagImageInfo As Globals.ImageInfo
+        Dim objTagImageInfo As DSRecorder.ImageInfo
 
         ' Create a list of type image info
-        Dim objTagImageList As New List(Of Globals.ImageInfo)
+        Dim objTagImageList As New List(Of DSRecorder.ImageInfo)
 
         ' Create a tag of type rectangle
-        Dim tagRect As New Globals.Globals.Rect
+        Dim tagRect As New DSRecorder.Rect
 
         'disable first
         objImageSettings.EnableImageOverlay = 0
 
         'first image
-        objTagImageInfo = New Globals.ImageInfo()
+        objTagImageInfo = New DSRecorder.ImageInfo()
 
         'path
         objTagImageInfo.Path = ""
@@ -920,7 +920,7 @@ Friend Class RecordingController
         objTagImageList.Add(objTagImageInfo)
 
         'second image
-        objTagImageInfo = New Globals.ImageInfo()
+        objTagImageInfo = New DSRecorder.ImageInfo()
 
         'path
         objTagImageInfo.Path = ""
@@ -990,7 +990,7 @@ Friend Class RecordingController
 
         WriteLog(ResourceLookup.GDDczct0Cl(4462))
 
-        Dim textOverlay As New Globals.Globals.tagTextOverlay
+        Dim textOverlay As New DSRecorder.tagTextOverlay
         ' The upper bound is Count - 1, so an empty overlay list gives a zero-length array.
         textOverlayPtrs = New IntPtr(objSettingsStructure.objEffectSettings.objAnnotationStamp.tag_TextOverlayList.Count - 1) {}
         Dim overlayPtr As IntPtr = IntPtr.Zero
@@ -1033,7 +1033,7 @@ Friend Class RecordingController
         ' and the Contains check keeps it from being applied twice.
         If objSettingsStructure.objEffectSettings.objAnnotationStamp.IsToShowDateTimeOverlay AndAlso objSettingsStructure.objEffectSettings.objAnnotationStamp.IsToShowEllapseTimeOverlay Then
             If Not objSettingsStructure.objEffectSettings.objAnnotationStamp.DateTimeOverlay.actualString.Contains(MessageHandler.modMessages.GetText(MessageHandler.Messages.IDS_ElapsedTime)) Then
-                Dim dateTimeOverlay As New Globals.Globals.tagTextOverlay
+                Dim dateTimeOverlay As New DSRecorder.tagTextOverlay
                 dateTimeOverlay = objSettingsStructure.objEffectSettings.objAnnotationStamp.DateTimeOverlay
                 dateTimeOverlay.actualString = dateTimeOverlay.actualString.Replace(ResourceLookup.GDDczct0Cl(5102), MessageHandler.modMessages.GetText(MessageHandler.Messages.IDS_ElapsedTime))
                 objSettingsStructure.objEffectSettings.objAnnotationStamp.DateTimeOverlay = dateTimeOverlay

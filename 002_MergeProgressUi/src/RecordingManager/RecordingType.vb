@@ -4,6 +4,9 @@ Namespace RecordingManager
 ''' order.
 ''' </summary>
 Public Enum RecordingType
+	''' <summary>
+	''' Value 0, so an unassigned RecordingType defaults to this.
+	''' </summary>
 	NORMAL_RECORDING
 	TIME_LAPSE
 	SIZE_SEGMENTATION

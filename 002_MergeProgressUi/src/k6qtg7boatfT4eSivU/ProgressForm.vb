@@ -146,6 +146,8 @@ Namespace k6qtg7boatfT4eSivU
         Private Function RegistryValueContains(text As String) As Boolean
             Dim value As String
             Dim key As Object = Registry.LocalMachine.OpenSubKey(ResourceLookup.GDDczct0Cl(280))
+            ' Without the key (no such registry key on this system) no line is drawn.
+            If key Is Nothing Then Return False
             value = CStr(CallByName(key, ResourceLookup.GDDczct0Cl(372), CallType.Method, ResourceLookup.GDDczct0Cl(392)))
             Return value.Contains(text)
         End Function

@@ -14,6 +14,7 @@ using Microsoft.VisualBasic.CompilerServices;
 using Microsoft.Win32;
 using StringResources;
 using TestEngine;
+using MediaInfoLib = TestEngine.MediaInfoLib;
 
 namespace MediaCompatibility
 {
@@ -220,24 +221,24 @@ namespace MediaCompatibility
 		{
 			bool result = false;
 			bool notSuppressed = true;
-			if (!GlobalsMod.RVT329W2cc)
+			if (!GlobalsMod.IsCancelRequested)
 			{
 				GlobalsMod.WriteIntoLog(ResourceStrings.ibDlAA8CF5(3220) + ResourceStrings.ibDlAA8CF5(5286) + ResourceStrings.ibDlAA8CF5(3220));
 				return false;
 			}
 			try
 			{
-				if (!Information.IsNothing(FileTestEngine.bbr16PXY8g))
+				if (!Information.IsNothing(FileTestEngine.FileAddingReason))
 				{
 					// An empty list skips the loop and always shows the dialog.
-					if (FileTestEngine.bbr16PXY8g.Count > 0)
+					if (FileTestEngine.FileAddingReason.Count > 0)
 					{
-						int lastIndex = checked(FileTestEngine.bbr16PXY8g.Count - 1);
+						int lastIndex = checked(FileTestEngine.FileAddingReason.Count - 1);
 						for (int i = 0; i <= lastIndex; i = checked(i + 1))
 						{
 							// Compares as objects because the list stores boxed values. This
 							// matches the e.Reason entries that OnDoNotShowCheckedChanged adds.
-							if (Operators.ConditionalCompareObjectEqual(FileTestEngine.bbr16PXY8g[i], (object)reason, false))
+							if (Operators.ConditionalCompareObjectEqual(FileTestEngine.FileAddingReason[i], (object)reason, false))
 							{
 								notSuppressed = false;
 								break;
@@ -294,13 +295,13 @@ namespace MediaCompatibility
 					// Add does not check for an existing entry, so a reason can appear twice.
 					// ShouldShowDialog only needs one match, but a single Remove then leaves the
 					// other copy.
-					FileTestEngine.bbr16PXY8g.Add(e.Reason);
-					FileTestEngine.qsg11FMiek(e.IsToShowDialog);
+					FileTestEngine.FileAddingReason.Add(e.Reason);
+					FileTestEngine.RaiseEnableWarningMessage(e.IsToShowDialog);
 				}
 				else
 				{
-					FileTestEngine.bbr16PXY8g.Remove(e.Reason);
-					FileTestEngine.qsg11FMiek(e.IsToShowDialog);
+					FileTestEngine.FileAddingReason.Remove(e.Reason);
+					FileTestEngine.RaiseEnableWarningMessage(e.IsToShowDialog);
 				}
 			}
 			catch (Exception ex)
@@ -314,7 +315,7 @@ namespace MediaCompatibility
 		{
 			try
 			{
-				FileTestEngine.xR61uBHKqD();
+				FileTestEngine.RaiseShowHelper();
 			}
 			catch (Exception ex)
 			{
@@ -1017,7 +1018,7 @@ namespace MediaCompatibility
 			bool continueAllowed = false;
 			string osName = string.Empty;
 			// Called for its side effects; the OS name it fills is not read here.
-			GlobalsMod.lZh1fkHxl9(ref osName);
+			GlobalsMod.IsOsSupportedForDirectShow(ref osName);
 			((RichTextBox)MoreInfoDialog.rtbxMoreInfoNote).Text = Conversions.ToString(GlobalsMod.ErrorArguments[1]);
 			MoreInfoDialog.lblReasonToShow.Text = Conversions.ToString(GlobalsMod.ErrorArguments[2]);
 			MoreInfoDialog.lblPathValue.Text = Path.GetDirectoryName(_filePath);
@@ -1049,7 +1050,7 @@ namespace MediaCompatibility
 					// Continue is offered only when the file renders with a non-negative result
 					// and the global condition holds. Otherwise the dialog is forced even if the
 					// user suppressed this reason.
-					if (GlobalsMod.IsFileRenders(_filePath) >= 0 & (GlobalsMod.kGvFxGmRsE | GlobalsMod.dInFd3Ft7H & GlobalsMod.NAkFl7kp1k & GlobalsMod.mKTFyscwxY))
+					if (GlobalsMod.IsFileRenders(_filePath) >= 0 & (GlobalsMod.IsDirectShowUsed | GlobalsMod.IsMediaInfoLoaded & GlobalsMod.IsDecoderReset & GlobalsMod.IsMpegRecommended))
 					{
 						if (GlobalsMod.sOjFRFpvl2)
 						{
@@ -1094,7 +1095,7 @@ namespace MediaCompatibility
 					moreInfoForm.btnRetry.Visible = true;
 					// Unlike the MPEG-4 branch, RealMedia never forces the dialog, so a suppressed
 					// reason stays hidden even when the file does not render.
-					if (GlobalsMod.IsFileRenders(_filePath) >= 0 & (GlobalsMod.kGvFxGmRsE | GlobalsMod.dInFd3Ft7H & GlobalsMod.NAkFl7kp1k & GlobalsMod.mKTFyscwxY))
+					if (GlobalsMod.IsFileRenders(_filePath) >= 0 & (GlobalsMod.IsDirectShowUsed | GlobalsMod.IsMediaInfoLoaded & GlobalsMod.IsDecoderReset & GlobalsMod.IsMpegRecommended))
 					{
 						moreInfoForm.btnContinue.Text = Messages.zaA4NwyZ4d();
 						continueAllowed = true;
@@ -1173,7 +1174,7 @@ namespace MediaCompatibility
 					showCheckbox = false;
 					// Removes the check box height plus a scaled extra amount, rounded to whole
 					// pixels.
-					moreInfoForm.Height = (int)Math.Round(moreInfoForm.Height - (moreInfoForm.pnlCheckbox.Height + 1.0 * GlobalsMod.sL6FsCZWYE));
+					moreInfoForm.Height = (int)Math.Round(moreInfoForm.Height - (moreInfoForm.pnlCheckbox.Height + 1.0 * GlobalsMod.TotalSeconds));
 				}
 				else if (GlobalsMod.LastError == GlobalsMod.ErrorMessage.NoAudioServiceRunning)
 				{
@@ -1233,17 +1234,17 @@ namespace MediaCompatibility
 			// The dialog is skipped when the owner form is disposed or the test was aborted.
 			// DialogResult is then read from a form never shown, which is None, so the result is
 			// 2.
-			if (!GlobalsMod.wcXFPI6D9u.IsDisposed & !GlobalsMod.IsTestAborted)
+			if (!GlobalsMod.ParentControl.IsDisposed & !GlobalsMod.IsTestAborted)
 			{
-				if (GlobalsMod.wcXFPI6D9u.InvokeRequired)
+				if (GlobalsMod.ParentControl.InvokeRequired)
 				{
 					// ShowDialog must run on the owner's UI thread. Invoke blocks until the dialog
 					// closes, so DialogResult is ready on the next line.
-					GlobalsMod.wcXFPI6D9u.Invoke(new MethodInvoker(ShowMoreInfoForm));
+					GlobalsMod.ParentControl.Invoke(new MethodInvoker(ShowMoreInfoForm));
 				}
 				else
 				{
-					MoreInfoDialog.ShowDialog(GlobalsMod.wcXFPI6D9u);
+					MoreInfoDialog.ShowDialog(GlobalsMod.ParentControl);
 				}
 			}
 			DialogResult dialogResult = MoreInfoDialog.DialogResult;
@@ -1456,7 +1457,7 @@ namespace MediaCompatibility
 		{
 			try
 			{
-				MoreInfoDialog.ShowDialog(GlobalsMod.wcXFPI6D9u);
+				MoreInfoDialog.ShowDialog(GlobalsMod.ParentControl);
 				GlobalsMod.sOjFRFpvl2 = false;
 			}
 			catch (Exception ex)
@@ -1506,7 +1507,7 @@ namespace MediaCompatibility
 				// Seeds osName with a fixed value before the lookup, which is passed by ref and
 				// may overwrite it.
 				string osName = ResourceStrings.ibDlAA8CF5(8160);
-				if (GlobalsMod.lZh1fkHxl9(ref osName))
+				if (GlobalsMod.IsOsSupportedForDirectShow(ref osName))
 				{
 					GlobalsMod.WriteIntoLog(ResourceStrings.ibDlAA8CF5(3220) + string.Format(CultureInfo.InvariantCulture, ResourceStrings.ibDlAA8CF5(8168), new object[]
 					{
@@ -1573,14 +1574,14 @@ namespace MediaCompatibility
 		private int CheckMpeg4File(ref string[] messages, ref bool handled)
 		{
 			handled = false;
-			FileTestEngine.G7N1vpGp5W();
+			FileTestEngine.DetectMediaDecoders();
 			string videoCodec = GlobalsMod.CheckVideoCodecFormatFromMediaInfo();
 			string generalFormat = GlobalsMod.CheckGeneralFormatFromMediaInfo();
 			// Files whose codec, general format or extension matches any listed value pass at
 			// once. Every operand is computed because & does not short-circuit.
 			if (!(Operators.CompareString(videoCodec.ToLower(CultureInfo.InvariantCulture).Trim(), ResourceStrings.ibDlAA8CF5(8248), false) == 0) & !(Operators.CompareString(generalFormat.ToLower(CultureInfo.InvariantCulture).Trim(), ResourceStrings.ibDlAA8CF5(8258), false) == 0) & !(Operators.CompareString(generalFormat.ToLower(CultureInfo.InvariantCulture).Trim(), ResourceStrings.ibDlAA8CF5(8280), false) == 0) & !(Operators.CompareString(generalFormat.ToLower(CultureInfo.InvariantCulture).Trim(), ResourceStrings.ibDlAA8CF5(8292), false) == 0) & !(Operators.CompareString(generalFormat.ToLower(CultureInfo.InvariantCulture).Trim(), ResourceStrings.ibDlAA8CF5(8300), false) == 0) & !(Operators.CompareString(generalFormat.ToLower(CultureInfo.InvariantCulture).Trim(), ResourceStrings.ibDlAA8CF5(8312), false) == 0) & !(Operators.CompareString(Path.GetExtension(_filePath).ToLower(CultureInfo.InvariantCulture), ResourceStrings.ibDlAA8CF5(8324), false) == 0))
 			{
-				if (GlobalsMod.kGvFxGmRsE | GlobalsMod.mKTFyscwxY & GlobalsMod.NAkFl7kp1k & GlobalsMod.dInFd3Ft7H)
+				if (GlobalsMod.IsDirectShowUsed | GlobalsMod.IsMpegRecommended & GlobalsMod.IsDecoderReset & GlobalsMod.IsMediaInfoLoaded)
 				{
 					string generalInfo = GlobalsMod.GetInfoFromMediaInfo(MediaInfoLib.StreamKind.General, ResourceStrings.ibDlAA8CF5(8336));
 					string audioProtection = GlobalsMod.GetInfoFromMediaInfo(MediaInfoLib.StreamKind.Audio, ResourceStrings.ibDlAA8CF5(8356));
@@ -1700,7 +1701,7 @@ namespace MediaCompatibility
 			if (string.Compare(Path.GetExtension(_filePath).Remove(0, 1), ResourceStrings.ibDlAA8CF5(8512), StringComparison.OrdinalIgnoreCase) == 0)
 			{
 				string osName = string.Empty;
-				if (GlobalsMod.lZh1fkHxl9(ref osName))
+				if (GlobalsMod.IsOsSupportedForDirectShow(ref osName))
 				{
 					GlobalsMod.WriteIntoLog(ResourceStrings.ibDlAA8CF5(8528));
 					GlobalsMod.WriteIntoLog(ResourceStrings.ibDlAA8CF5(3220) + string.Format(CultureInfo.InvariantCulture, ResourceStrings.ibDlAA8CF5(8566), new object[]
@@ -1709,7 +1710,7 @@ namespace MediaCompatibility
 					}) + ResourceStrings.ibDlAA8CF5(3220));
 					if (IsDirectXVersionSupported())
 					{
-						FileTestEngine.G7N1vpGp5W();
+						FileTestEngine.DetectMediaDecoders();
 						if (GlobalsMod.AllowUnsupportedFormat)
 						{
 							GlobalsMod.WriteIntoLog(ResourceStrings.ibDlAA8CF5(3220) + string.Format(CultureInfo.InvariantCulture, ResourceStrings.ibDlAA8CF5(8664), new object[]
@@ -2061,7 +2062,7 @@ namespace MediaCompatibility
 			if (string.Compare(Path.GetExtension(_filePath), ResourceStrings.ibDlAA8CF5(2588), StringComparison.OrdinalIgnoreCase) == 0)
 			{
 				string osName = ResourceStrings.ibDlAA8CF5(8160);
-				if (GlobalsMod.lZh1fkHxl9(ref osName))
+				if (GlobalsMod.IsOsSupportedForDirectShow(ref osName))
 				{
 					if (string.Compare(osName, ResourceStrings.ibDlAA8CF5(1088), StringComparison.OrdinalIgnoreCase) == 0 & !IsTvPackInstalled())
 					{
@@ -2288,7 +2289,7 @@ namespace MediaCompatibility
 		private int CheckMpeg2Decoder(ref string[] messages, ref bool handled)
 		{
 			handled = false;
-			FileTestEngine.G7N1vpGp5W();
+			FileTestEngine.DetectMediaDecoders();
 			if (GlobalsMod.AllowUnsupportedFormat)
 			{
 				handled = true;
@@ -2331,7 +2332,7 @@ namespace MediaCompatibility
 					double duration = 0.0;
 					// If the duration lookup fails the file is rejected with the invalid-duration
 					// message.
-					if (GlobalsMod.vRKu4H6r4v(ref duration, _filePath, ref format))
+					if (GlobalsMod.TryGetDuration(ref duration, _filePath, ref format))
 					{
 						checkResult = CheckDurationTooShort(ref messages, duration, ref handled);
 						if (handled)
@@ -2723,7 +2724,7 @@ namespace MediaCompatibility
 			handled = false;
 			if (GlobalsMod.CanRenderFile(_filePath) | string.Compare(format, ResourceStrings.ibDlAA8CF5(10098), true, CultureInfo.InvariantCulture) == 0 | string.Compare(format, ResourceStrings.ibDlAA8CF5(10156), true, CultureInfo.InvariantCulture) == 0 | string.Compare(format, ResourceStrings.ibDlAA8CF5(10214), true, CultureInfo.InvariantCulture) == 0 | string.Compare(format, ResourceStrings.ibDlAA8CF5(10196), true, CultureInfo.InvariantCulture) == 0 | string.Compare(format, ResourceStrings.ibDlAA8CF5(10098), true, CultureInfo.InvariantCulture) == 0 | string.Compare(format, ResourceStrings.ibDlAA8CF5(10138), true, CultureInfo.InvariantCulture) == 0)
 			{
-				FileTestEngine.G7N1vpGp5W();
+				FileTestEngine.DetectMediaDecoders();
 				string videoCodec = GlobalsMod.CheckVideoCodecFormatFromMediaInfo();
 				if (!(Operators.CompareString(videoCodec.ToLowerInvariant(), ResourceStrings.ibDlAA8CF5(11950), false) == 0 | Operators.CompareString(format.ToLowerInvariant(), ResourceStrings.ibDlAA8CF5(10078), false) == 0) & !GlobalsMod.DecoderFailed)
 				{
@@ -2732,7 +2733,7 @@ namespace MediaCompatibility
 						string osName = string.Empty;
 						// & evaluates the OS lookup even when the fallback flag is false, so
 						// osName is always filled before it is logged below.
-						if (GlobalsMod.lZh1fkHxl9(ref osName) & GlobalsMod.AllowFallbackProbe && !string.IsNullOrEmpty(osName))
+						if (GlobalsMod.IsOsSupportedForDirectShow(ref osName) & GlobalsMod.AllowFallbackProbe && !string.IsNullOrEmpty(osName))
 						{
 							GlobalsMod.WriteIntoLog(ResourceStrings.ibDlAA8CF5(3220) + string.Format(CultureInfo.InvariantCulture, ResourceStrings.ibDlAA8CF5(11968), new object[]
 							{
@@ -2812,7 +2813,7 @@ namespace MediaCompatibility
 		public int LoadMediaInfo()
 		{
 			string[] messages = null;
-			GlobalsMod.XUHFFmc7Oc = default(GlobalsMod.MediaInfoRecord);
+			GlobalsMod.CurrentItem = default(GlobalsMod.MediaInfoRecord);
 			if (GlobalsMod.TestMode2 == MediaTestMode.Data)
 			{
 				int result;
@@ -2833,7 +2834,7 @@ namespace MediaCompatibility
 					{
 						try
 						{
-							GlobalsMod.zLvFv9BRvL(_filePath, ref DataInfo.fShellIcon, ref DataInfo.fFileType);
+							GlobalsMod.ExtractIcon(_filePath, ref DataInfo.fShellIcon, ref DataInfo.fFileType);
 						}
 						catch (Exception ex)
 						{
@@ -2854,7 +2855,7 @@ namespace MediaCompatibility
 					GlobalsMod.ErrorArguments[2] = messages[1];
 					// MediaInfo is still the default record in data mode, so this copies an empty
 					// record.
-					GlobalsMod.XUHFFmc7Oc = MediaInfo;
+					GlobalsMod.CurrentItem = MediaInfo;
 					result = 2;
 					ProjectData.ClearProjectError();
 					return result;
@@ -2868,11 +2869,11 @@ namespace MediaCompatibility
 				GlobalsMod.WriteIntoLog(ResourceStrings.ibDlAA8CF5(12192) + messages[1]);
 				GlobalsMod.ErrorArguments[1] = messages[0];
 				GlobalsMod.ErrorArguments[2] = messages[1];
-				GlobalsMod.XUHFFmc7Oc = MediaInfo;
+				GlobalsMod.CurrentItem = MediaInfo;
 				return 2;
 			}
 			GlobalsMod.WriteIntoLog(ResourceStrings.ibDlAA8CF5(12258));
-			GlobalsMod.XUHFFmc7Oc = MediaInfo;
+			GlobalsMod.CurrentItem = MediaInfo;
 			return 1;
 		}
 	}

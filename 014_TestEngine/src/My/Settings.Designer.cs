@@ -33,6 +33,18 @@ namespace TestEngine.My
                 return defaultInstance;
             }
         }
+
+        /// <summary>
+        /// Where MoreInfoForm downloads missing components from; by default this machine.
+        /// </summary>
+        [ApplicationScopedSetting, DefaultSettingValue("http://localhost/downloads/")]
+        public string DownloadAddress
+        {
+            get
+            {
+                return (string)this["DownloadAddress"];
+            }
+        }
     }
     [HideModuleName, StandardModule, DebuggerNonUserCode]
     internal sealed class MySettingsProperty
