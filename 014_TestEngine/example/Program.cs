@@ -45,6 +45,8 @@ namespace TestEngineExample
 				engine.FileAddingCompletion += (sender, e) => Console.WriteLine("completed: {0}, {1} of {2} file(s) added", e.AddingResult, engine.FilesAdded, files.Length);
 				engine.ShowErrorReport += (sender, e) => Console.WriteLine("error report: {0}: {1}", e.ErrorForm, e.ErrorException);
 				engine.CloseApplication += (sender, e) => Console.WriteLine("close application");
+				FileTestEngine.ShowHelper += (sender, e) => Console.WriteLine("help requested");
+				FileTestEngine.EnableWarningMessageButton += (sender, e) => Console.WriteLine("warning message button enabled: {0}", e.IsToEnable);
 				engine.VerifyFile(product, files, new RecordPrinter(), IntPtr.Zero, mediaMode, fileMode);
 			}
 			return 0;

@@ -13,8 +13,8 @@ namespace DSLinkRichTextbox
 		private readonly List<KeyValuePair<CharacterRange, string>> links = new List<KeyValuePair<CharacterRange, string>>();
 
 		/// <summary>
-		/// Puts text at position (over the current selection, as Find leaves it) and makes it a
-		/// link to link.
+		/// Makes text at position a link to link: the same text found there (as by Find) becomes
+		/// the link, else text is inserted there.
 		/// </summary>
 		public void InsertLink(string text, string link, int position)
 		{
@@ -22,7 +22,7 @@ namespace DSLinkRichTextbox
 			{
 				throw new ArgumentOutOfRangeException("position");
 			}
-			Select(position, SelectionStart == position ? SelectionLength : 0);
+			Select(position, string.CompareOrdinal(Text, position, text, 0, text.Length) == 0 ? text.Length : 0);
 			SelectedText = text;
 			Select(position, text.Length);
 			SelectionColor = Color.Blue;

@@ -58,7 +58,7 @@ namespace TestEngine.Tests
 				"missing.wav: " + Messages.InvalidPath()
 			}, skipped);
 			Assert.Empty(added.Names);
-			Assert.Equal(new[] { GlobalsMod.Result.Accept }, completions);
+			Assert.Equal(GlobalsMod.Result.Accept, Assert.Single(completions));
 		}
 	}
 }

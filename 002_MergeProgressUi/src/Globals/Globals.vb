@@ -118,6 +118,10 @@ Public Module Globals
         ''' 1: the recording is cut into time segments, and the recorder names the files.
         ''' </summary>
         Public ApplyTimeSegment As Integer
+        ''' <summary>
+        ''' With time segments on, the cut keeps this many minutes at the end of each recording.
+        ''' </summary>
+        Public TrimMinutes As Double
     End Structure
 
     Public Structure SettingsStructure
@@ -170,6 +174,7 @@ Public Module Globals
             .SelectedMPEG4Profile = "MP4 - standard"
             .SelectedWebmProfile = "WebM - standard"
         End With
+        objSettingsStructure.objGeneralSettings.TrimMinutes = 5
         objSettingsStructure.objFileSaveSettings.WorkingFolder = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), AppTitle)
     End Sub
 End Module
