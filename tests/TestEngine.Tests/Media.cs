@@ -1,9 +1,11 @@
 using System;
+using System.Collections.Concurrent;
 using System.Diagnostics;
 using System.Globalization;
 using System.IO;
 using System.Text;
 using System.Threading;
+using System.Windows.Forms;
 using TestEngine;
 using Xunit;
 
@@ -60,26 +62,74 @@ namespace TestEngine.Tests
 		}
 
 		/// <summary>
-		/// Runs action on a new STA thread (the thread of the engine's dialogs) and rethrows what
-		/// it throws.
+		/// From a timer on the calling (UI) thread, takes each next step on the next dialog of type
+		/// T that shows; returns the number of dialogs answered.
+		/// </summary>
+		internal static Func<int> Answer<T>(params Action<T>[] steps) where T : Form
+		{
+			int answered = 0;
+			T last = null;
+			System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer { Interval = 200 };
+			timer.Tick += (sender, e) =>
+			{
+				foreach (Form form in Application.OpenForms)
+				{
+					if (form is T dialog && dialog.Visible && dialog != last && answered < steps.Length)
+					{
+						last = dialog;
+						steps[answered++](dialog);
+						break;
+					}
+				}
+			};
+			timer.Start();
+			return () => answered;
+		}
+
+		private static readonly BlockingCollection<Action> UiWork = StartUiThread();
+
+		/// <summary>
+		/// One STA thread for all the tests' forms: Mono's Windows Forms keeps posting to the first
+		/// thread that showed them.
+		/// </summary>
+		private static BlockingCollection<Action> StartUiThread()
+		{
+			BlockingCollection<Action> work = new BlockingCollection<Action>();
+			Thread thread = new Thread(() =>
+			{
+				foreach (Action action in work.GetConsumingEnumerable())
+				{
+					action();
+				}
+			});
+			thread.IsBackground = true;
+			thread.SetApartmentState(ApartmentState.STA);
+			thread.Start();
+			return work;
+		}
+
+		/// <summary>
+		/// Runs action on the UI thread and rethrows what it throws.
 		/// </summary>
 		internal static void OnUiThread(Action action)
 		{
 			Exception error = null;
-			Thread thread = new Thread(() =>
+			using (ManualResetEventSlim done = new ManualResetEventSlim())
 			{
-				try
+				UiWork.Add(() =>
 				{
-					action();
-				}
-				catch (Exception ex)
-				{
-					error = ex;
-				}
-			});
-			thread.SetApartmentState(ApartmentState.STA);
-			thread.Start();
-			Assert.True(thread.Join(TimeSpan.FromMinutes(2)), "the UI thread did not finish");
+					try
+					{
+						action();
+					}
+					catch (Exception ex)
+					{
+						error = ex;
+					}
+					done.Set();
+				});
+				Assert.True(done.Wait(TimeSpan.FromMinutes(2)), "the UI thread did not finish");
+			}
 			if (error != null)
 			{
 				throw new Exception("UI thread failed", error);

@@ -17,7 +17,9 @@ namespace TestEngine.Tests
 		{
 			GlobalsMod.TestForApp = product;
 			GlobalsMod.TestMode = mode;
-			return new MediaFileValidator(path, (int)product, GlobalsMod.MediaFileFormats.None);
+			MediaFileValidator validator = null;
+			Media.OnUiThread(() => validator = new MediaFileValidator(path, (int)product, GlobalsMod.MediaFileFormats.None));
+			return validator;
 		}
 
 		private static void AssertRejected(int result, GlobalsMod.ErrorMessage reason, string reasonText)
