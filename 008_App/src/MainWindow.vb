@@ -27,13 +27,22 @@ Friend Class MainWindow
     Friend WithEvents btnCancel As New Button With {.Text = "Cancel", .AutoSize = True}
     Friend WithEvents btnCut As New Button With {.Text = "Cut files...", .AutoSize = True}
     Friend WithEvents btnRecover As New Button With {.Text = "Recover folder...", .AutoSize = True}
+    Friend ReadOnly chkAudioOnly As New CheckBox With {.Text = "Audio only", .AutoSize = True}
+    Friend ReadOnly cboFormat As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 70}
+    Friend ReadOnly numKeepMinutes As New NumericUpDown With {.Width = 50, .Maximum = 600}
     Friend ReadOnly lblStatus As New Label With {.Dock = DockStyle.Fill, .Text = "Ready"}
+
+    ' The formats that the list offers, by the names that SetVideoFormat and RecordingFormat compare.
+    Private Shared ReadOnly FormatNames As String() = {ResourceLookup.GDDczct0Cl(2144), ResourceLookup.GDDczct0Cl(2260), ResourceLookup.GDDczct0Cl(2286)}
 
     Friend Sub New()
         Text = "Recorder"
-        ClientSize = New Size(720, 140)
+        ClientSize = New Size(980, 140)
         Dim buttons As New FlowLayoutPanel With {.Dock = DockStyle.Top, .AutoSize = True}
-        buttons.Controls.AddRange({btnRecord, btnPause, btnResume, btnStop, btnCancel, btnCut, btnRecover})
+        cboFormat.Items.AddRange({"WMV", "MPEG", "WebM"})
+        cboFormat.SelectedIndex = 0
+        Dim keepLabel As New Label With {.Text = "Keep last minutes", .AutoSize = True, .Margin = New Padding(3, 7, 0, 0)}
+        buttons.Controls.AddRange({btnRecord, btnPause, btnResume, btnStop, btnCancel, btnCut, btnRecover, chkAudioOnly, cboFormat, keepLabel, numKeepMinutes})
         Controls.Add(lblStatus)
         Controls.Add(buttons)
 
@@ -57,6 +66,19 @@ Friend Class MainWindow
         End Select
     End Function
 
+    ''' <summary>
+    ''' The window's choices as the settings that Record and the cut read: audio only, the format
+    ''' with the recording's extension, and the last minutes kept (0 keeps whole files).
+    ''' </summary>
+    Private Sub ApplyChoices()
+        objSettingsStructure.objRecordingSettings.RecordVideo = If(chkAudioOnly.Checked, 0, 1)
+        If chkAudioOnly.Checked Then objSettingsStructure.objRecordingSettings.RecordAudio = 1
+        objSettingsStructure.objFormatSettings.DefaultRecFormat = FormatNames(cboFormat.SelectedIndex)
+        _controller.SetOutputExtension(RecordingFormat().Extension)
+        objSettingsStructure.objGeneralSettings.ApplyTimeSegment = If(numKeepMinutes.Value > 0, 1, 0)
+        If numKeepMinutes.Value > 0 Then objSettingsStructure.objGeneralSettings.TrimMinutes = numKeepMinutes.Value
+    End Sub
+
     Private Sub ShowStatus(state As String, Optional files As List(Of String) = Nothing)
         lblStatus.Text = state & If(files Is Nothing OrElse files.Count = 0, "", ": " & String.Join(", ", files))
     End Sub
@@ -67,6 +89,7 @@ Friend Class MainWindow
 
     Private Sub btnRecord_Click(sender As Object, e As EventArgs) Handles btnRecord.Click
         _recorderMade = True
+        ApplyChoices()
         Dim hr As Integer = _controller.StartRecording()
         If hr < 0 Then ShowStatus("Recording did not start (" & hr & ")")
     End Sub
@@ -84,10 +107,11 @@ Friend Class MainWindow
     End Sub
 
     Private Sub btnCancel_Click(sender As Object, e As EventArgs) Handles btnCancel.Click
-        _controller.CancelRecording()
+        If _recorderMade Then _controller.CancelRecording()
     End Sub
 
     Private Sub btnCut_Click(sender As Object, e As EventArgs) Handles btnCut.Click
+        ApplyChoices()
         Using dialog As New OpenFileDialog With {.Multiselect = True, .Title = "Media files to cut"}
             If dialog.ShowDialog(Me) = DialogResult.OK Then CutFiles(dialog.FileNames.ToList())
         End Using
@@ -101,21 +125,24 @@ Friend Class MainWindow
 
     ''' <summary>
     ''' Cuts the files in the settings' format and profile into the temp folder; with time segments
-    ''' on, each keeps the settings' last trim minutes.
+    ''' on, each keeps the settings' last trim minutes when every clip is longer than that, else the
+    ''' clips are cut whole.
     ''' </summary>
     Friend Sub CutFiles(files As List(Of String))
         Dim profiles As New ProfileExtractor()
         Dim format As FormatSettings = objSettingsStructure.objFormatSettings
+        Dim general As GeneralSettings = objSettingsStructure.objGeneralSettings
+        Dim durations As List(Of Double) = files.Select(Function(file) _controller.GetMediaDuration(file)).ToList()
         Dim webm As Dictionary(Of String, String) = profiles.GetWebmProfileSettingsByName(format.SelectedWebmProfile)
         Dim job As New ProgressForm.CutJob With {
-            .InputFiles = files, .ClipDurations = files.Select(Function(file) _controller.GetMediaDuration(file)).ToList(),
+            .InputFiles = files, .ClipDurations = durations,
             .Format = RecordingFormat().Format,
             .WmvProfile = profiles.GetWMVProfiles(False)(format.SelectedWMVProfile),
             .AviProfile = profiles.GetAVIProfiles(False)(format.SelectedAVIProfile),
             .MpegProfile = profiles.GetMPEG4Profiles(False)(format.SelectedMPEG4Profile),
             .WebmProfile = New WEBM With {.FrameRate = CInt(webm(ResourceLookup.GDDczct0Cl(5712)))},
-            .TrimEnabled = objSettingsStructure.objGeneralSettings.ApplyTimeSegment = 1,
-            .TrimMinutes = objSettingsStructure.objGeneralSettings.TrimMinutes}
+            .TrimEnabled = general.ApplyTimeSegment = 1 AndAlso durations.All(Function(seconds) seconds > general.TrimMinutes * 60),
+            .TrimMinutes = general.TrimMinutes}
         Using progress As New ProgressForm(job) With {.OutputFolder = _controller.GetTempFolder()}
             If progress.ShowDialog(Me) = DialogResult.OK Then
                 ShowStatus("Cut", progress.GetOutputFilePaths())

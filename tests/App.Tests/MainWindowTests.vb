@@ -9,7 +9,7 @@ Public Class MainWindowTests
     Implements IDisposable
 
     Private ReadOnly _folder As String = NewFolder()
-    Private ReadOnly _workingFolder As String = Globals.Globals.objSettingsStructure.objFileSaveSettings.WorkingFolder
+    Private ReadOnly _settings As Globals.Globals.SettingsStructure = Globals.Globals.objSettingsStructure
     Private ReadOnly _window As MainWindow
 
     Public Sub New()
@@ -43,6 +43,11 @@ Public Class MainWindowTests
         End Function
     End Class
 
+    Private Function ControllersRecorder() As DSRecorder.BaseRecorder
+        Dim controller As Object = GetType(MainWindow).GetProperty("_controller", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(_window)
+        Return DirectCast(controller.GetType().GetProperty("_dsRecorder", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(controller), DSRecorder.BaseRecorder)
+    End Function
+
     Private Shared Function RecorderField(name As String) As FieldInfo
         Return GetType(DSRecorder.BaseRecorder).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance)
     End Function
@@ -62,8 +67,7 @@ Public Class MainWindowTests
     ''' </summary>
     Private Function Recording(files As List(Of String)) As StoppingGraph
         ClickRecordHidden()
-        Dim controller As Object = GetType(MainWindow).GetProperty("_controller", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(_window)
-        Dim recorder = DirectCast(controller.GetType().GetProperty("_dsRecorder", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(controller), DSRecorder.BaseRecorder)
+        Dim recorder As DSRecorder.BaseRecorder = ControllersRecorder()
         Dim graph As New StoppingGraph With {.Recorder = recorder}
         RecorderField("_mediaControlObj").SetValue(recorder, graph)
         RecorderField("_isRecording").SetValue(recorder, True)
@@ -78,6 +82,22 @@ Public Class MainWindowTests
     End Sub
 
     <Fact>
+    Public Sub AudioOnlyRecordsWithTheVoiceRecorder()
+        _window.chkAudioOnly.Checked = True
+        ClickRecordHidden()
+        Assert.IsType(Of DSRecorder.VoiceRecorder)(ControllersRecorder())
+        _window.chkAudioOnly.Checked = False
+        ClickRecordHidden()
+        Assert.IsType(Of DSRecorder.ScreenRecorder)(ControllersRecorder())
+    End Sub
+
+    <Fact>
+    Public Sub CancelBeforeAnyRecordShowsNoError()
+        _window.btnCancel.PerformClick()
+        Assert.Equal("Ready", _window.lblStatus.Text)
+    End Sub
+
+    <Fact>
     Public Sub ChosenFilesAreCutIntoTheTempFolder()
         _window.CutFiles(New List(Of String) From {MakeClip(Path.Combine(_folder, "clip.avi"), 1)})
         Assert.StartsWith("Cut: ", _window.lblStatus.Text)
@@ -89,18 +109,38 @@ Public Class MainWindowTests
         File.Delete(output)
     End Sub
 
+    ''' <summary>
+    ''' The zero-length WebM cut (see above) holds a header that ffprobe does not take, so the
+    ''' header's doc type and video codec id are read from the file.
+    ''' </summary>
     <Fact>
-    Public Sub StopWithTimeSegmentsCutsTheRecordedFiles()
+    Public Sub FormatPickedInTheWindowReachesTheCut()
+        _window.cboFormat.SelectedIndex = 2
+        ClickRecordHidden()
+        _window.CutFiles(New List(Of String) From {MakeClip(Path.Combine(_folder, "clip.wmv"), 1)})
+        Dim output As String = _window.lblStatus.Text.Substring(5).Replace("\", "/")
+        Dim header As String = Text.Encoding.ASCII.GetString(File.ReadAllBytes(output))
+        File.Delete(output)
+        Assert.EndsWith(".webm", output)
+        Assert.Contains("webm", header)
+        Assert.Contains("V_VP8", header)
+    End Sub
+
+    ''' <summary>
+    ''' Kept minutes longer than the clip keep the clip whole: a trim would start before it and pad
+    ''' the cut to the kept minutes.
+    ''' </summary>
+    <Fact>
+    Public Sub StopWithKeptMinutesCutsTheRecordedFilesNoLongerThanThey()
+        _window.numKeepMinutes.Value = 1
         Dim graph As StoppingGraph = Recording(New List(Of String) From {MakeClip(Path.Combine(_folder, "segment.wmv"), 1)})
-        Globals.Globals.objSettingsStructure.objGeneralSettings.ApplyTimeSegment = 1
-        Try
-            _window.btnStop.PerformClick()
-        Finally
-            Globals.Globals.objSettingsStructure.objGeneralSettings.ApplyTimeSegment = 0
-        End Try
+        _window.btnStop.PerformClick()
         Assert.False(graph.StoppedBehindWaitDialog)
         Assert.StartsWith("Cut: ", _window.lblStatus.Text)
-        File.Delete(_window.lblStatus.Text.Substring(5).Replace("\", "/"))
+        Dim output As String = _window.lblStatus.Text.Substring(5).Replace("\", "/")
+        Dim values As Dictionary(Of String, String) = Probe(output)
+        File.Delete(output)
+        Assert.True(Not values.ContainsKey("duration") OrElse Seconds(values) <= 1)
     End Sub
 
     <Fact>
@@ -126,7 +166,7 @@ Public Class MainWindowTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         _window.Dispose()
-        Globals.Globals.objSettingsStructure.objFileSaveSettings.WorkingFolder = _workingFolder
+        Globals.Globals.objSettingsStructure = _settings
         Directory.Delete(_folder, True)
     End Sub
 End Class
