@@ -63,11 +63,14 @@ namespace DexterClassLib
         {
             get 
             {
-                if (mediaDetector.StreamMediaType.Equals (null))
+                try
+                {
+                    return mediaDetector.StreamMediaType;
+                }
+                catch (COMException)
                 {
                     return null;
                 }
-                return mediaDetector.StreamMediaType;
             }
         }
 
