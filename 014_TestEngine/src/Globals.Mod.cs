@@ -180,9 +180,9 @@ namespace TestEngine
 			}
 			if (bitrate == 0)
 			{
-				// The fallback is the header's average bytes per second, so the kHz-style division
-				// below gives kilobytes rather than kilobits for this path.
-				bitrate = TestEngine.GlobalsMod.AudioFormat.nAvgBytesPerSec;
+				// The fallback is the header's average bytes per second, turned into bits so the
+				// division below gives kilobits as on the probe's path.
+				bitrate = TestEngine.GlobalsMod.AudioFormat.nAvgBytesPerSec * 8;
 			}
 			record.AudioBitrate = Convert.ToInt32(Math.Round(bitrate / 1000.0));
 		}
@@ -525,11 +525,10 @@ namespace TestEngine
 						}
 					}
 				}
-				else
+				else if (VideoHeader == null)
 				{
-					// When there is no header, or it already has a nonzero bitrate, it is replaced
-					// with a new header, discarding that existing bitrate before the probe is
-					// read.
+					// When there is no header, a new one is created for the probe's bitrate; a
+					// header that already has a nonzero bitrate is kept as it is.
 					VideoHeader = new DirectShowLib.VideoInfoHeader();
 					bitrateText = string.Empty;
 					bitrateText = Microsoft.VisualBasic.CompilerServices.Conversions.ToString(ReadMediaValue("Bitrate", GlobalsMod.InfoKindSelector._1_VideoStream));
