@@ -345,7 +345,7 @@ namespace TestEngine
             {
                 ASCIIEncoding asciiEncoding = new ASCIIEncoding();
                 string asciiName = Encoding.ASCII.GetString(asciiEncoding.GetBytes(fileName));
-                bool isUnicode = string.Compare(asciiName, fileName, true, CultureInfo.InvariantCulture) == -1;
+                bool isUnicode = string.Compare(asciiName, fileName, true, CultureInfo.InvariantCulture) != 0;
                 if (isUnicode)
                 {
                     result = true;
@@ -394,7 +394,7 @@ namespace TestEngine
             {
                 if (iGraphBuilder != null)
                 {
-                    while (System.Runtime.InteropServices.Marshal.ReleaseComObject(iGraphBuilder) >= 0)
+                    while (System.Runtime.InteropServices.Marshal.ReleaseComObject(iGraphBuilder) > 0)
                     {
                     }
                     iGraphBuilder = null;
