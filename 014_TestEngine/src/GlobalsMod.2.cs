@@ -280,7 +280,7 @@ namespace TestEngine
 					isMediaTestRequired = true;
 					return false;
 				}
-				else if (Operators.CompareString(Path.GetExtension(fileToTest), StringResources.ResourceStrings.GetString(16908), false) == 0)
+				else if (Operators.CompareString(Path.GetExtension(fileToTest), StringResources.ResourceStrings.GetString(16908), true) == 0)
 				{
 					if (string.Compare(fileType, StringResources.ResourceStrings.GetString(16920), true, CultureInfo.InvariantCulture) != 0)
 					{
@@ -353,12 +353,12 @@ namespace TestEngine
 					retVal = true;
 					return false;
 				}
-				if (renderResult == 262743)
+				if (renderResult == 262744)
 				{
 					ex = new Exception(StringResources.ResourceStrings.GetString(16996));
 					LastError = GlobalsMod.ErrorMessage.VideoNotRendered;
 				}
-				else if (shouldEncodeAudioStream && renderResult == 262744)
+				else if (shouldEncodeAudioStream && renderResult == 262743)
 				{
 					ex = new Exception(StringResources.ResourceStrings.GetString(16996));
 					LastError = GlobalsMod.ErrorMessage.AudioNotRendered;
