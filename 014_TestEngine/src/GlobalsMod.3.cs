@@ -72,7 +72,7 @@ namespace TestEngine
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
-        private static bool HandleMediaException(ref Exception error, DSMediaException mediaException, ref bool handled)
+        private static bool HandleMediaException(ref Exception error, Exception mediaException, ref bool handled)
         {
             // Returning with handled false tells ValidateMediaFile to continue with its later
             // checks instead of returning this result.
@@ -158,10 +158,9 @@ namespace TestEngine
                 catch (Exception ex2)
                 {
                     ProjectData.SetProjectError(ex2);
-                    // The cast assumes every non-DSMediaException is a DSMediaException; any other
-                    // exception type throws InvalidCastException here, which escapes to the outer
-                    // catch below and is logged as a general failure.
-                    result = HandleMediaException(ref error, (DSMediaException)ex2, ref handled);
+                    // Any other exception, such as an I/O or access error, is logged and
+                    // classified by the same handler, so its own message is what is reported.
+                    result = HandleMediaException(ref error, ex2, ref handled);
                     if (handled)
                     {
                         ProjectData.ClearProjectError();
