@@ -100,15 +100,13 @@ namespace TestEngine
                 // when ContainerFormat and Category are both empty.
                 if (string.IsNullOrEmpty(gstrContainerType) & string.IsNullOrEmpty(Category))
                 {
-                    // The extension must not be empty, or Remove(0, 1) throws
-                    // ArgumentOutOfRangeException. For example, "clip.mp4" gives ".mp4", which
-                    // becomes "MP4".
-                    gstrContainerType = Path.GetExtension(FilePath).Remove(0, 1).ToUpperInvariant();
+                    // The leading dot is dropped, so "clip.mp4" gives ".mp4", which becomes
+                    // "MP4"; a file with no extension gives an empty name.
+                    gstrContainerType = Path.GetExtension(FilePath).TrimStart('.').ToUpperInvariant();
                 }
 
-                // A .wtv extension takes priority over any reported container. This line runs for
-                // every file, so a file with no extension throws here too.
-                if (Path.GetExtension(FilePath).Remove(0, 1).ToUpperInvariant() == "WTV")
+                // A .wtv extension takes priority over any reported container.
+                if (Path.GetExtension(FilePath).TrimStart('.').ToUpperInvariant() == "WTV")
                 {
                     return GlobalsMod.MediaFileFormats.WTV;
                 }
@@ -205,8 +203,8 @@ namespace TestEngine
 
                     case "MP4V":
                     case "H263":
-                    case "3IVx":
-                    case "3ive":
+                    case "3IVX":
+                    case "3IVE":
                         {
                             // This is an exact, case-sensitive comparison with "CP3". It is
                             // stricter than the case-insensitive Contains test used in
