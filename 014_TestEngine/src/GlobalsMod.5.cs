@@ -30,7 +30,7 @@ namespace TestEngine
             FileInfo FileInformationForCheckingFileExtension = new FileInfo(FilePath);
             // The extension is compared without its leading dot, so "Track01.CDA" matches "cda"
             // regardless of case.
-            if (string.Compare(FileInformationForCheckingFileExtension.Extension.Remove(0, 1), "cda", StringComparison.OrdinalIgnoreCase) == 0)
+            if (string.Compare(FileInformationForCheckingFileExtension.Extension.TrimStart('.'), "cda", StringComparison.OrdinalIgnoreCase) == 0)
             {
                 // Category is only refreshed here, for .cda files. For every other file the switch
                 // below uses whatever Category already holds.
@@ -156,7 +156,7 @@ namespace TestEngine
                             LastError = ErrorMessage.FormatNotSupported;
                             ErrorArguments[1] = StringArray[0];
                             ErrorArguments[2] = StringArray[1];
-                            return true;
+                            return false;
                         }
                         else
                         {
@@ -259,7 +259,7 @@ namespace TestEngine
         {
             if (Audio_Video == InfoKindSelector.Video)
             {
-                if (MediaInfoServices.HasVideo)
+                if (!MediaInfoServices.HasVideo)
                 {
                     return false;
                 }
