@@ -77,7 +77,7 @@ namespace TestEngine
                                     }
                                     if (Microsoft.VisualBasic.CompilerServices.Operators.CompareString(
                                             PathName.GetExtension(inputFile).ToUpperInvariant(),
-                                            ".DFrame",
+                                            ".DFRAME",
                                             false) == 0
                                         && MediaInfoOpened)
                                     {
@@ -291,6 +291,7 @@ namespace TestEngine
             {
                 Microsoft.VisualBasic.CompilerServices.ProjectData.SetProjectError(ex);
                 Microsoft.VisualBasic.CompilerServices.ProjectData.ClearProjectError();
+                return false;
             }
 
             Duration = duration;
