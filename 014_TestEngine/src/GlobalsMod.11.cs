@@ -52,7 +52,7 @@ namespace TestEngine
 			}
 			else
 			{
-				string format = CheckFormatFromMediaInfo();
+				string format = CheckFormatFromMediaInfo().ToLower(CultureInfo.InvariantCulture);
 				if (format.Contains("avc") | format.Contains("h264") | format.Contains("x264") | format.Contains("h265") | format.Contains("hevc"))
 				{
 					isSupported = true;
@@ -146,6 +146,7 @@ namespace TestEngine
 			}
 			IPin[] pins = new IPin[11];
 			GlobalsMod.LastHResult = enumPins.Next(10, pins, out int fetched);
+			System.Runtime.InteropServices.Marshal.ReleaseComObject(enumPins);
 			if (GlobalsMod.LastHResult < 0)
 			{
 				return null;
@@ -163,6 +164,13 @@ namespace TestEngine
 						found = true;
 						foundIndex = i;
 						break;
+					}
+				}
+				for (int i = 0; i <= last; i++)
+				{
+					if (!(found && i == foundIndex))
+					{
+						System.Runtime.InteropServices.Marshal.ReleaseComObject(pins[i]);
 					}
 				}
 				if (found)
@@ -261,7 +269,7 @@ namespace TestEngine
 					if (GlobalsMod.MediaInfoOpened)
 					{
 						int mediaInfoWidth = Conversions.ToInteger(GlobalsMod.ReadMediaValue("Width", GlobalsMod.InfoKindSelector.Video));
-						if (mediaInfoWidth > GlobalsMod.Width2 & GlobalsMod.Width2 == 704)
+						if (mediaInfoWidth > GlobalsMod.Width2 & (GlobalsMod.Width2 == 704 | GlobalsMod.Width2 == 0))
 						{
 							GlobalsMod.Width2 = mediaInfoWidth;
 						}
@@ -299,9 +307,9 @@ namespace TestEngine
 			failed = false;
 			checked
 			{
-				if (GlobalsMod.MaxWidth != -1 || GlobalsMod.MinWidth != -1)
+				if (GlobalsMod.MaxWidth != -1 || GlobalsMod.MaxHeightLimit != -1)
 				{
-					if (width > GlobalsMod.MaxWidth || height > GlobalsMod.MaxHeightLimit)
+					if ((GlobalsMod.MaxWidth != -1 && width > GlobalsMod.MaxWidth) || (GlobalsMod.MaxHeightLimit != -1 && height > GlobalsMod.MaxHeightLimit))
 					{
 						errorLines = string.Format(CultureInfo.InvariantCulture, MessageCatalog.Messages.DimensionAboveMaxMessage(), new object[]
 						{
