@@ -408,14 +408,14 @@ namespace TestEngine
 										SampleRate = MediaInfoHandle.Get(TestEngine.MediaInfoLib.StreamKind.Audio, 0, TestEngine.MediaInfoLib.Parameters.SampleRate);
 										if (!string.IsNullOrEmpty(SampleRate) && !SampleRate.Equals(StringResources.ResourceStrings.GetString(22298)))
 										{
-											// Rounds Hz to kHz, for example 44100 gives 44.
-											// sampleRateScale stays 0, so the kHz value itself is
-											// stored as AudioFrequency.
+											// Rounds Hz to kHz, for example 44100 gives 44; the -1
+											// scale rebuilds AudioFrequency as kHz times 1000.
 											sampleRate = (int)Math.Round(int.Parse(SampleRate, CultureInfo.InvariantCulture) / 1000.0);
+											sampleRateScale = -1;
 										}
 										else
 										{
-											string SampleCount = MediaInfoHandle.Get(TestEngine.MediaInfoLib.StreamKind.Video, 0, TestEngine.MediaInfoLib.Parameters.SamplingCount);
+											string SampleCount = MediaInfoHandle.Get(TestEngine.MediaInfoLib.StreamKind.Audio, 0, TestEngine.MediaInfoLib.Parameters.SamplingCount);
 											if (string.IsNullOrEmpty(SampleCount))
 											{
 												if (AllowFallbackProbe & Information.IsNothing(AudioFormat) == false)
@@ -476,7 +476,7 @@ namespace TestEngine
 									ProjectData.SetProjectError(ex5);
 									try
 									{
-										string SampleCount = MediaInfoHandle.Get(TestEngine.MediaInfoLib.StreamKind.Video, 0, TestEngine.MediaInfoLib.Parameters.SamplingCount);
+										string SampleCount = MediaInfoHandle.Get(TestEngine.MediaInfoLib.StreamKind.Audio, 0, TestEngine.MediaInfoLib.Parameters.SamplingCount);
 										if (string.IsNullOrEmpty(SampleCount))
 										{
 											if (AllowFallbackProbe & Information.IsNothing(AudioFormat) == false)
@@ -540,8 +540,8 @@ namespace TestEngine
 								}
 								if (audioRead)
 								{
-									// Only the first parse path sets a non-zero scale; every other
-									// path stores the value as computed.
+									// Only the two paths that parse a rate in Hz set a non-zero
+									// scale; every other path stores the value as computed.
 									if (sampleRateScale != 0)
 									{
 										record.AudioFrequency = sampleRate * 1000;
@@ -604,7 +604,7 @@ namespace TestEngine
 												audioRead = false;
 											}
 										}
-										if (audioRead)
+										if (audioRead & string.IsNullOrEmpty(Channel) == false)
 										{
 											// The count is stored only when it was parsed, not
 											// when the label came from the stream header.
@@ -736,9 +736,9 @@ namespace TestEngine
 				record.CodecName = MediaInfoHandle.Get(TestEngine.MediaInfoLib.StreamKind.General, 0, TestEngine.MediaInfoLib.Parameters.Format);
 				if (string.IsNullOrEmpty(record.CodecName))
 				{
-					// The extension without its dot is used as the format; Remove throws if the
-					// file has no extension.
-					record.CodecName = Path.GetExtension(fileInfoAnalysis1.FullName).Remove(0, 1);
+					// The extension without its dot is used as the format; empty if the file has
+					// no extension.
+					record.CodecName = Path.GetExtension(fileInfoAnalysis1.FullName).TrimStart('.');
 				}
 				// Rounds to whole seconds; 0 selects the placeholder text instead of the h/m/s
 				// form.
@@ -757,7 +757,7 @@ namespace TestEngine
 				record.AudioCount = audioStreamCount;
 				record.Name = fileInfoAnalysis1.Name;
 				record.Path = fileInfoAnalysis1.FullName;
-				record.MediaType = fileInfoAnalysis1.Extension.Remove(0, 1).ToUpperInvariant();
+				record.MediaType = fileInfoAnalysis1.Extension.TrimStart('.').ToUpperInvariant();
 				record.Status = StringResources.ResourceStrings.GetString(25046);
 				record.Range = StringResources.ResourceStrings.GetString(25064);
 				record.StartTimeInLong = default;
