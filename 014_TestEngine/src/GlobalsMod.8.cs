@@ -162,7 +162,7 @@ namespace TestEngine
                                     try
                                     {
                                         int frameCount = int.Parse(frameCountText, CultureInfo.InvariantCulture);
-                                        frameRate = checked((int)Math.Round(frameCount / duration));
+                                        frameRate = checked((int)Math.Round(frameCount / Duration));
                                     }
                                     catch (Exception ex)
                                     {
@@ -186,7 +186,7 @@ namespace TestEngine
                                         break;
                                     }
                                     int frameCount = int.Parse(frameCountText, CultureInfo.InvariantCulture);
-                                    frameRate = checked((int)Math.Round(frameCount / duration));
+                                    frameRate = checked((int)Math.Round(frameCount / Duration));
                                 }
                                 catch (Exception innerEx)
                                 {
@@ -249,13 +249,13 @@ namespace TestEngine
                                 LogException(ex, 22160);
                                 try
                                 {
-                                    string samplingCountText = MediaInfoHandle.Get(MediaInfoLib.StreamKind.Video, 0, MediaInfoLib.Parameters.SamplingCount);
+                                    string samplingCountText = MediaInfoHandle.Get(MediaInfoLib.StreamKind.Audio, 0, MediaInfoLib.Parameters.SamplingCount);
                                     if (string.IsNullOrEmpty(samplingCountText))
                                     {
                                         break;
                                     }
                                     int samplingCount = int.Parse(samplingCountText, CultureInfo.InvariantCulture);
-                                    sampleRate = checked((int)Math.Round(samplingCount / duration));
+                                    sampleRate = checked((int)Math.Round(samplingCount / Duration / 1000d));
                                     if (sampleRate == 0)
                                     {
                                         return null;
