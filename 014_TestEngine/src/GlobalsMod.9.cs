@@ -182,8 +182,8 @@ namespace TestEngine
                         {
                             NativeMethods.AVIFileRelease(fileHandle);
                         }
-                        NativeMethods.AVIFileExit();
                     }
+                    NativeMethods.AVIFileExit();
                 }
                 catch (Exception ex3)
                 {
