@@ -274,6 +274,12 @@ namespace TestEngine
                 PinDirection direction;
                 AMMediaType mediaType;
                 IEnumPins pinEnum = null;
+                IPin sourcePin = null;
+                IPin connectedPin = null;
+                IPin downstreamPin = null;
+                PinInfo pinInfo = default(PinInfo);
+                // Only the first 10 pins of the downstream filter are enumerated.
+                IPin[] pins = new IPin[11];
                 direction = PinDirection.Output;
                 mediaType = new AMMediaType();
                 // One slot larger than the 30 filters requested below. Only the first 30 filters
@@ -337,20 +343,16 @@ namespace TestEngine
                                 // name matches, the loop finishes and found stays false.
                                 if (string.Compare(filterInfo.achName, filePath, true, CultureInfo.InvariantCulture) == 0)
                                 {
-                                    IPin sourcePin = GetPin(filters[filterIndex], direction);
+                                    sourcePin = GetPin(filters[filterIndex], direction);
 
                                     if (sourcePin != null)
                                     {
-                                        IPin connectedPin = null;
-
                                         LastHResult = sourcePin.ConnectedTo(out connectedPin);
 
                                         if (LastHResult < 0)
                                         {
                                             break;
                                         }
-
-                                        PinInfo pinInfo = default(PinInfo);
 
                                         LastHResult = connectedPin.QueryPinInfo(out pinInfo);
 
@@ -359,11 +361,10 @@ namespace TestEngine
                                             return false;
                                         }
 
-                                        // The result of this call is discarded. The pins actually
-                                        // inspected come from EnumPins on the same filter.
-                                        GetPin(pinInfo.filter, direction);
-
-                                        IPin downstreamPin = null;
+                                        // The result of this call is kept only to be released. The
+                                        // pins actually inspected come from EnumPins on the same
+                                        // filter.
+                                        downstreamPin = GetPin(pinInfo.filter, direction);
 
                                         LastHResult = pinInfo.filter.EnumPins(out pinEnum);
 
@@ -372,9 +373,6 @@ namespace TestEngine
                                             return false;
                                         }
 
-                                        // Only the first 10 pins of the downstream filter are
-                                        // enumerated.
-                                        IPin[] pins = new IPin[11];
                                         int pinCount;
 
                                         LastHResult = pinEnum.Next(10, pins, out pinCount);
@@ -409,7 +407,7 @@ namespace TestEngine
 
                                                     if (LastHResult < 0)
                                                     {
-                                                        break;
+                                                        continue;
                                                     }
 
                                                     found = IsMpeg2MediaType(mediaType);
@@ -468,8 +466,26 @@ namespace TestEngine
                 finally
                 {
                     // Runs on every exit, including the early returns. Since released references
-                    // are nulled, repeating the release here is harmless.
-                    ReleaseGraph(ref graph, ref filterEnum);
+                    // are nulled, repeating the release here is harmless. The enumerated filters
+                    // and pins, the connected pin and the downstream filter are released too.
+                    foreach (object[] comObjects in new object[][] { filters, pins, new object[] { connectedPin, pinInfo.filter } })
+                    {
+                        foreach (object comObject in comObjects)
+                        {
+                            try
+                            {
+                                if (comObject != null)
+                                {
+                                    Marshal.ReleaseComObject(comObject);
+                                }
+                            }
+                            catch (Exception)
+                            {
+                            }
+                        }
+                    }
+
+                    ReleaseGraphObjects(ref graph, ref filterEnum, ref pinEnum, ref sourcePin, ref downstreamPin);
                 }
             }
             else
@@ -523,12 +539,12 @@ namespace TestEngine
             {
                 if (graph != null)
                 {
-                    // Keeps calling ReleaseComObject while the returned count is not negative. Any
+                    // Keeps calling ReleaseComObject until the returned count reaches zero. Any
                     // exception this raises is swallowed by the surrounding catch.
                     do
                     {
                     }
-                    while (Marshal.ReleaseComObject(graph) >= 0);
+                    while (Marshal.ReleaseComObject(graph) > 0);
 
                     graph = null;
                 }
@@ -544,7 +560,7 @@ namespace TestEngine
                     do
                     {
                     }
-                    while (Marshal.ReleaseComObject(filterEnum) >= 0);
+                    while (Marshal.ReleaseComObject(filterEnum) > 0);
 
                     filterEnum = null;
                 }
@@ -557,7 +573,7 @@ namespace TestEngine
         /// <summary>
         /// Releases the downstream pin, graph, filter enumerator, pin enumerator and source pin, in
         /// that order. Each is in its own try so one failure does not stop the rest. Each reference
-        /// is nulled only if its release loop exits normally.
+        /// is nulled once its count reaches zero.
         /// </summary>
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
         private static void ReleaseGraphObjects(ref IGraphBuilder graph, ref IEnumFilters filterEnum, ref IEnumPins pinEnum, ref IPin sourcePin, ref IPin downstreamPin)
@@ -569,7 +585,7 @@ namespace TestEngine
                     do
                     {
                     }
-                    while (Marshal.ReleaseComObject(downstreamPin) >= 0);
+                    while (Marshal.ReleaseComObject(downstreamPin) > 0);
 
                     downstreamPin = null;
                 }
@@ -585,7 +601,7 @@ namespace TestEngine
                     do
                     {
                     }
-                    while (Marshal.ReleaseComObject(graph) >= 0);
+                    while (Marshal.ReleaseComObject(graph) > 0);
 
                     graph = null;
                 }
@@ -601,7 +617,7 @@ namespace TestEngine
                     do
                     {
                     }
-                    while (Marshal.ReleaseComObject(filterEnum) >= 0);
+                    while (Marshal.ReleaseComObject(filterEnum) > 0);
 
                     filterEnum = null;
                 }
@@ -617,7 +633,7 @@ namespace TestEngine
                     do
                     {
                     }
-                    while (Marshal.ReleaseComObject(pinEnum) >= 0);
+                    while (Marshal.ReleaseComObject(pinEnum) > 0);
 
                     pinEnum = null;
                 }
@@ -633,7 +649,7 @@ namespace TestEngine
                     do
                     {
                     }
-                    while (Marshal.ReleaseComObject(sourcePin) >= 0);
+                    while (Marshal.ReleaseComObject(sourcePin) > 0);
 
                     sourcePin = null;
                 }
