@@ -821,6 +821,8 @@ namespace TestEngine
 			ArrayList codecList = new ArrayList();
 			IEnumMoniker enumMoniker = null;
 			IFilterMapper2 filterMapper = null;
+			IMoniker[] monikers = new IMoniker[1];
+			IPropertyBag propertyBag = null;
 			try
 			{
 				try
@@ -839,25 +841,23 @@ namespace TestEngine
 						true, 3, inputTypes, null, Guid.Empty, false, true, 0, null, null, Guid.Empty);
 					if (result == 0)
 					{
-						IMoniker[] monikers = new IMoniker[1];
 						Guid propertyBagId = new Guid("55272A00-42CB-11CE-8135-00AA004BB851");
 						while (enumMoniker.Next(1, monikers, IntPtr.Zero) == 0)
 						{
-							IPropertyBag propertyBag = null;
 							object value;
 							monikers[0].BindToStorage(null, null, ref propertyBagId, out value);
 							propertyBag = (IPropertyBag)value;
 							string friendlyName = string.Empty;
-							string filterData = string.Empty;
 							result = propertyBag.Read("FriendlyName", out value, null);
 							friendlyName = Conversions.ToString(value);
 							if (result >= 0)
 							{
+								// The filter data is a binary blob: only whether it can be read
+								// counts, and the friendly name is what is listed.
 								result = propertyBag.Read("FilterData", out value, null);
-								filterData = Conversions.ToString(value);
 								if (result >= 0)
 								{
-									codecList.Add(filterData);
+									codecList.Add(friendlyName);
 								}
 							}
 							if (!Information.IsNothing(monikers[0]))
@@ -883,6 +883,21 @@ namespace TestEngine
 			}
 			finally
 			{
+				if (!Information.IsNothing(monikers[0]))
+				{
+					Marshal.ReleaseComObject(monikers[0]);
+					monikers[0] = null;
+				}
+				if (!Information.IsNothing(propertyBag))
+				{
+					Marshal.ReleaseComObject(propertyBag);
+					propertyBag = null;
+				}
+				if (!Information.IsNothing(enumMoniker))
+				{
+					Marshal.ReleaseComObject(enumMoniker);
+					enumMoniker = null;
+				}
 				if (!Information.IsNothing(filterMapper))
 				{
 					Marshal.ReleaseComObject(filterMapper);
