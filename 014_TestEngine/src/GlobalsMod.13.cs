@@ -421,6 +421,7 @@ namespace TestEngine
 												if (AllowFallbackProbe & Information.IsNothing(AudioFormat) == false)
 												{
 													sampleRate = Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22578), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
+													sampleRateScale = -1;
 													if (sampleRate <= 0)
 													{
 														AudioPresent = false;
@@ -446,6 +447,7 @@ namespace TestEngine
 													if (AllowFallbackProbe & Information.IsNothing(AudioFormat) == false)
 													{
 														sampleRate = Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22578), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
+														sampleRateScale = -1;
 														if (sampleRate <= 0)
 														{
 															AudioPresent = false;
@@ -482,6 +484,7 @@ namespace TestEngine
 											if (AllowFallbackProbe & Information.IsNothing(AudioFormat) == false)
 											{
 												sampleRate = Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22578), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
+												sampleRateScale = -1;
 												if (sampleRate <= 0)
 												{
 													AudioPresent = false;
@@ -503,6 +506,7 @@ namespace TestEngine
 												if (AllowFallbackProbe & Information.IsNothing(AudioFormat) == false)
 												{
 													sampleRate = Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22578), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
+													sampleRateScale = -1;
 													if (sampleRate <= 0)
 													{
 														AudioPresent = false;
@@ -523,6 +527,7 @@ namespace TestEngine
 										if (AllowFallbackProbe & Information.IsNothing(AudioFormat) == false)
 										{
 											sampleRate = Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22578), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
+											sampleRateScale = -1;
 											if (sampleRate <= 0)
 											{
 												AudioPresent = false;
@@ -540,8 +545,8 @@ namespace TestEngine
 								}
 								if (audioRead)
 								{
-									// Only the two paths that parse a rate in Hz set a non-zero
-									// scale; every other path stores the value as computed.
+									// The paths that give kHz (a parsed rate or the stream header)
+									// set a non-zero scale; the sample count path gives Hz.
 									if (sampleRateScale != 0)
 									{
 										record.AudioFrequency = sampleRate * 1000;
