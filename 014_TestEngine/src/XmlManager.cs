@@ -269,7 +269,8 @@ namespace TestEngine {
                     mXTestSequenceNodeList = tStartXTestCasesNode.ChildNodes;
                     mXTestSequenceNode = mXTestSequenceNodeList[0];
                     mCurrentTestName = mXTestSequenceNode.Attributes["sequenceName"].Value;
-                    mNextFunctionName = mXTestCaseNodeList[0].Attributes["callFunc"].Value;
+                    mNextFunctionName = mCurrentTestName;
+                    mCurrentFunctionIndex = 0;
                     break;
                 }
             }

@@ -93,6 +93,29 @@ namespace TestEngine.Tests
 			Assert.Equal("CheckFileLocation > CheckFileNameLength > ShowMoreInfo > File abort", Walk(1, 2, 2));
 			Assert.Equal("CheckFileLocation > CheckFileNameLength > CheckFileNotEmpty > CheckFileAccessible > CheckAudioServiceStatus"
 				+ " > ShowMoreInfo > AnalyzeMediaFile > ShowMoreInfo > LoadMediaInfo > File pass", Walk(1, 1, 1, 1, 2, 4, 2, 3, 1));
+
+			// A case with nextTestName goes on at the start of that other sequence.
+			string scripts = Media.NewFolder();
+			using (System.Resources.ResourceWriter writer = new System.Resources.ResourceWriter(Path.Combine(scripts, "script.resources")))
+			{
+				writer.AddResource("32018", "<TestSequences StartSequence=\"VerifyFile\"><TestSequences>"
+					+ "<start startSequence=\"VerifyFile\"><test sequenceName=\"Start\"><case result=\"1\" callFunc=\"CheckFileLocation\" /></test>"
+					+ "<test sequenceName=\"CheckFileLocation\"><case result=\"1\" do=\"File pass\" /><case result=\"2\" callFunc=\"ShowMoreInfo\" nextTestName=\"Rejected\" /></test></start>"
+					+ "<start startSequence=\"Rejected\"><test sequenceName=\"Start\"><case result=\"1\" callFunc=\"ShowMoreInfo\" /></test>"
+					+ "<test sequenceName=\"ShowMoreInfo\"><case result=\"1\" do=\"File fail\" /></test></start>"
+					+ "</TestSequences></TestSequences>");
+			}
+			System.Reflection.FieldInfo store = typeof(Properties.LocalizedResources).GetField("resourceMan", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static);
+			object shipped = store.GetValue(null);
+			store.SetValue(null, System.Resources.ResourceManager.CreateFileBasedResourceManager("script", scripts, null));
+			try
+			{
+				Assert.Equal("CheckFileLocation > ShowMoreInfo > File fail", Walk(2, 1));
+			}
+			finally
+			{
+				store.SetValue(null, shipped);
+			}
 		}
 
 		[Fact]
