@@ -113,7 +113,7 @@ public partial class DownloadProgressForm
 			{
 				intCount = 0;
 				lblTransferRate.Text = Conversions.ToString(Math.Round(e.BytesReceived / 1024.0 / objConnectTimer.Elapsed.TotalSeconds, 0)) + "Kb/s";
-				double num = Math.Round(e.BytesReceived / 1024.0 / objConnectTimer.Elapsed.TotalSeconds, 0);
+				double num = e.BytesReceived / 1024.0 / objConnectTimer.Elapsed.TotalSeconds;
 				int num2 = (int)Math.Round((e.TotalBytesToReceive - e.BytesReceived) / (num * 1024.0));
 				pbarDownloadStatus.Value = e.ProgressPercentage;
 				lblPercentComplete.Text = string.Format(CultureInfo.InvariantCulture, MessageCatalog.Messages.PercentCompleteFormat(), e.ProgressPercentage);
@@ -212,6 +212,10 @@ public partial class DownloadProgressForm
 		catch (Exception ex)
 		{
 			ProjectData.SetProjectError(ex);
+			Hide();
+			NetworkError();
+			base.DialogResult = DialogResult.Cancel;
+			Close();
 			ProjectData.ClearProjectError();
 		}
 		return result;

@@ -1,6 +1,10 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Net;
+using System.Net.Sockets;
+using System.Text;
+using System.Threading;
 using System.Windows.Forms;
 using ErrorReporter;
 using MessageCatalog;
@@ -104,7 +108,7 @@ namespace TestEngine.Tests
 			{
 				Media.OnUiThread(() =>
 				{
-					Func<int> answered = Media.Answer<NetworkErrorForm>(dialog => dialog.btnOk.PerformClick());
+					Func<int> answered = Media.Answer<NetworkErrorForm>(dialog => dialog.btnOk.PerformClick(), dialog => dialog.btnOk.PerformClick());
 					foreach (string name in new[] { "setup.bin", "missing.bin" })
 					{
 						GlobalsMod.Status2.downloadedFileName = name;
@@ -112,6 +116,12 @@ namespace TestEngine.Tests
 						{
 							download.ShowDialog();
 						}
+					}
+					// An address that is no URL: the download cannot start.
+					My.MySettings.Default["DownloadAddress"] = "downloads/";
+					using (DownloadProgressForm download = new DownloadProgressForm(Path.Combine(folder, "saved nowhere.bin"), false))
+					{
+						Assert.Equal(DialogResult.Cancel, download.ShowDialog());
 					}
 					networkErrors = answered();
 				});
@@ -122,7 +132,59 @@ namespace TestEngine.Tests
 			}
 
 			Assert.Equal("setup", File.ReadAllText(Path.Combine(folder, "saved setup.bin")));
-			Assert.Equal(1, networkErrors);
+			Assert.Equal(2, networkErrors);
+		}
+
+		[Fact]
+		public void DownloadProgressForm_shows_the_progress_of_a_download_slower_than_1_KB_per_second()
+		{
+			string folder = Media.NewFolder();
+			byte[] setup = new byte[600];
+			TcpListener listener = new TcpListener(IPAddress.Loopback, 0);
+			listener.Start();
+			Thread server = new Thread(() =>
+			{
+				// Sends 100 bytes every 300 ms: about 0.3 KB/s.
+				using (TcpClient client = listener.AcceptTcpClient())
+				using (NetworkStream stream = client.GetStream())
+				{
+					StreamReader request = new StreamReader(stream, Encoding.ASCII);
+					while (!string.IsNullOrEmpty(request.ReadLine()))
+					{
+					}
+					byte[] header = Encoding.ASCII.GetBytes("HTTP/1.1 200 OK\r\nContent-Length: " + setup.Length + "\r\nConnection: close\r\n\r\n");
+					stream.Write(header, 0, header.Length);
+					for (int offset = 0; offset < setup.Length; offset += 100)
+					{
+						Thread.Sleep(300);
+						stream.Write(setup, offset, 100);
+					}
+				}
+			});
+			server.IsBackground = true;
+			server.Start();
+			My.MySettings.Default["DownloadAddress"] = "http://127.0.0.1:" + ((IPEndPoint)listener.LocalEndpoint).Port + "/";
+			int progress = 0;
+			try
+			{
+				Media.OnUiThread(() =>
+				{
+					GlobalsMod.Status2.downloadedFileName = "setup.bin";
+					using (DownloadProgressForm download = new DownloadProgressForm(Path.Combine(folder, "saved setup.bin"), false))
+					{
+						download.ShowDialog();
+						progress = download.pbarDownloadStatus.Value;
+					}
+				});
+			}
+			finally
+			{
+				My.MySettings.Default.Reload();
+				listener.Stop();
+			}
+
+			Assert.Equal(setup.Length, new FileInfo(Path.Combine(folder, "saved setup.bin")).Length);
+			Assert.Equal(100, progress);
 		}
 	}
 }
