@@ -387,7 +387,11 @@ namespace MediaCompatibility
 			{
 				RegistryKey localMachine = Registry.LocalMachine;
 				localMachine = localMachine.OpenSubKey(ResourceStrings.ibDlAA8CF5(5906), false);
-				string versionText = ((string)localMachine.GetValue(ResourceStrings.ibDlAA8CF5(6018))).ToString(CultureInfo.InvariantCulture);
+				string versionText;
+				using (localMachine)
+				{
+					versionText = ((string)localMachine.GetValue(ResourceStrings.ibDlAA8CF5(6018))).ToString(CultureInfo.InvariantCulture);
+				}
 				if (!string.IsNullOrEmpty(versionText))
 				{
 					decimal version;
@@ -443,8 +447,10 @@ namespace MediaCompatibility
 			try
 			{
 				object value = null;
-				RegistryKey registryKey = Registry.LocalMachine.OpenSubKey(ResourceStrings.ibDlAA8CF5(4512), false);
-				value = RuntimeHelpers.GetObjectValue(registryKey.GetValue(ResourceStrings.ibDlAA8CF5(4572)));
+				using (RegistryKey registryKey = Registry.LocalMachine.OpenSubKey(ResourceStrings.ibDlAA8CF5(4512), false))
+				{
+					value = RuntimeHelpers.GetObjectValue(registryKey.GetValue(ResourceStrings.ibDlAA8CF5(4572)));
+				}
 				value = Conversions.ToString(value);
 				string[] versionParts = Conversions.ToString(value).Split(new char[]
 				{
@@ -1426,12 +1432,12 @@ namespace MediaCompatibility
 				moreInfoForm.lnklblSolution.Visible = false;
 				moreInfoForm.Height = checked(moreInfoForm.Height - moreInfoForm.pnlLinkContainer.Height);
 			}
-			// These reasons are reset to None like in the audio layout. The check box stays
-			// visible, but showCheckbox is false and its height is taken off the form.
+			// These reasons are reset to None like in the audio layout. The check box is hidden
+			// and its height is taken off the form.
 			if (GlobalsMod.LastError == GlobalsMod.ErrorMessage.CDDALoadRedirect | GlobalsMod.LastError == GlobalsMod.ErrorMessage.DvdVideoRedirect | GlobalsMod.LastError == GlobalsMod.ErrorMessage.UnsupportedAudioCodec | GlobalsMod.LastError == GlobalsMod.ErrorMessage.UnsupportedVideoCodec | GlobalsMod.LastError == GlobalsMod.ErrorMessage.UsbRedirect | GlobalsMod.LastError == GlobalsMod.ErrorMessage.Mpeg3GPFoundWithUnicodeFileError | GlobalsMod.LastError == GlobalsMod.ErrorMessage.ProtectedWithDRMASF)
 			{
 				GlobalsMod.LastError = GlobalsMod.ErrorMessage.None;
-				moreInfoForm.pnlCheckbox.Visible = true;
+				moreInfoForm.pnlCheckbox.Visible = false;
 				showCheckbox = false;
 				moreInfoForm.Height = checked(moreInfoForm.Height - moreInfoForm.pnlCheckbox.Height);
 			}
