@@ -41,12 +41,14 @@ public class ThreadSafePropertySetter
         this.SetObjectProperty(ctrl, propName, propValue);
     }
 
-    private delegate void GetPropertyDelegate(object ctrl, string propName, object propvalue);
+    private delegate void GetPropertyDelegate(object ctrl, string propName, ref object propvalue);
 
     [MethodImpl(MethodImplOptions.NoInlining)]
-    public void GetCtrlProperty<T>(object ctrl, string propName, T propValue)
+    public void GetCtrlProperty<T>(object ctrl, string propName, ref T propValue)
     {
-        this.GetObjectProperty(ctrl, propName, propValue);
+        object value = propValue;
+        this.GetObjectProperty(ctrl, propName, ref value);
+        propValue = (T)value;
     }
 	
     [MethodImpl(MethodImplOptions.NoInlining)]
@@ -101,7 +103,7 @@ public class ThreadSafePropertySetter
     }
 
     [MethodImpl(MethodImplOptions.NoInlining)]
-    protected void GetObjectProperty(object control, string propertyName, object propertyValue)
+    protected void GetObjectProperty(object control, string propertyName, ref object propertyValue)
     {
 
         try
@@ -110,7 +112,9 @@ public class ThreadSafePropertySetter
             {
                 if (!Information.IsNothing(syncObject))
                 {
-                    syncObject.Invoke(new GetPropertyDelegate(GetCtrlProperty<object>), new object[] { control, propertyName, propertyValue });
+                    object[] args = new object[] { control, propertyName, propertyValue };
+                    syncObject.Invoke(new GetPropertyDelegate(GetCtrlProperty<object>), args);
+                    propertyValue = args[2];
                 }
                 return;
             }
