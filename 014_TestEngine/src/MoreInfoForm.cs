@@ -667,7 +667,7 @@ namespace TestEngine
             {
                 if (mo is not null)
                 {
-                    if (mo["ExecutablePath"].ToString() != @"C:\WINDOWS\system32\services.exe" & mo["InstallDate"].ToString() == "20090805005")
+                    if (Conversions.ToString(mo["State"]) == "Running")
                     {
                         GlobalsMod.WriteIntoLog("MoreInfoForm::QueryServiceByHardcodedLocation() - Service is running.");
                         returnValue = 1;
@@ -685,7 +685,8 @@ namespace TestEngine
             }
             catch (Exception ex)
             {
-                returnValue = 1;
+                GlobalsMod.WriteIntoLog(string.Format(CultureInfo.InvariantCulture, "Exception: {0}{1}Stack trace: {2}{3}", ex.Message, Constants.vbNewLine, ex.StackTrace, Constants.vbNewLine));
+                returnValue = 2;
             }
             finally
             {
@@ -729,6 +730,10 @@ namespace TestEngine
                     {
                         GlobalsMod.WriteIntoLog("MoreInfoForm::StartVerifierService() - Service confirmed to be started.");
                     }
+                }
+                else
+                {
+                    this.Cursor = Cursors.Default;
                 }
             }
             catch (System.ComponentModel.Win32Exception ex)
@@ -895,7 +900,7 @@ namespace TestEngine
                     FileTestEngine.DetectMediaDecoders();
                     if (GlobalsMod.IsDirectShowUsed | GlobalsMod.IsMediaInfoLoaded & GlobalsMod.IsDecoderReset & GlobalsMod.IsMpegRecommended)
                     {
-                        if (GlobalsMod.IsFileRenders(this.lblPathValue.Text) < 0)
+                        if (GlobalsMod.IsFileRenders(Path.Combine(this.lblPathValue.Text, this.lblFileNameValue.Text)) < 0)
                         {
                             btnContinue.Text = Messages.ShowHelp;
                             btnContinue.Focus();
@@ -915,6 +920,10 @@ namespace TestEngine
             catch (FileNotFoundException ex)
             {
                 throw new SetupException("The file was not found or is corrupt.");
+            }
+            catch (SetupException)
+            {
+                throw;
             }
             catch (Exception ex)
             {
