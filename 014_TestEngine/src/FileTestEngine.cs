@@ -238,10 +238,11 @@ namespace TestEngine
             catch (ArgumentNullException ex)
             {
                 GlobalsMod.WriteIntoLog(string.Format(CultureInfo.InvariantCulture, "{0}Exception : {1}", Environment.NewLine, ex.Message));
+                throw;
             }
             catch (Exception)
             {
-
+                throw;
             }
         }
 
@@ -289,6 +290,7 @@ namespace TestEngine
             else
             {
                 filesToAdd = fileNames.Length;
+                _FilesAdded = 0;
             }
 
             GlobalsMod.m_StayInLoop = true;
@@ -304,7 +306,10 @@ namespace TestEngine
 
             // no file to verify
             if (fileNames.Length == 0)
+            {
+                dlgAddFile.Dispose();
                 return false;
+            }
 
             DetectMediaDecoders();
 
@@ -346,10 +351,10 @@ namespace TestEngine
 
             _testStatus = TestStatus.TestCompleted;
 
-            if (GlobalsMod.MediaInfoServices != null)
+            DSMediaInfoServices mediaInfoServices = Interlocked.Exchange(ref GlobalsMod.MediaInfoServices, null);
+            if (mediaInfoServices != null)
             {
-                GlobalsMod.MediaInfoServices.Dispose();
-                GlobalsMod.MediaInfoServices = null;
+                mediaInfoServices.Dispose();
             }
 
             if (GlobalsMod.MediaInfoHandle != null)
@@ -360,6 +365,7 @@ namespace TestEngine
             }
 
             StopTestThreads();
+            dlgAddFile.Dispose();
 
             if (GlobalsMod.IsTestAborted == true)
             {
@@ -829,11 +835,10 @@ namespace TestEngine
 
             try
             {
-                if (GlobalsMod.MediaInfoServices != null)
+                DSMediaInfoServices mediaInfoServices = Interlocked.Exchange(ref GlobalsMod.MediaInfoServices, null);
+                if (mediaInfoServices != null)
                 {
-                    GlobalsMod.MediaInfoServices.Dispose();
-
-                    GlobalsMod.MediaInfoServices = null;
+                    mediaInfoServices.Dispose();
                 }
             }
             catch (Exception)
