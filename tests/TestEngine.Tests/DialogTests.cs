@@ -136,7 +136,7 @@ namespace TestEngine.Tests
 		}
 
 		[Fact]
-		public void DownloadProgressForm_shows_the_progress_of_a_download_slower_than_1_KB_per_second()
+		public void DownloadProgressForm_shows_the_progress_of_a_download_under_half_a_KB_per_second()
 		{
 			string folder = Media.NewFolder();
 			byte[] setup = new byte[600];
@@ -145,20 +145,27 @@ namespace TestEngine.Tests
 			Thread server = new Thread(() =>
 			{
 				// Sends 100 bytes every 300 ms: about 0.3 KB/s.
-				using (TcpClient client = listener.AcceptTcpClient())
-				using (NetworkStream stream = client.GetStream())
+				try
 				{
-					StreamReader request = new StreamReader(stream, Encoding.ASCII);
-					while (!string.IsNullOrEmpty(request.ReadLine()))
+					using (TcpClient client = listener.AcceptTcpClient())
+					using (NetworkStream stream = client.GetStream())
 					{
+						StreamReader request = new StreamReader(stream, Encoding.ASCII);
+						while (!string.IsNullOrEmpty(request.ReadLine()))
+						{
+						}
+						byte[] header = Encoding.ASCII.GetBytes("HTTP/1.1 200 OK\r\nContent-Length: " + setup.Length + "\r\nConnection: close\r\n\r\n");
+						stream.Write(header, 0, header.Length);
+						for (int offset = 0; offset < setup.Length; offset += 100)
+						{
+							Thread.Sleep(300);
+							stream.Write(setup, offset, 100);
+						}
 					}
-					byte[] header = Encoding.ASCII.GetBytes("HTTP/1.1 200 OK\r\nContent-Length: " + setup.Length + "\r\nConnection: close\r\n\r\n");
-					stream.Write(header, 0, header.Length);
-					for (int offset = 0; offset < setup.Length; offset += 100)
-					{
-						Thread.Sleep(300);
-						stream.Write(setup, offset, 100);
-					}
+				}
+				catch (Exception)
+				{
+					// The download went away or the listener stopped: the assertions below tell.
 				}
 			});
 			server.IsBackground = true;
