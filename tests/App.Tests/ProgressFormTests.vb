@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.IO
 Imports System.Windows.Forms
 Imports k6qtg7boatfT4eSivU
@@ -21,7 +22,8 @@ Public Class ProgressFormTests
     Private Function Cut(job As ProgressForm.CutJob, Optional events As List(Of String) = Nothing) As String
         Using form As New ProgressForm(job) With {.OutputFolder = _folder}
             AddHandler form.CutStarting, Sub() events?.Add("starting")
-            AddHandler form.Completed, Sub() events?.Add("completed")
+            ' Completed comes on the form's own thread, as its listeners' work does.
+            AddHandler form.Completed, Sub() events?.Add(If(form.InvokeRequired, "completed on another thread", "completed"))
             Assert.Equal(DialogResult.OK, form.ShowDialog())
             Assert.Equal("100%", form.lblPercentCompleted.Text)
             ' The form joins paths with "\".
@@ -69,18 +71,29 @@ Public Class ProgressFormTests
             .MpegProfile = New MPEG4 With {.FrameRate = 25, .VideoBitRate = 500, .AudioBitRate = 64, .AudioFrequency = 44100, .Width = 160, .Height = 120},
             .AviProfile = New AVI With {.FrameRate = 15, .AudioFrequency = 22050, .Width = 160, .Height = 120},
             .WmvProfile = New WMV With {.FrameRate = 15, .VideoBitRate = 300, .AudioBitRate = 64, .AudioFrequency = 44100, .Width = 160, .Height = 120}}
-        For Each kind In {(Formats.MPEG2, "mpegts"), (Formats.AVI, "avi"), (Formats.WMV, "asf")}
-            job.Format = kind.Item1
-            Dim output As String = Cut(job)
-            Assert.Equal(kind.Item2, Probe(output)("format_name"))
-            Assert.True(Decodes(output))
-        Next
+        ' Where the decimal sign is a comma, the encoder's numbers keep the point.
+        Dim culture As CultureInfo = CultureInfo.DefaultThreadCurrentCulture
+        CultureInfo.DefaultThreadCurrentCulture = New CultureInfo("de-DE")
+        Try
+            For Each kind In {(Formats.MPEG2, "mpegts"), (Formats.AVI, "avi"), (Formats.WMV, "asf")}
+                job.Format = kind.Item1
+                Dim output As String = Cut(job)
+                Assert.Equal(kind.Item2, Probe(output)("format_name"))
+                Assert.True(Decodes(output))
+            Next
+        Finally
+            CultureInfo.DefaultThreadCurrentCulture = culture
+        End Try
     End Sub
 
     <Fact>
     Public Sub ACutFfmpegCannotMakeFails()
         Dim events As New List(Of String)
-        Using form As New ProgressForm(WebmJob(Path.Combine(_folder, "missing.wmv"), 3, 0)) With {.OutputFolder = _folder}
+        ' The first of two cuts fails: the job fails, though the second file could be cut.
+        Dim job As ProgressForm.CutJob = WebmJob(Path.Combine(_folder, "missing.wmv"), 3, 0)
+        job.InputFiles.Add(MakeClip(Path.Combine(_folder, "clip.wmv"), 1))
+        job.ClipDurations.Add(1)
+        Using form As New ProgressForm(job) With {.OutputFolder = _folder}
             AddHandler form.Completed, Sub() events.Add("completed")
             AddHandler form.Failed, Sub() events.Add("failed")
             Assert.Equal(DialogResult.Abort, form.ShowDialog())
@@ -91,9 +104,13 @@ Public Class ProgressFormTests
     <Fact>
     Public Sub CancelAsksAndStopsFfmpeg()
         Dim input As String = MakeClip(Path.Combine(_folder, "long.wmv"), 300)
+        ' A second file waits behind the first: cancelling ends the whole job.
+        Dim job As ProgressForm.CutJob = WebmJob(input, 300, 0)
+        job.InputFiles.Add(MakeClip(Path.Combine(_folder, "short.wmv"), 1))
+        job.ClipDurations.Add(1)
         Dim events As New List(Of String)
         Using answers As New DialogAnswers(DialogResult.No, DialogResult.Yes)
-            Using form As New ProgressForm(WebmJob(input, 300, 0))
+            Using form As New ProgressForm(job)
                 form.OutputFolder = _folder
                 AddHandler form.Completed, Sub() events.Add("completed")
                 AddHandler form.Failed, Sub() events.Add("failed")

@@ -177,6 +177,7 @@ Namespace k6qtg7boatfT4eSivU
     #Region "threadin trial"
         Private Sub RecoverStart()
 
+            Me._uiContext = SynchronizationContext.Current
             Dim processStarThread As New System.Threading.Thread(New System.Threading.ThreadStart(AddressOf Recover))
             processStarThread.Priority = System.Threading.ThreadPriority.Normal
             ' A background thread does not keep the process alive after the UI exits.
@@ -189,28 +190,32 @@ Namespace k6qtg7boatfT4eSivU
             ' Recovering falls through to the default 0 when both steps succeed, so only a
             ' negative value means failure.
             Dim was As Integer = Recovering()
-            Me.m_userComplete = True
+            ' The end runs on the form's thread, which may have closed the form by then.
+            Me._uiContext.Send(
+                Sub(state)
+                    Me.m_userComplete = True
 
-            If was < 0 Then
-                'error
-                GlobalIO.WriteLog("RecoveringProcess: " & CStr(was))
-                ' Stop and dispose the recovery before the message box is shown.
-                RecoveryStop()
-                ShowMessage(GetText(Messages.msgErrorOcurredDuringMergeProcessMessage, "", "", "", "", ""),
-                            Globals.Globals.AppTitle,
-                            MessageBoxButtons.OK,
-                            MessageBoxIcon.Information,
-                            MessageBoxDefaultButton.Button1)
-                Me.DialogResult = System.Windows.Forms.DialogResult.Abort
-            Else
-                ' With KeepOpen set, DialogResult is left unset, so the form stays open after a
-                ' successful recovery.
-                If Me.KeepOpen Then
-                    Exit Sub
-                End If
-                Me.DialogResult = System.Windows.Forms.DialogResult.OK
+                    If was < 0 Then
+                        'error
+                        GlobalIO.WriteLog("RecoveringProcess: " & CStr(was))
+                        ' Stop and dispose the recovery before the message box is shown.
+                        RecoveryStop()
+                        ShowMessage(GetText(Messages.msgErrorOcurredDuringMergeProcessMessage, "", "", "", "", ""),
+                                    Globals.Globals.AppTitle,
+                                    MessageBoxButtons.OK,
+                                    MessageBoxIcon.Information,
+                                    MessageBoxDefaultButton.Button1)
+                        Me.DialogResult = System.Windows.Forms.DialogResult.Abort
+                    Else
+                        ' With KeepOpen set, DialogResult is left unset, so the form stays open after a
+                        ' successful recovery.
+                        If Me.KeepOpen Then
+                            Exit Sub
+                        End If
+                        Me.DialogResult = System.Windows.Forms.DialogResult.OK
 
-            End If
+                    End If
+                End Sub, Nothing)
         End Sub
 
         Private Function Recovering() As Integer
@@ -282,6 +287,7 @@ Namespace k6qtg7boatfT4eSivU
 
         Private Sub MergeStart()
 
+            Me._uiContext = SynchronizationContext.Current
             Dim processStarThread As New System.Threading.Thread(New System.Threading.ThreadStart(AddressOf Merge))
             processStarThread.Priority = System.Threading.ThreadPriority.Normal
             processStarThread.IsBackground = True
@@ -318,18 +324,23 @@ Namespace k6qtg7boatfT4eSivU
             was = MergeProgress()
 
 
-            Me.m_isMerging = True
-            ' With this set, Form_Closing lets the form close without asking for confirmation.
-            Me.m_userComplete = True
+            ' The end runs on the form's thread, where its state and the listeners of Completed
+            ' and Failed belong; the form may have closed by then.
+            Me._uiContext.Send(
+                Sub(state)
+                    Me.m_isMerging = True
+                    ' With this set, Form_Closing lets the form close without asking for confirmation.
+                    Me.m_userComplete = True
 
-            If was Then
-                RaiseEvent Completed()
-                ' Setting DialogResult closes the form when it is shown modally.
-                DialogResult = System.Windows.Forms.DialogResult.OK
-            Else
-                RaiseEvent Failed()
-                DialogResult = System.Windows.Forms.DialogResult.Abort
-            End If
+                    If was Then
+                        RaiseEvent Completed()
+                        ' Setting DialogResult closes the form when it is shown modally.
+                        DialogResult = System.Windows.Forms.DialogResult.OK
+                    Else
+                        RaiseEvent Failed()
+                        DialogResult = System.Windows.Forms.DialogResult.Abort
+                    End If
+                End Sub, Nothing)
 
         End Sub
 
@@ -403,6 +414,8 @@ Namespace k6qtg7boatfT4eSivU
                 AddHandler Me.m_FFMPEGWrapper.ProgressEvent, AddressOf OnProgress
                 valueReturned = Me.m_FFMPEGWrapper.StartCut(request)
                 RemoveHandler Me.m_FFMPEGWrapper.ProgressEvent, AddressOf OnProgress
+                ' A failed or cancelled cut ends the job, so its failure is what is reported.
+                If Not valueReturned Then Exit For
             Next
             Me.m_FFMPEGWrapper.Dispose()
             Return valueReturned
@@ -488,7 +501,7 @@ Namespace k6qtg7boatfT4eSivU
                 activeProfile.AudioCompressor = "0x55"
 
                 ' Derived from the sample rate, e.g. 22050 / 1000 gives 22.05.
-                activeProfile.AudioBitRate = (Me.TransferArgs.AviProfile.AudioFrequency / 1000).ToString()
+                activeProfile.AudioBitRate = (Me.TransferArgs.AviProfile.AudioFrequency / 1000).ToString(CultureInfo.InvariantCulture)
 
                 activeProfile.AudioFrequency = Me.TransferArgs.AviProfile.AudioFrequency.ToString(CultureInfo.InvariantCulture)
                 activeProfile.AudioChannels = "1"
@@ -714,6 +727,10 @@ Namespace k6qtg7boatfT4eSivU
         Private WithEvents _recovery As RecoverFiles = Nothing
         Private WithEvents _tmrUpdateProgressbar As System.Windows.Forms.Timer
         Private ReadOnly m_FFMPEGWrapper As FfmpegHelper
+        ''' <summary>
+        ''' The thread that started the work, where its end is reported.
+        ''' </summary>
+        Private _uiContext As SynchronizationContext
         ''' <summary>
         ''' A caller may set this before Load. Left empty, the system temp folder is used.
         ''' </summary>
