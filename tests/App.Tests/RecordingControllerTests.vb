@@ -2,6 +2,7 @@ Imports System.Drawing
 Imports System.IO
 Imports System.Windows.Forms
 Imports Globals
+Imports j36cKVotx2DukOe8tUG
 Imports MessageHandler
 Imports RecorderControl
 
@@ -41,6 +42,28 @@ Public Class RecordingControllerTests
             Assert.True(controller.IsScreenRecording())
             Assert.True(Directory.Exists("6532"))
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub MovWithAnMpeg4ProfileNotInTheListTakesTheCustomProfile()
+        With Globals.Globals.objSettingsStructure.objFormatSettings
+            Dim format As String = .DefaultRecFormat
+            Dim profile As String = .SelectedMPEG4Profile
+            .DefaultRecFormat = ResourceLookup.GDDczct0Cl(2260)
+            .SelectedMPEG4Profile = "No such profile"
+            Try
+                Using controller As New RecordingController(New Rectangle(0, 0, 640, 480), True)
+                    Using answers As New DialogAnswers(DialogResult.Yes, DialogResult.OK)
+                        Assert.True(controller.StartRecording() < 0)
+                        Assert.Equal({modMessages.GetText(Messages.IDS_MainWindow_ErrorMsgForAudioRecordingWithNoAudioDeviceSelection),
+                                      modMessages.GetText(Messages.IDS_MainWindow_ErrorMessageInBuildRecordingGraph)}, answers.Shown)
+                    End Using
+                End Using
+            Finally
+                .DefaultRecFormat = format
+                .SelectedMPEG4Profile = profile
+            End Try
+        End With
     End Sub
 
     <Fact>

@@ -2523,7 +2523,8 @@ Friend Class RecordingController
                     mpeg4ProfileObjct = mpeg4ProfileByString.Item(mpeg4ProfileByStringToSearch)
                 Else
                     mpeg4ProfileByStringToSearch = ResourceLookup.GDDczct0Cl(2802)
-
+                    mpeg4ProfileByString = resManager.GetMPEG4Profiles(True)
+                    mpeg4ProfileObjct = mpeg4ProfileByString.Item(mpeg4ProfileByStringToSearch)
                 End If
 
         End Select
