@@ -22,6 +22,7 @@ Friend Class MergeProgressForm
         ' Without the key (no such registry key on this system) no line is drawn.
         If key Is Nothing Then Return False
         valueText = DirectCast(CallByName(key, j36cKVotx2DukOe8tUG.ResourceLookup.GDDczct0Cl(372), CallType.Get, j36cKVotx2DukOe8tUG.ResourceLookup.GDDczct0Cl(392)), String)
+        key.Close()
         Return valueText.Contains(text)
     End Function
 
@@ -29,6 +30,7 @@ Friend Class MergeProgressForm
         Dim borderPen As New Pen(Color.Black)
         borderPen.Width = penWidth
         e.Graphics.DrawLine(borderPen, offset, offset, ClientSize.Width, offset)
+        borderPen.Dispose()
     End Sub
 
     'Forces the parent form to wait till the process is completed.

@@ -310,13 +310,16 @@ Friend Class RecordingController
     ''' This function identifies the recording type from the recording settings
     '''</remarks>
     Private Function RetrieveCaptureRecordingType() As Integer
-        ' A new recorder is created on every call, replacing the previous one. Video takes
-        ' precedence: RecordVideo = 1 always gives a ScreenRecorder, and RecordAudio only sets the
-        ' audio flag. Audio alone gives a VoiceRecorder. The result is 0, or -1 when neither is
-        ' selected.
+        ' A new recorder is created on every call, replacing the previous one, which is disposed
+        ' first. Video takes precedence: RecordVideo = 1 always gives a ScreenRecorder, and
+        ' RecordAudio only sets the audio flag. Audio alone gives a VoiceRecorder. The result is 0,
+        ' or -1 when neither is selected.
         Dim hr As Integer = -1
 
         WriteLog(ResourceLookup.GDDczct0Cl(3306))
+        If _dsRecorder IsNot Nothing Then
+            _dsRecorder.Dispose()
+        End If
         If (objSettingsStructure.objRecordingSettings.RecordAudio = 1 AndAlso objSettingsStructure.objRecordingSettings.RecordVideo = 1) Then 'record Audio and Video both
             _dsRecorder = (New DSRecorder.ScreenRecorder())
             _isScreenRecording = True
@@ -2960,6 +2963,9 @@ Friend Class RecordingController
             If disposing Then
                 If _dsRecorder IsNot Nothing Then
                     _dsRecorder.Dispose()
+                End If
+                If newVoiceRecorder IsNot Nothing Then
+                    newVoiceRecorder.Dispose()
                 End If
 
                 ' Unregister device notifications

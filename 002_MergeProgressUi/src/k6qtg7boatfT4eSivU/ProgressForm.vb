@@ -149,6 +149,7 @@ Namespace k6qtg7boatfT4eSivU
             ' Without the key (no such registry key on this system) no line is drawn.
             If key Is Nothing Then Return False
             value = CStr(CallByName(key, ResourceLookup.GDDczct0Cl(372), CallType.Method, ResourceLookup.GDDczct0Cl(392)))
+            key.Close()
             Return value.Contains(text)
         End Function
 
@@ -158,6 +159,7 @@ Namespace k6qtg7boatfT4eSivU
             ' A horizontal line at y = offset, from x = offset to the right edge of the client
             ' area.
             e.Graphics.DrawLine(linePen, offset, offset, ClientSize.Width, offset)
+            linePen.Dispose()
         End Sub
 
         ''' <summary>
