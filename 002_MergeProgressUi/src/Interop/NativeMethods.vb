@@ -78,7 +78,7 @@ Namespace Interop
                                                ByVal dwFlags As Integer, ByRef pRect As NativeRect, ByRef pOptions As TextDrawOptions) As Integer
         End Function
 
-        <DllImport("UxTheme.dll")> _
+        <DllImport("UxTheme.dll", CharSet:=CharSet.Unicode)> _
         Public Shared Function DrawThemeText(ByVal hTheme As IntPtr, _
                                              ByVal hdc As IntPtr, _
                                              ByVal iPartID As Integer, _
@@ -112,8 +112,8 @@ Namespace Interop
         End Function
 
         <DllImport("dwmapi.dll", PreserveSig:=False)> _
-        Public Shared Function DwmEnableComposition(ByVal u As System.UInt32) As System.UInt32
-        End Function
+        Public Shared Sub DwmEnableComposition(ByVal u As System.UInt32)
+        End Sub
 
         ''' <summary>
         ''' A zero return means no buffer was started. On success phdc receives the DC to draw into,
@@ -135,7 +135,7 @@ As System.IntPtr
         Public Shared Function EndBufferedPaint(ByVal hBufferedPaint As IntPtr, ByVal fUpdateTarget As Boolean) As IntPtr
         End Function
 
-        <DllImport("UxTheme.dll", CallingConvention:=CallingConvention.Cdecl)> _
+        <DllImport("UxTheme.dll")> _
         Public Shared Function CloseThemeData(ByVal themeHandle As IntPtr) As Int32
         End Function
 

@@ -78,7 +78,7 @@ Class FrameRenderer
                     ret = Interop.NativeMethods.DeleteObject(bitmap)
                     ret = Interop.NativeMethods.DeleteObject(strFont)
                     Trace.WriteLine(ret.ToString)
-                    result = Interop.NativeMethods.ReleaseDC(memDc, -1)
+                    result = Interop.NativeMethods.ReleaseDC(handle, screenDc)
                     Trace.WriteLine(result)
                     Interop.NativeMethods.DeleteDC(memDc)
 
