@@ -990,9 +990,9 @@ Public MustInherit Class BaseRecorder
 
         Select Case (_selectedDateTimeFormat)
             Case DateTimeFormat.DATE
-                str = "dd'/''yyyy"
+                str = "dd'/''MM'/''yyyy"
             Case DateTimeFormat.DATE_AND_TIME
-                str = "dd'/''yyyy h:mm:ss t"
+                str = "dd'/''MM'/''yyyy h:mm:ss t"
 
             Case DateTimeFormat.LONG_DATE
                 str = "MM'/''dd'/''yyyy"
@@ -1001,7 +1001,7 @@ Public MustInherit Class BaseRecorder
                 str = "MM'/''dd'/''yyyy h:mm:ss t"
 
             Case Else
-                str = "dd'/''yyyy"
+                str = "dd'/''MM'/''yyyy"
 
         End Select
 
@@ -2009,7 +2009,7 @@ Public MustInherit Class BaseRecorder
 
         ' Takes IMediaControl from the current graph, runs it, and reports the output path;
         ' nothing happens if recording is already on. ConstructCaptureGraph must have built
-        ' _graphBuilder first. Exceptions are logged and 0 is returned.
+        ' _graphBuilder first. Exceptions are logged and EC_FAIL is returned.
         Try
 
             If Not _isRecording Then
@@ -2045,7 +2045,7 @@ Public MustInherit Class BaseRecorder
         Catch ex As Exception
 
             RaiseEvent OnWriteLog("Exception while starting recording" & ex.ToString)
-
+            Return EC_FAIL
         End Try
         Return 0
     End Function
@@ -2083,6 +2083,7 @@ Public MustInherit Class BaseRecorder
             End If
             _isRecording = False
             _isRecordingStopped = True
+            _isRecordingPaused = False
 
             ' With peak detection on, NoAudioSampleReceived is raised at every stop, before
             ' OnRecordingStopped.

@@ -34,7 +34,7 @@ Public Structure ImageInfo
     ''' produce equal hashes.
     ''' </summary>
     Public Overrides Function GetHashCode() As Integer
-        Return Path.GetHashCode Xor
+        Return If(Path, String.Empty).GetHashCode Xor
                 Position.GetHashCode Xor
                 TransparencyLevel.GetHashCode Xor
                 Duration.GetHashCode Xor
