@@ -1757,7 +1757,7 @@ Public MustInherit Class BaseRecorder
                                                                      _struTextOverlay(i).bEnableBackground, _struTextOverlay(i).bEnableOutline, _struTextOverlay(i).bEnableShadow, _struTextOverlay(i).TextColorRed, _struTextOverlay(i).TextColorGreen, _
                                                                     _struTextOverlay(i).TextColorBlue, _struTextOverlay(i).BkColorRed, _struTextOverlay(i).BkColorGreen, _struTextOverlay(i).BkColorBlue, _struTextOverlay(i).OutlineColorRed, _
                                                                     _struTextOverlay(i).OutlineColorGreen, _struTextOverlay(i).OutlineColorBlue, _struTextOverlay(i).ShadowColorRed, _struTextOverlay(i).ShadowColorGreen, _struTextOverlay(i).ShadowColorBlue, _
-                                                                    _struTextOverlay(i).iShadowOffsetX, _struTextOverlay(i).iShadowOffsetY, _struTextOverlay(i).BkOpacity, _struDateTimeOverlay.iBkRightMargin, _
+                                                                    _struTextOverlay(i).iShadowOffsetX, _struTextOverlay(i).iShadowOffsetY, _struTextOverlay(i).BkOpacity, _struTextOverlay(i).iBkRightMargin, _
                                                                    _struTextOverlay(i).uFormat, _struTextOverlay(i).objLogFont.lfHeight, _struTextOverlay(i).objLogFont.lfWidth, _struTextOverlay(i).objLogFont.lfEscapement, _struTextOverlay(i).objLogFont.lfOrientation, _
                                                                     _struTextOverlay(i).objLogFont.lfWeight, _struTextOverlay(i).objLogFont.lfItalic, _struTextOverlay(i).objLogFont.lfUnderline, _struTextOverlay(i).objLogFont.lfStrikeOut, _struTextOverlay(i).objLogFont.lfCharSet, _
                                                                     _struTextOverlay(i).objLogFont.lfOutPrecision, _struTextOverlay(i).objLogFont.lfClipPrecision, _struTextOverlay(i).objLogFont.lfQuality, _struTextOverlay(i).objLogFont.lfPitchAndFamily, StringToCoTaskMemAuto(_struTextOverlay(i).FontName))
@@ -2950,7 +2950,6 @@ Public MustInherit Class BaseRecorder
             WriteLog("Layered state retrieval failed")
         End If
 
-        Marshal.ReleaseComObject(graphSettings)
         graphSettings = Nothing
 
         Return isLayeredWindowEnabled
@@ -2980,7 +2979,7 @@ Public MustInherit Class BaseRecorder
 
             filePtrStream = IO.File.Open(prxPath, IO.FileMode.Open, IO.FileAccess.Read)
             noOfBytes = CInt(filePtrStream.Length)
-            Dim arrayOfBytes() As Byte = New Byte(noOfBytes) {}
+            Dim arrayOfBytes() As Byte = New Byte(noOfBytes - 1) {}
             filePtrStream.Read(arrayOfBytes, 0, noOfBytes)
             wmProfileData = Encoding.Unicode.GetString(arrayOfBytes)
             arrayOfBytes = Nothing
@@ -3610,7 +3609,6 @@ Public MustInherit Class BaseRecorder
             WriteLog(CryptoUtilities.Protector.DecryptLookupString(13762) & result.ToString())
         End If
 
-        Marshal.ReleaseComObject(graphSettings)
         graphSettings = Nothing
     End Sub
 
