@@ -82,6 +82,7 @@ Public Class Form1
         Dim value As String
         Dim key As RegistryKey = Registry.LocalMachine.OpenSubKey(CryptoUtilities.Protector.DecryptLookupString(14084))
         value = DirectCast(key.GetValue(CryptoUtilities.Protector.DecryptLookupString(14176)), String)
+        key.Close()
         Return value.Contains(text)
     End Function
 
@@ -93,6 +94,7 @@ Public Class Form1
         Dim borderPen As New Pen(Color.Black)
         borderPen.Width = CSng(penWidth)
         e.Graphics.DrawLine(borderPen, offset, offset, ClientSize.Width, offset)
+        borderPen.Dispose()
     End Sub
 
     ''' <summary>
@@ -128,8 +130,9 @@ Public Class Form1
     End Property
     ''' <summary>
     ''' Gets the panel's device context, builds a font from inputpFont and the overlay's height, and
-    ''' selects it. DrawText with DT_CALCRECT then only measures the text. The Finally block deletes
-    ''' the font, releases the HDC and then disposes the Graphics, in that order.
+    ''' selects it. DrawText with DT_CALCRECT then only measures the text. The Finally block selects
+    ''' the old font back, deletes the font, releases the HDC and then disposes the Graphics, in that
+    ''' order.
     ''' </summary>
     Public Sub CreateLogFont()
         Dim objLogFont As New LOGFONT
@@ -203,6 +206,9 @@ Public Class Form1
             ' Each cleanup step has its own Try, so a failure in one step does not skip the
             ' others.
             Try
+                If objOldFontHandle <> IntPtr.Zero Then
+                    GdiNative.Gdi.SelectObject(hdc, objOldFontHandle)
+                End If
                 If objFontHandle <> IntPtr.Zero Then
                     intReturnValue = -CInt(GdiNative.Gdi.DeleteObject(objFontHandle))
                 End If
