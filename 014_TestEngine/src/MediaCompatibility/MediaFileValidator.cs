@@ -1702,9 +1702,8 @@ namespace MediaCompatibility
 		private int CheckMpeg2OrAsfFile(ref string[] messages, ref bool handled)
 		{
 			handled = false;
-			// Remove(0, 1) strips the leading dot. A file with no extension gives an empty string,
-			// which throws here, and AnalyzeMediaFile's catch reports it as not supported.
-			if (string.Compare(Path.GetExtension(_filePath).Remove(0, 1), ResourceStrings.ibDlAA8CF5(8512), StringComparison.OrdinalIgnoreCase) == 0)
+			// The leading dot is stripped; a file with no extension gives an empty string.
+			if (string.Compare(Path.GetExtension(_filePath).TrimStart('.'), ResourceStrings.ibDlAA8CF5(8512), StringComparison.OrdinalIgnoreCase) == 0)
 			{
 				string osName = string.Empty;
 				if (GlobalsMod.IsOsSupportedForDirectShow(ref osName))
@@ -2351,12 +2350,12 @@ namespace MediaCompatibility
 							_filePath,
 							format
 						}));
-						// When no format is reported, the extension without its dot is used. An
-						// extensionless file throws here into the catch.
+						// When no format is reported, the extension without its dot is used; an
+						// extensionless file gives an empty format.
 						if (string.IsNullOrEmpty(format))
 						{
 							FileInfo fileInfo = new FileInfo(_filePath);
-							format = fileInfo.Extension.Remove(0, 1);
+							format = fileInfo.Extension.TrimStart('.');
 						}
 						// The WTV and TiVo checks go by extension, so they run before the format
 						// is lowercased and matched.
