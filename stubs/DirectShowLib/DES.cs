@@ -27,6 +27,7 @@ namespace DirectShowLib.DES
     {
         void _VtblGap1_4();
         [PreserveSig] int GetProps(out int pcFilterProps, out IntPtr paFilterProps, out IntPtr paValueProps);
+        [PreserveSig] int FreeProps(int cFilterProps, IntPtr paFilterProps, IntPtr paValueProps);
     }
 
     [ComImport, Guid("18C628ED-962A-11D2-8D08-00A0C9441E20"), InterfaceType(ComInterfaceType.InterfaceIsDual)]

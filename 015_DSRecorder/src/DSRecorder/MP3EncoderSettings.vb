@@ -76,13 +76,16 @@ Public Class MP3EncoderSettings
 
 
         ' GetProps gives a count and a pointer to a packed DexterValue array. The loop advances
-        ' the pointer by the marshalled struct size for each entry.
+        ' a copy of the pointer by the marshalled struct size for each entry; FreeProps then frees
+        ' both arrays.
         hr = propertySetterIface.GetProps(cProperties, ppvData, ppPropArray)
         ReDim actFilter(cProperties - 1)
+        Dim valuePtr As IntPtr = ppPropArray
         For i As Integer = 0 To cProperties - 1 Step 1
-            actFilter(i) = CType(Marshal.PtrToStructure(ppPropArray, GetType(DirectShowLib.DES.DexterValue)), DirectShowLib.DES.DexterValue)
-            ppPropArray = New IntPtr(ppPropArray.ToInt64() + Marshal.SizeOf(actFilter(i)))
+            actFilter(i) = CType(Marshal.PtrToStructure(valuePtr, GetType(DirectShowLib.DES.DexterValue)), DirectShowLib.DES.DexterValue)
+            valuePtr = New IntPtr(valuePtr.ToInt64() + Marshal.SizeOf(actFilter(i)))
         Next
+        propertySetterIface.FreeProps(cProperties, ppvData, ppPropArray)
 
 
         ' The properties are read by position: index 0 is bitrate, 2 is sample rate and 3 is
