@@ -353,12 +353,12 @@ namespace TestEngine
 					retVal = true;
 					return false;
 				}
-				if (renderResult == 262744)
+				if (renderResult == 262743)
 				{
 					ex = new Exception(StringResources.ResourceStrings.GetString(16996));
 					LastError = GlobalsMod.ErrorMessage.VideoNotRendered;
 				}
-				else if (shouldEncodeAudioStream && renderResult == 262743)
+				else if (shouldEncodeAudioStream && renderResult == 262744)
 				{
 					ex = new Exception(StringResources.ResourceStrings.GetString(16996));
 					LastError = GlobalsMod.ErrorMessage.AudioNotRendered;
