@@ -1,7 +1,6 @@
 Imports System.IO
 Imports System.Linq
 Imports Globals
-Imports k6qtg7boatfT4eSivU
 Imports MergeProgressUi
 Imports ProfileManager
 Imports RecorderControl

@@ -1,7 +1,7 @@
 Imports System.Globalization
 Imports System.IO
 Imports System.Windows.Forms
-Imports k6qtg7boatfT4eSivU
+Imports MergeProgressUi
 Imports ProfileManager
 
 Public Class ProgressFormTests

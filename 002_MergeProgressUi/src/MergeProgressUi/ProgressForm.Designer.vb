@@ -1,4 +1,4 @@
-Namespace k6qtg7boatfT4eSivU
+Namespace MergeProgressUi
     <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
     Partial Class ProgressForm
         Inherits System.Windows.Forms.Form

@@ -12,7 +12,7 @@ Imports ProfileManager
 Imports RecordingManager
 Imports UtilityClasses.MessageBoxExLib
 
-Namespace k6qtg7boatfT4eSivU
+Namespace MergeProgressUi
     Partial Friend Class ProgressForm
 
         ' Properties
