@@ -123,7 +123,7 @@ Namespace MergeProgressUi
             End If
             Me.TransferRecoverArgs = args
             ' True selects the recovery path in Form_Load, CancelOperation and RecoveryStop.
-            Me._mergeMode = True
+            Me._recoveryMode = True
             Me.m_listOfRecoveredFiles = New List(Of String)
             Me.m_FFMPEGWrapper = New FfmpegHelper
         End Sub
@@ -169,7 +169,7 @@ Namespace MergeProgressUi
             GlobalIO.WriteLog("BINGO")
             Beep()
 
-            If (Me._mergeMode) Then
+            If (Me._recoveryMode) Then
                 Me.RecoverStart()
             Else
                 Me.MergeStart()
@@ -191,15 +191,15 @@ Namespace MergeProgressUi
             GlobalIO.WriteLog("RecoveringProcess")
             ' Recovering falls through to the default 0 when both steps succeed, so only a
             ' negative value means failure.
-            Dim was As Integer = Recovering()
+            Dim result As Integer = Recovering()
             ' The end runs on the form's thread, which may have closed the form by then.
             Me._uiContext.Send(
                 Sub(state)
                     Me.m_userComplete = True
 
-                    If was < 0 Then
+                    If result < 0 Then
                         'error
-                        GlobalIO.WriteLog("RecoveringProcess: " & CStr(was))
+                        GlobalIO.WriteLog("RecoveringProcess: " & CStr(result))
                         ' Stop and dispose the recovery before the message box is shown.
                         RecoveryStop()
                         ShowMessage(GetText(Messages.msgErrorOcurredDuringMergeProcessMessage, "", "", "", "", ""),
@@ -222,7 +222,7 @@ Namespace MergeProgressUi
 
         Private Function Recovering() As Integer
 
-            Dim was As Integer = 0
+            Dim result As Integer = 0
             'first we need to populate the internal list who keeps track of which files needs recovery that are inside the cache directory.
             'then we need to parse these files and see which ones are than the specified criteria
             '(FrameRate,samperate,etc,etc,or simple bc their timestamp) and add it to the list so the
@@ -235,17 +235,17 @@ Namespace MergeProgressUi
             GlobalIO.WriteLog("pre build graph rec")
             ' The graph must be built before StartRecovery. A negative result from either step is
             ' passed back without going further.
-            was = Me._recovery.BuildRecoveryGraph()
+            result = Me._recovery.BuildRecoveryGraph()
 
-            If was < 0 Then
-                Return was
+            If result < 0 Then
+                Return result
             End If
 
             GlobalIO.WriteLog("pre start  rec")
-            was = Me._recovery.StartRecovery()
+            result = Me._recovery.StartRecovery()
 
-            If was < 0 Then
-                Return was
+            If result < 0 Then
+                Return result
             End If
         End Function
 
@@ -254,8 +254,8 @@ Namespace MergeProgressUi
 
                 ' StopRecovery is only called in recovery mode. The Finally still disposes the
                 ' object if it throws.
-                If (Me._mergeMode AndAlso Not IsNothing(Me._recovery)) Then
-                    Dim was As Integer = Me._recovery.StopRecovery()
+                If (Me._recoveryMode AndAlso Not IsNothing(Me._recovery)) Then
+                    Me._recovery.StopRecovery()
                 End If
             Finally
 
@@ -273,13 +273,11 @@ Namespace MergeProgressUi
                                      Optional defaultButton As MessageBoxDefaultButton = MessageBoxDefaultButton.Button1) As DialogResult
             Dim result As DialogResult
             Try
-                Dim shown As DialogResult
                 If Not IsNothing(defaultButton) Then
-                    shown = MessageBoxExWrapper.Show(Me, text, caption, buttons, icon, defaultButton)
+                    result = MessageBoxExWrapper.Show(Me, text, caption, buttons, icon, defaultButton)
                 Else
-                    shown = MessageBoxExWrapper.Show(Me, text, caption, buttons, icon)
+                    result = MessageBoxExWrapper.Show(Me, text, caption, buttons, icon)
                 End If
-                result = shown
             Catch ex As Exception
                 GlobalIO.WriteLog(ex.ToString())
                 result = System.Windows.Forms.DialogResult.None
@@ -319,22 +317,22 @@ Namespace MergeProgressUi
 
             ' Stays False while the cut runs. CancelOperation only aborts while it is False, and
             ' IsOperationDone reports it.
-            Me.m_isMerging = False
+            Me.m_isDone = False
 
-            Dim was As Boolean = False
+            Dim succeeded As Boolean = False
             Me.UpdatePercentageProgress(0)
-            was = MergeProgress()
+            succeeded = MergeProgress()
 
 
             ' The end runs on the form's thread, where its state and the listeners of Completed
             ' and Failed belong; the form may have closed by then.
             Me._uiContext.Send(
                 Sub(state)
-                    Me.m_isMerging = True
+                    Me.m_isDone = True
                     ' With this set, Form_Closing lets the form close without asking for confirmation.
                     Me.m_userComplete = True
 
-                    If was Then
+                    If succeeded Then
                         RaiseEvent Completed()
                         ' Setting DialogResult closes the form when it is shown modally.
                         DialogResult = System.Windows.Forms.DialogResult.OK
@@ -347,46 +345,46 @@ Namespace MergeProgressUi
         End Sub
 
         Private Function GetOutputTempFileName() As String
-            Dim outPutFile As String = String.Empty
+            Dim extension As String = String.Empty
 
             Select Case Me.TransferArgs.Format
                 Case Formats.WMV
-                    outPutFile = ".wmv"
+                    extension = ".wmv"
                 Case Formats.AVI
-                    outPutFile = ".avi"
+                    extension = ".avi"
                 Case Formats.MPEG2
-                    outPutFile = ".mpg"
+                    extension = ".mpg"
                 Case Formats.WEBM
-                    outPutFile = ".webm"
+                    extension = ".webm"
                 ' Unknown formats fall back to .wmv, matching the WMV2 Else branch in
                 ' GetCorrectFormat.
                 Case Else
-                    outPutFile = ".wmv"
+                    extension = ".wmv"
             End Select
 
-            Dim realOutputFilePath = GenerateOutputFileName(FileName:="lastfinishedMergeFiles", Extension:=outPutFile)
+            Dim baseName = GenerateOutputFileName(FileName:="lastfinishedMergeFiles", Extension:=extension)
 
             ' The extension is appended here because GenerateOutputFileName returns only the base
             ' name.
-            Return String.Format("{0}{1}", realOutputFilePath, outPutFile)
+            Return String.Format("{0}{1}", baseName, extension)
         End Function
 
         Private Function GenerateOutputFileName(FileName As String, Extension As String) As String
 
-            Dim cont As Integer = 1
-            Dim i As String = String.Format("{0}", FileName)
+            Dim counter As Integer = 1
+            Dim name As String = String.Format("{0}", FileName)
 
             ' If lastfinishedMergeFiles.wmv exists, it tries lastfinishedMergeFiles1.wmv, then 2,
             ' and so on. It returns the name without the extension.
-            If File.Exists(String.Format("{0}\{1}{2}", Me.OutputFolder.TrimEnd("\"c), i, Extension)) Then
-                i = String.Format("{0}{1}", FileName, cont)
-                While File.Exists(String.Format("{0}\{1}{2}", Me.OutputFolder.TrimEnd("\"c), i, Extension))
-                    cont += 1
-                    i = String.Format("{0}{1}", FileName, cont)
+            If File.Exists(String.Format("{0}\{1}{2}", Me.OutputFolder.TrimEnd("\"c), name, Extension)) Then
+                name = String.Format("{0}{1}", FileName, counter)
+                While File.Exists(String.Format("{0}\{1}{2}", Me.OutputFolder.TrimEnd("\"c), name, Extension))
+                    counter += 1
+                    name = String.Format("{0}{1}", FileName, counter)
                 End While
             End If
 
-            Return i
+            Return name
         End Function
 
         Private Sub UpdatePercentageProgress(percentageNumber As Integer)
@@ -460,15 +458,14 @@ Namespace MergeProgressUi
         Private Sub CalculateGap(clipDurationInSeconds As Double)
 
             'the gui will handle any processment and validation
-            Dim max As Double = clipDurationInSeconds
-            Dim min As Double = Me.TransferArgs.TrimMinutes * 60
+            Dim trimSeconds As Double = Me.TransferArgs.TrimMinutes * 60
 
             ' The cut keeps only the tail of each clip. For a 600 s clip with TrimMinutes = 2,
             ' g_from is 480 and the duration passed on is 600 - 480 = 120 s. Nothing here clamps a
             ' trim that is longer than the clip, so the GUI must keep TrimMinutes * 60 at or below
             ' the clip length.
-            g_from = max - min
-            g_durationTime = max
+            g_from = clipDurationInSeconds - trimSeconds
+            g_durationTime = clipDurationInSeconds
 
         End Sub
 
@@ -553,7 +550,7 @@ Namespace MergeProgressUi
             RaiseEvent Failed()
         End Sub
 
-        Private Sub iCancel_OnPressed(sender As Object, e As EventArgs) Handles btnCancel.Click
+        Private Sub btnCancel_Click(sender As Object, e As EventArgs) Handles btnCancel.Click
             CancelOperation()
         End Sub
 
@@ -565,11 +562,11 @@ Namespace MergeProgressUi
         ' then will call the merge module to start join every red[ , yellow[, green] files that were open.
         ' the only needed info will be the patch and such
         ' no logic will be apply here.
-        Public Function StartCut(dArgs As CutJob) As Integer
+        Public Function StartCut(args As CutJob) As Integer
 
             GlobalIO.WriteLog("MergeRecordedFiles")
 
-            Me.TransferArgs = dArgs
+            Me.TransferArgs = args
             Me.MergeStart()
 
         End Function
@@ -613,7 +610,7 @@ Namespace MergeProgressUi
             Dim caption = String.Empty
 
 
-            If (Me._mergeMode) Then
+            If (Me._recoveryMode) Then
                 message = GetText(Messages.msgCloseMergingFileMessage, "", "", "", "", "")
                 caption = GetText(Messages.msgCloseMergingFileCaption, "", "", "", "", "")
             Else
@@ -633,18 +630,18 @@ Namespace MergeProgressUi
             result = ShowMessage(message, caption, MessageBoxButtons.YesNo, MessageBoxIcon.Question,
                                  MessageBoxDefaultButton.Button2)
             If (result = System.Windows.Forms.DialogResult.Yes) Then
-                If (Me._mergeMode) Then
+                If (Me._recoveryMode) Then
                     If IsNothing(Me._recovery) Then
                         GlobalIO.WriteLog("wtf....cancel recovery")
                     Else
-                        Dim was = Me._recovery.StopRecovery()
+                        Me._recovery.StopRecovery()
                     End If
                     Me.m_userComplete = True
-                    Me.m_isMerging = True
+                    Me.m_isDone = True
                     Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
                 Else
                     ' Once the cut has finished, Yes does nothing here and False is returned.
-                    If (Not Me.m_isMerging) Then
+                    If (Not Me.m_isDone) Then
                         GlobalIO.WriteLog("Cancel merge")
                         ' InternalAborting raises Failed, and Cancelled follows, so listeners
                         ' receive both events.
@@ -691,7 +688,7 @@ Namespace MergeProgressUi
         ''' </summary>
         Public ReadOnly Property IsOperationDone() As Boolean
             Get
-                Return Me.m_isMerging
+                Return Me.m_isDone
             End Get
         End Property
 
@@ -721,9 +718,9 @@ Namespace MergeProgressUi
         Private TransferArgs As CutJob
         Private g_from As Double
         Private g_durationTime As Double
-        Private m_isMerging As Boolean
+        Private m_isDone As Boolean
         Private m_userComplete As Boolean
-        Private ReadOnly _mergeMode As Boolean = False
+        Private ReadOnly _recoveryMode As Boolean = False
         Private TransferRecoverArgs As RecoveryRequest
         Private m_listOfRecoveredFiles As List(Of String)
         Private WithEvents _recovery As RecoverFiles = Nothing
