@@ -78,7 +78,7 @@ Friend Class RecordingController
     Private volController As VolumeController = New VolumeController()
 
     ''' <summary>
-    ''' Open from CreateTmpFolder until CloseFile or CleanupRecordingFolder.
+    ''' Open from CreateTmpFile until CloseFile or CleanupRecordingFolder.
     ''' </summary>
     Private fs As FileStream
 
@@ -127,7 +127,7 @@ Friend Class RecordingController
     End Function
 
     <DllImport("user32.dll", SetLastError:=True)> _
-    Private Shared Function LoadImage(ByVal p0 As IntPtr, ByVal p1 As String, ByVal p2 As UInteger, ByVal p3 As Integer, ByVal p4 As Integer, ByVal p5 As UInteger) As IntPtr
+    Private Shared Function LoadImage(ByVal hInst As IntPtr, ByVal name As String, ByVal type As UInteger, ByVal cx As Integer, ByVal cy As Integer, ByVal fuLoad As UInteger) As IntPtr
 
     End Function
 #End Region
@@ -438,7 +438,7 @@ Friend Class RecordingController
 
         ' With the speaker selected and no default playback device, starting is refused with
         ' E_FAIL. A microphone-only selection always passes this check.
-        If (IsUpperOSVistaAndAbove()) Then
+        If (IsPlaybackDeviceAvailable()) Then
 
             'Start Recording
             _hr = _dsRecorder.StartRecording()
@@ -463,7 +463,7 @@ Friend Class RecordingController
     ''' Returns False only when the speaker is selected and the default playback device equals an
     ''' empty AudioDeviceInfo. Every other case returns True.
     ''' </summary>
-    Private Shared Function IsUpperOSVistaAndAbove() As Boolean
+    Private Shared Function IsPlaybackDeviceAvailable() As Boolean
         Dim objdevEnumerator As DeviceEnumerator
         Dim emptyAudioDeviceInfo As New AudioDeviceInfo
 
@@ -1484,19 +1484,19 @@ Friend Class RecordingController
     End Function
 
     ''' <summary>
-    ''' fileName is the extension. The plain name is returned when no such file exists in the
+    ''' The plain name is returned when no file of that name and extension exists in the
     ''' storage folder. Otherwise the first free counter from 1 upward is appended; e.g. with the
     ''' plain name and counter 1 taken, counter 2 is used. Nothing is created here, so the name is
     ''' only free at the moment of the check.
     ''' </summary>
-    Private Function GetName(ByVal strFolderName As String, ByVal fileName As String) As String
+    Private Function GetName(ByVal strFolderName As String, ByVal extension As String) As String
         Dim counter As Integer = 1
         Dim path As String = String.Format(ResourceLookup.GDDczct0Cl(1288), strFolderName)
 
-        If File.Exists(String.Format(ResourceLookup.GDDczct0Cl(1298), GetStoragePath().TrimEnd(Chr(92)), path, fileName)) Then
+        If File.Exists(String.Format(ResourceLookup.GDDczct0Cl(1298), GetStoragePath().TrimEnd(Chr(92)), path, extension)) Then
             path = String.Format(ResourceLookup.GDDczct0Cl(1272), strFolderName, counter)
 
-            While (File.Exists(String.Format(ResourceLookup.GDDczct0Cl(1298), GetStoragePath().TrimEnd(Chr(92)), path, fileName)))
+            While (File.Exists(String.Format(ResourceLookup.GDDczct0Cl(1298), GetStoragePath().TrimEnd(Chr(92)), path, extension)))
                 counter += 1
                 path = String.Format(ResourceLookup.GDDczct0Cl(1272), strFolderName, counter)
             End While
@@ -1821,7 +1821,7 @@ Friend Class RecordingController
     Private Function OpenFile() As Integer
         ' The temp folder goes under the working folder, or under the system temp path when the
         ' working folder is missing. Old files are deleted one by one, and a failure is reported
-        ' while the rest are still tried. Returns CreateTmpFolder's result, or -1 on any
+        ' while the rest are still tried. Returns CreateTmpFile's result, or -1 on any
         ' exception.
         Dim hr As Integer
 
@@ -1849,7 +1849,7 @@ Friend Class RecordingController
                 Next
             End If
 
-            hr = CreateTmpFolder(GetTempFolder())
+            hr = CreateTmpFile(GetTempFolder())
 
             Return hr
         Catch ex As Exception
@@ -2173,7 +2173,7 @@ Friend Class RecordingController
     ''' Does nothing without audio or before Vista. Unregistering also drops the enumerator, so the
     ''' next registration creates a fresh one.
     ''' </summary>
-    Public Sub SetDeviceNotifications(flag As Boolean)
+    Public Sub SetDeviceNotifications(register As Boolean)
 
         If (Not IsAudioEnabled()) Or (Not IsVistaOrLater()) Then Return
 
@@ -2181,7 +2181,7 @@ Friend Class RecordingController
             _objDeviceEnumerator = New DeviceEnumerator()
         End If
 
-        If (flag) Then
+        If (register) Then
             'Register Device Notifications
             _objDeviceEnumerator.RegisterDeviceNotifications()
         Else
@@ -2234,12 +2234,12 @@ Friend Class RecordingController
 
 #End Region
 
-#Region "Create Temporary Folder"
+#Region "Create Temporary File"
     ''' <summary>
     ''' Creates or truncates a file at the given path plus a suffix and keeps it open in fs. Any
     ''' stream already open is closed first, so only one is ever held.
     ''' </summary>
-    Private Function CreateTmpFolder(ByVal fileName As String) As Integer
+    Private Function CreateTmpFile(ByVal fileName As String) As Integer
         If Not fs Is Nothing Then
             fs.Close()
             fs.Dispose()
@@ -2247,7 +2247,6 @@ Friend Class RecordingController
         End If
 
         fs = New FileStream(fileName & ResourceLookup.GDDczct0Cl(8734), FileMode.Create)
-        Dim ret As Boolean = fs.CanWrite
         Return 0
     End Function
 #End Region
@@ -2617,24 +2616,24 @@ Friend Class RecordingController
     Private Function GetWMVProfileNameUsingVQSlider(ByVal wmvObj As WMV, ByVal bStreaming As Boolean, retryCount As Integer) As String
 
         ' Create a string builder object
-        Dim str As New StringBuilder
+        Dim log As New StringBuilder
         Try
-            str.Append(ResourceLookup.GDDczct0Cl(8776))
+            log.Append(ResourceLookup.GDDczct0Cl(8776))
 
             ' Here the Video9 to Video8 GUID switch applies whether or not audio is recorded.
             If CodecExtractor.ReturnCodecIsVideo9(wmvObj.VideoCodec) Then
 
                 wmvObj.VideoCodecGUID = New Guid(CodecExtractor.ReturnVideo8GUIDString())
-                str.Append(String.Format(ResourceLookup.GDDczct0Cl(9032), ResourceLookup.GDDczct0Cl(3226)))
+                log.Append(String.Format(ResourceLookup.GDDczct0Cl(9032), ResourceLookup.GDDczct0Cl(3226)))
             End If
 
             'Enable Boost performance for Screen Codecs
             If (ProfileManager.CodecExtractor.ReturnIsScreenCodec(wmvObj.VideoCodec)) Then
                 _dsRecorder.BoostPerformance = True
-                str.Append(String.Format(ResourceLookup.GDDczct0Cl(9092), ResourceLookup.GDDczct0Cl(3226)))
+                log.Append(String.Format(ResourceLookup.GDDczct0Cl(9092), ResourceLookup.GDDczct0Cl(3226)))
             Else
                 _dsRecorder.BoostPerformance = False
-                str.Append(String.Format(ResourceLookup.GDDczct0Cl(9154), ResourceLookup.GDDczct0Cl(3226)))
+                log.Append(String.Format(ResourceLookup.GDDczct0Cl(9154), ResourceLookup.GDDczct0Cl(3226)))
             End If
 
 
@@ -2660,7 +2659,7 @@ Friend Class RecordingController
             Dim retryCnt As Integer = 1
             Do
 
-                str.Append(String.Format(ResourceLookup.GDDczct0Cl(9218), ResourceLookup.GDDczct0Cl(3226)))
+                log.Append(String.Format(ResourceLookup.GDDczct0Cl(9218), ResourceLookup.GDDczct0Cl(3226)))
                 _generatedProfile = profMgr.CreateProfile(bStreaming,
                 _widthCapture,
                 _heightCapture, IsAudioEnabled(), retryCount)
@@ -2672,7 +2671,7 @@ Friend Class RecordingController
                     _heightCapture, IsAudioEnabled(), retryCount)
                 End If
 
-                str.Append(String.Format(ResourceLookup.GDDczct0Cl(9264), _generatedProfile, ResourceLookup.GDDczct0Cl(3226)))
+                log.Append(String.Format(ResourceLookup.GDDczct0Cl(9264), _generatedProfile, ResourceLookup.GDDczct0Cl(3226)))
 
                 WriteLog(profMgr.GetLog())
 
@@ -2738,7 +2737,7 @@ Friend Class RecordingController
 
             Return _generatedProfile
         Finally
-            str = Nothing
+            log = Nothing
         End Try
     End Function
 #End Region
@@ -2898,21 +2897,19 @@ Friend Class RecordingController
             End If
         Next
 
-        Dim tmp2AudioFound As AudioFormatInfo
-        Dim cnt1 As Integer
-        For cnt1 = 0 To AudioDetailList.Count - 1
-            tmpAudioFound = AudioDetailList(cnt1)
+        Dim index As Integer
+        For index = 0 To AudioDetailList.Count - 1
+            tmpAudioFound = AudioDetailList(index)
             If ((tmpAudioFound.AudioSampleRate * 1000) = wmvObject.AudioFrequency) Then
-                tmp2AudioFound = AudioDetailList(cnt1)
-                If (tmp2AudioFound.AudioBitRate = wmvObject.AudioBitRate) Then
-                    If (cnt1 = 0) Then
-                        cnt1 = cnt1 + 1
-                        If (cnt1 < AudioDetailList.Count - 1) Then
-                            Return AudioDetailList(cnt1)
+                If (tmpAudioFound.AudioBitRate = wmvObject.AudioBitRate) Then
+                    If (index = 0) Then
+                        index = index + 1
+                        If (index < AudioDetailList.Count - 1) Then
+                            Return AudioDetailList(index)
                         End If
-                    ElseIf (cnt1 <= AudioDetailList.Count - 1) Then
-                        cnt1 = cnt1 - 1
-                        Return AudioDetailList(cnt1)
+                    ElseIf (index <= AudioDetailList.Count - 1) Then
+                        index = index - 1
+                        Return AudioDetailList(index)
                     End If
                 End If
             End If
