@@ -19,31 +19,31 @@ Namespace Interop
         ''' longer selected into a DC.
         ''' </summary>
         <DllImport("gdi32.dll")> _
-        Public Shared Function CreateCompatibleBitmap(ByVal p0 As IntPtr, ByVal p1 As Integer, ByVal p2 As Integer) As IntPtr
+        Public Shared Function CreateCompatibleBitmap(ByVal hdc As IntPtr, ByVal cx As Integer, ByVal cy As Integer) As IntPtr
         End Function
 
         <DllImport("user32.dll")> _
-        Public Shared Function GetDC(ByVal p0 As IntPtr) As IntPtr
+        Public Shared Function GetDC(ByVal hWnd As IntPtr) As IntPtr
         End Function
 
         <DllImport("gdi32.dll")> _
-        Public Shared Function CreateDC(ByVal p0 As IntPtr, ByVal p1 As String, ByVal p2 As IntPtr, ByVal p3 As IntPtr) As IntPtr
+        Public Shared Function CreateDC(ByVal lpszDriver As IntPtr, ByVal lpszDevice As String, ByVal lpszOutput As IntPtr, ByVal lpInitData As IntPtr) As IntPtr
         End Function
 
         <DllImport("gdi32.dll")> _
-        Public Shared Function DeleteDC(ByVal p0 As IntPtr) As IntPtr
+        Public Shared Function DeleteDC(ByVal hdc As IntPtr) As IntPtr
         End Function
 
         <DllImport("gdi32.dll")> _
-        Public Shared Function SaveDC(ByVal p0 As IntPtr) As Integer
+        Public Shared Function SaveDC(ByVal hdc As IntPtr) As Integer
         End Function
 
         <DllImport("user32.dll")> _
-        Public Shared Function ReleaseDC(ByVal p0 As IntPtr, ByVal p1 As Integer) As Integer
+        Public Shared Function ReleaseDC(ByVal hWnd As IntPtr, ByVal hDC As Integer) As Integer
         End Function
 
         <DllImport("gdi32.dll")> _
-        Public Shared Function CreateCompatibleDC(ByVal p0 As IntPtr) As IntPtr
+        Public Shared Function CreateCompatibleDC(ByVal hdc As IntPtr) As IntPtr
         End Function
 
         ''' <summary>
@@ -51,17 +51,17 @@ Namespace Interop
         ''' the new object.
         ''' </summary>
         <DllImport("gdi32.dll")> _
-        Public Shared Function SelectObject(ByVal p0 As IntPtr, ByVal p1 As IntPtr) As IntPtr
+        Public Shared Function SelectObject(ByVal hdc As IntPtr, ByVal h As IntPtr) As IntPtr
         End Function
 
         <DllImport("gdi32.dll")> _
-        Public Shared Function DeleteObject(ByVal p0 As IntPtr) As Boolean
+        Public Shared Function DeleteObject(ByVal hObject As IntPtr) As Boolean
         End Function
 
         <DllImport("gdi32.dll")> _
-        Public Shared Function BitBlt(ByVal p0 As IntPtr, ByVal p1 As Integer, ByVal p2 As Integer, ByVal p3 As Integer, ByVal p4 As Integer, _
-    ByVal p5 As IntPtr, ByVal p6 As Integer, ByVal p7 As Integer, _
-    ByVal p8 As System.UInt32) As Boolean
+        Public Shared Function BitBlt(ByVal hdc As IntPtr, ByVal x As Integer, ByVal y As Integer, ByVal cx As Integer, ByVal cy As Integer, _
+    ByVal hdcSrc As IntPtr, ByVal x1 As Integer, ByVal y1 As Integer, _
+    ByVal rop As System.UInt32) As Boolean
         End Function
 
         ''' <summary>
@@ -112,7 +112,7 @@ Namespace Interop
         End Function
 
         <DllImport("dwmapi.dll", PreserveSig:=False)> _
-        Public Shared Sub DwmEnableComposition(ByVal u As System.UInt32)
+        Public Shared Sub DwmEnableComposition(ByVal uCompositionAction As System.UInt32)
         End Sub
 
         ''' <summary>
@@ -144,7 +144,7 @@ As System.IntPtr
         End Function
 
         <DllImport("user32.dll")> _
-        Public Shared Function GetWindowDC(ByVal p0 As IntPtr) As IntPtr
+        Public Shared Function GetWindowDC(ByVal hWnd As IntPtr) As IntPtr
         End Function
 
         ''' <summary>
@@ -152,11 +152,11 @@ As System.IntPtr
         ''' produced it.
         ''' </summary>
         <DllImport("user32.dll")> _
-        Public Shared Function ReleaseDC(ByVal p0 As IntPtr, ByVal p1 As IntPtr) As IntPtr
+        Public Shared Function ReleaseDC(ByVal hWnd As IntPtr, ByVal hDC As IntPtr) As IntPtr
         End Function
 
         <DllImport("user32.dll")> _
-        Public Shared Function GetWindowRect(ByVal p0 As IntPtr, ByRef p1 As NativeRect) As IntPtr
+        Public Shared Function GetWindowRect(ByVal hWnd As IntPtr, ByRef lpRect As NativeRect) As IntPtr
         End Function
 
         <DllImport("Shell32.dll")> _
