@@ -1,9 +1,9 @@
 Namespace WindowFrameRendering
 Class FrameRenderer
 
-    Public Shared Function SetCompositionEnabled(ByVal e As Boolean) As Boolean
+    Public Shared Function SetCompositionEnabled(ByVal enabled As Boolean) As Boolean
         Try
-            If e Then
+            If enabled Then
                 Interop.NativeMethods.DwmEnableComposition(1)
             Else
                 Interop.NativeMethods.DwmEnableComposition(0)
@@ -21,7 +21,7 @@ Class FrameRenderer
         ' When composition is off, nothing is drawn at all.
         If Interop.NativeMethods.DwmIsCompositionEnabled() Then
             Dim bitmap, oldBitmap, screenDc As IntPtr
-            Dim rgn As Interop.NativeMethods.BitmapInfo
+            Dim bitmapInfo As Interop.NativeMethods.BitmapInfo
             Dim result As Integer
             Dim oldFont, memDc As IntPtr
             Dim rc As Interop.NativeMethods.NativeRect = New Interop.NativeMethods.NativeRect
@@ -43,31 +43,31 @@ Class FrameRenderer
             memDc = Interop.NativeMethods.CreateCompatibleDC(screenDc)
             oldBitmap = IntPtr.Zero
             Dim ret As Boolean
-            Dim DT_CENTER As Integer = &H845
-            rgn = New Interop.NativeMethods.BitmapInfo
+            Dim textFormat As Integer = &H845
+            bitmapInfo = New Interop.NativeMethods.BitmapInfo
             ' A negative height makes the DIB top-down, so row 0 is the top; e.g. r height 20 with
             ' glowSize 5 gives -30.
-            rgn.Header.Height = 0 - (rc.Bottom - rc.Top)
-            rgn.Header.Width = rc.Right - rc.Left
-            rgn.Header.Planes = 1
-            rgn.Header.Size = Runtime.InteropServices.Marshal.SizeOf(GetType(Interop.NativeMethods.BitmapHeader))
+            bitmapInfo.Header.Height = 0 - (rc.Bottom - rc.Top)
+            bitmapInfo.Header.Width = rc.Right - rc.Left
+            bitmapInfo.Header.Planes = 1
+            bitmapInfo.Header.Size = Runtime.InteropServices.Marshal.SizeOf(GetType(Interop.NativeMethods.BitmapHeader))
             ' At 32 bits per pixel, each pixel has an alpha byte for the glow to blend with.
-            rgn.Header.BitCount = 32
-            rgn.Header.Compression = 0
+            bitmapInfo.Header.BitCount = 32
+            bitmapInfo.Header.Compression = 0
             If Interop.NativeMethods.SaveDC(memDc) Then
-                bitmap = Interop.NativeMethods.CreateDIBSection(memDc, rgn, 0, 0, IntPtr.Zero, 0)
+                bitmap = Interop.NativeMethods.CreateDIBSection(memDc, bitmapInfo, 0, 0, IntPtr.Zero, 0)
                 If bitmap <> IntPtr.Zero Then
                     oldBitmap = Interop.NativeMethods.SelectObject(memDc, bitmap)
-                    Dim strFont As IntPtr = font.ToHfont
-                    oldFont = Interop.NativeMethods.SelectObject(memDc, strFont)
+                    Dim hFont As IntPtr = font.ToHfont
+                    oldFont = Interop.NativeMethods.SelectObject(memDc, hFont)
                     Dim vsr As New System.Windows.Forms.VisualStyles.VisualStyleRenderer(System.Windows.Forms.VisualStyles.VisualStyleElement.Window.Caption.Active)
-                    Dim Tv As Interop.NativeMethods.TextDrawOptions = New Interop.NativeMethods.TextDrawOptions
+                    Dim options As Interop.NativeMethods.TextDrawOptions = New Interop.NativeMethods.TextDrawOptions
                     ' The API reads Size to learn how much of the structure is filled in.
-                    Tv.Size = CUInt(Runtime.InteropServices.Marshal.SizeOf(GetType(Interop.NativeMethods.TextDrawOptions)))
-                    Tv.Flags = &H2800
-                    Tv.GlowSize = glowSize
+                    options.Size = CUInt(Runtime.InteropServices.Marshal.SizeOf(GetType(Interop.NativeMethods.TextDrawOptions)))
+                    options.Flags = &H2800
+                    options.GlowSize = glowSize
                     ' A length of -1 draws the text up to its terminating null.
-                    result = Interop.NativeMethods.DrawThemeTextEx(vsr.Handle, memDc, 0, 0, text, -1, DT_CENTER, erc, Tv)
+                    result = Interop.NativeMethods.DrawThemeTextEx(vsr.Handle, memDc, 0, 0, text, -1, textFormat, erc, options)
                     Trace.WriteLine(result)
                     ret = Interop.NativeMethods.BitBlt(screenDc, rc.Left, rc.Top, rc.Right - rc.Left, rc.Bottom - rc.Top, memDc, 0, 0, &HCC0020)
                     Trace.WriteLine(ret.ToString)
@@ -76,7 +76,7 @@ Class FrameRenderer
                     Interop.NativeMethods.SelectObject(memDc, oldBitmap)
                     Interop.NativeMethods.SelectObject(memDc, oldFont)
                     ret = Interop.NativeMethods.DeleteObject(bitmap)
-                    ret = Interop.NativeMethods.DeleteObject(strFont)
+                    ret = Interop.NativeMethods.DeleteObject(hFont)
                     Trace.WriteLine(ret.ToString)
                     result = Interop.NativeMethods.ReleaseDC(handle, screenDc)
                     Trace.WriteLine(result)
@@ -90,7 +90,7 @@ Class FrameRenderer
 
     Public Sub RenderFrameToGraphics(ByVal gr As Graphics, ByVal r As Rectangle)
         Dim bitmap, oldBitmap, targetDc As IntPtr
-        Dim rgn As Interop.NativeMethods.BitmapInfo
+        Dim bitmapInfo As Interop.NativeMethods.BitmapInfo
         Dim ret As Integer
         Dim memDc As IntPtr
         Dim rc As Interop.NativeMethods.NativeRect = New Interop.NativeMethods.NativeRect
@@ -104,15 +104,15 @@ Class FrameRenderer
         memDc = Interop.NativeMethods.CreateCompatibleDC(targetDc)
         oldBitmap = IntPtr.Zero
 
-        rgn = New Interop.NativeMethods.BitmapInfo
-        rgn.Header.Height = 0 - (rc.Bottom - rc.Top)
-        rgn.Header.Width = rc.Right - rc.Left
-        rgn.Header.Planes = 1
-        rgn.Header.Size = Runtime.InteropServices.Marshal.SizeOf(GetType(Interop.NativeMethods.BitmapHeader))
-        rgn.Header.BitCount = 32
-        rgn.Header.Compression = 0
+        bitmapInfo = New Interop.NativeMethods.BitmapInfo
+        bitmapInfo.Header.Height = 0 - (rc.Bottom - rc.Top)
+        bitmapInfo.Header.Width = rc.Right - rc.Left
+        bitmapInfo.Header.Planes = 1
+        bitmapInfo.Header.Size = Runtime.InteropServices.Marshal.SizeOf(GetType(Interop.NativeMethods.BitmapHeader))
+        bitmapInfo.Header.BitCount = 32
+        bitmapInfo.Header.Compression = 0
         If Interop.NativeMethods.SaveDC(memDc) Then
-            bitmap = Interop.NativeMethods.CreateDIBSection(memDc, rgn, 0, 0, IntPtr.Zero, 0)
+            bitmap = Interop.NativeMethods.CreateDIBSection(memDc, bitmapInfo, 0, 0, IntPtr.Zero, 0)
             If bitmap <> IntPtr.Zero Then
                 oldBitmap = Interop.NativeMethods.SelectObject(memDc, bitmap)
                 Interop.NativeMethods.BitBlt(targetDc, rc.Left, rc.Top, rc.Right - rc.Left, rc.Bottom - rc.Top, memDc, 0, 0, &HCC0020)
