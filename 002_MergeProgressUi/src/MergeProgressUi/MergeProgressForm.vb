@@ -115,12 +115,12 @@ Friend Class MergeProgressForm
         End If
     End Sub
 
-    Private Function showMessage(ByVal strMsg As String, ByVal strCaption As String, ByVal bttns As MessageBoxButtons, ByVal icon1 As MessageBoxIcon, Optional ByVal defButton As MessageBoxDefaultButton = MessageBoxDefaultButton.Button1) As DialogResult
+    Private Function showMessage(ByVal text As String, ByVal caption As String, ByVal buttons As MessageBoxButtons, ByVal icon As MessageBoxIcon, Optional ByVal defaultButton As MessageBoxDefaultButton = MessageBoxDefaultButton.Button1) As DialogResult
         Try
-            If Not IsNothing(defButton) Then
-                Return UtilityClasses.MessageBoxExLib.MessageBoxExWrapper.Show(Me, strMsg, strCaption, bttns, icon1, defButton)
+            If Not IsNothing(defaultButton) Then
+                Return UtilityClasses.MessageBoxExLib.MessageBoxExWrapper.Show(Me, text, caption, buttons, icon, defaultButton)
             Else
-                Return UtilityClasses.MessageBoxExLib.MessageBoxExWrapper.Show(Me, strMsg, strCaption, bttns, icon1)
+                Return UtilityClasses.MessageBoxExLib.MessageBoxExWrapper.Show(Me, text, caption, buttons, icon)
             End If
         Catch ex As Exception
             Globals.GlobalIO.WriteLog(ex.ToString())
