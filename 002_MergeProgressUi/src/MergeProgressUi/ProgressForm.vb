@@ -199,7 +199,7 @@ Namespace MergeProgressUi
 
                     If result < 0 Then
                         'error
-                        GlobalIO.WriteLog("RecoveringProcess: " & CStr(result))
+                        GlobalIO.WriteLog("RecoveringProcess: " & result)
                         ' Stop and dispose the recovery before the message box is shown.
                         RecoveryStop()
                         ShowMessage(GetText(Messages.msgErrorOcurredDuringMergeProcessMessage, "", "", "", "", ""),
@@ -487,7 +487,7 @@ Namespace MergeProgressUi
                 activeProfile.AudioFrequency = Me.TransferArgs.MpegProfile.AudioFrequency.ToString(CultureInfo.InvariantCulture)
                 ' Every format is encoded with one audio channel.
                 activeProfile.AudioChannels = "1"
-                activeProfile.Dimension = CStr(Me.TransferArgs.MpegProfile.Width) & "x" & CStr(Me.TransferArgs.MpegProfile.Height)
+                activeProfile.Dimension = Me.TransferArgs.MpegProfile.Width & "x" & Me.TransferArgs.MpegProfile.Height
 
             ElseIf (Me.TransferArgs.Format = Formats.AVI) Then
 
@@ -504,7 +504,7 @@ Namespace MergeProgressUi
 
                 activeProfile.AudioFrequency = Me.TransferArgs.AviProfile.AudioFrequency.ToString(CultureInfo.InvariantCulture)
                 activeProfile.AudioChannels = "1"
-                activeProfile.Dimension = CStr(Me.TransferArgs.AviProfile.Width) & "x" & CStr(Me.TransferArgs.AviProfile.Height)
+                activeProfile.Dimension = Me.TransferArgs.AviProfile.Width & "x" & Me.TransferArgs.AviProfile.Height
 
             ElseIf (Me.TransferArgs.Format = Formats.WEBM) Then
                 activeProfile.Format = FFMPEGWrapper.Format.WEBM
@@ -519,7 +519,7 @@ Namespace MergeProgressUi
                 activeProfile.AudioBitRate = "160000" ' we havent refresh this from the HNS
                 activeProfile.AudioFrequency = "44100"
                 activeProfile.AudioChannels = "1"
-                activeProfile.Dimension = CStr(Me.TransferArgs.WebmProfile.Width) & "x" & CStr(Me.TransferArgs.WebmProfile.Height)
+                activeProfile.Dimension = Me.TransferArgs.WebmProfile.Width & "x" & Me.TransferArgs.WebmProfile.Height
             Else
                 activeProfile.Format = FFMPEGWrapper.Format.WMV2
                 activeProfile.VideoCompressor = "wmv2"
@@ -531,7 +531,7 @@ Namespace MergeProgressUi
                 activeProfile.AudioBitRate = Me.TransferArgs.WmvProfile.AudioBitRate.ToString(CultureInfo.InvariantCulture)
                 activeProfile.AudioFrequency = Me.TransferArgs.WmvProfile.AudioFrequency.ToString(CultureInfo.InvariantCulture)
                 activeProfile.AudioChannels = "1"
-                activeProfile.Dimension = CStr(Me.TransferArgs.WmvProfile.Width) & "x" & CStr(Me.TransferArgs.WmvProfile.Height)
+                activeProfile.Dimension = Me.TransferArgs.WmvProfile.Width & "x" & Me.TransferArgs.WmvProfile.Height
             End If
 
             Return activeProfile
