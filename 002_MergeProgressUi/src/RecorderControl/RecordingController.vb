@@ -2787,7 +2787,7 @@ Friend Class RecordingController
     ''' </summary>
     Public Function GetRecordingFileNames() As List(Of String)
 
-        Dim audioDevice As New List(Of String)
+        Dim profiles As New List(Of String)
 
         _isAudioRecordingSelected = IIf(objSettingsStructure.objRecordingSettings.RecordAudio = 1, True, False)
 
@@ -2805,21 +2805,21 @@ Friend Class RecordingController
 
         ' Now Generate Profile Name against each device
         Dim strProfile As String = GetWMVProfileNameObtainedByIndex(True, 1)
-        audioDevice.Add(strProfile)
+        profiles.Add(strProfile)
 
         ' If channel selected is dual try generating a custom WMV profile for second audio 
         ' device
         If ((IsAudioEnabled()) AndAlso channels = 2) Then
             strProfile = GetWMVProfileNameObtainedByIndex(False, 1)
-            audioDevice.Add(strProfile)
+            profiles.Add(strProfile)
         End If
 
-        Return audioDevice
+        Return profiles
     End Function
 
     Public Function GetCustomAudioFileNames() As List(Of String)
 
-        Dim audioDevice As New List(Of String)
+        Dim profiles As New List(Of String)
         Dim strProfile As String = String.Empty
 
         ' Nothing in this class clears this flag once it is set. Later profile builds may
@@ -2837,19 +2837,19 @@ Friend Class RecordingController
         If (objSettingsStructure.objRecordingSettings.IsMicroPhoneSelected = 1 AndAlso objSettingsStructure.objRecordingSettings.IsSpeakerSelected = 1) Then
             ' Add the microphone profile to the list
             strProfile = GetWMVProfileNameObtainedByIndex(True, 1)
-            audioDevice.Add(strProfile)
+            profiles.Add(strProfile)
 
             ' Add the speaker profile to the list
             strProfile = GetWMVProfileNameObtainedByIndex(False, 1)
-            audioDevice.Add(strProfile)
+            profiles.Add(strProfile)
         Else
 
             ' Add only the microphone recording profile
             strProfile = GetWMVProfileNameObtainedByIndex(True, 1)
-            audioDevice.Add(strProfile)
+            profiles.Add(strProfile)
         End If
 
-        Return audioDevice
+        Return profiles
     End Function
 #End Region
 
