@@ -9,7 +9,3 @@ namespace SettingsContract
         public string LinkText { get; set; }
     }
 }
-
-namespace seVUZEMhgSSTZoE1QC
-{
-}

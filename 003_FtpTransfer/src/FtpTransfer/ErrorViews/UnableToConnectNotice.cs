@@ -1,5 +1,4 @@
 using SettingsContract;
-using seVUZEMhgSSTZoE1QC;
 using FtpTransferCore.StringResources;
 
 namespace FtpTransfer.ErrorViews

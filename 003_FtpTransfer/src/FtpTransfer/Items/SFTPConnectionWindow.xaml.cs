@@ -14,21 +14,21 @@ namespace FtpTransfer.Items
     {
         string title;
         internal string Title() { return title; }
-        internal void SetTitle(string c) { title = c; }
+        internal void SetTitle(string value) { title = value; }
         string subtitle;
         internal string Subtitle() { return subtitle; }
-        internal void SetSubtitle(string c) { subtitle = c; }
+        internal void SetSubtitle(string value) { subtitle = value; }
         string details;
         internal string Details() { return details; }
-        internal void SetDetails(string c) { details = c; }
+        internal void SetDetails(string value) { details = value; }
         string footer;
         internal string Footer() { return footer; }
-        internal void SetFooter(string c) { footer = c; }
+        internal void SetFooter(string value) { footer = value; }
         /// <summary>
         /// Unset fields stay null, including the icon, until their setter is called.
         /// </summary>
         System.Windows.Media.ImageSource icon;
         internal System.Windows.Media.ImageSource Icon() { return icon; }
-        internal void SetIcon(System.Windows.Media.ImageSource c) { icon = c; }
+        internal void SetIcon(System.Windows.Media.ImageSource value) { icon = value; }
     }
 }

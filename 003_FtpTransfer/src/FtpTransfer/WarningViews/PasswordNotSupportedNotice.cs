@@ -1,6 +1,5 @@
 using System;
 using SettingsContract;
-using seVUZEMhgSSTZoE1QC;
 using FtpTransferCore.StringResources;
 
 namespace FtpTransfer.WarningViews
