@@ -4,7 +4,8 @@
 namespace DatabaseManager
 {
     public enum AutoUploadStatus
-    {        Pending = 0,
+    {
+        Pending = 0,
         Uploading,
         Converting,
         Skipped,
