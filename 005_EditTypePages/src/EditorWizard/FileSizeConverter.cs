@@ -16,7 +16,7 @@ namespace EditorWizard
                 StringResources.C6dW5FPjYf(416), StringResources.C6dW5FPjYf(424), StringResources.C6dW5FPjYf(432), StringResources.C6dW5FPjYf(440), StringResources.C6dW5FPjYf(448)};
             var counter = 0;
 
-            while (remainder < 1024)
+            if (remainder < 1024)
                 return string.Format(StringResources.C6dW5FPjYf(456), remainder, sizes[counter]);
 
             // Example: 1,500,000 bytes becomes 1464.84 and then 1.43 after two divisions, so
@@ -27,16 +27,16 @@ namespace EditorWizard
                 counter++;
             }
 
-            return string.Format(StringResources.C6dW5FPjYf(456), MoreChanges(remainder), sizes[counter]);
+            return string.Format(StringResources.C6dW5FPjYf(456), ToShortNumber(remainder), sizes[counter]);
         }
 
-        private static string MoreChanges(decimal remainder)
+        private static string ToShortNumber(decimal remainder)
         {
             // Truncates rather than rounds to two decimals, then keeps four characters below 100
             // and three from 100 to 999.
             remainder = Math.Truncate(remainder * 100) / 100;
-            var removeLast5 = (remainder).ToString(StringResources.C6dW5FPjYf(474));
-            return removeLast5.Substring(0, remainder < 100 ? 4 : 3);
+            var formatted = remainder.ToString(StringResources.C6dW5FPjYf(474));
+            return formatted.Substring(0, remainder < 100 ? 4 : 3);
         }
     }
 }
