@@ -1,7 +1,3 @@
-Imports Regions
-Imports System.IO.Pipes
-Imports NorveLix
-
 Namespace NorveLix
     ''' <summary>
     ''' An unset ZoomLevel reads as None, its zero value.
