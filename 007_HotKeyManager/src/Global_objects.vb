@@ -1,7 +1,3 @@
-Imports MessageHandler
-Imports Microsoft.Win32
-Imports System.Drawing.Drawing2D
-
 ''' <summary>
 ''' Members get implicit values 0 to 5 in the listed order, so inserting or reordering them shifts
 ''' any stored or compared numbers.
