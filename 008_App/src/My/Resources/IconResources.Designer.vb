@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports System
 
-Namespace tmpYItkuCY956Jswh12
+Namespace My.Resources
     '''<summary>
     '''  A strongly-typed resource class, for looking up localized strings, etc.
     '''</summary>
