@@ -48,133 +48,133 @@ Namespace ResourceBitmaps
             End Set
         End Property
 
-        Friend Shared ReadOnly Property Picture01() As System.Drawing.Bitmap
+        Friend Shared ReadOnly Property Backward() As System.Drawing.Bitmap
             Get
                 Dim obj As Object = Resources.GetObject("backward", resourceCulture)
                 Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
-        Friend Shared ReadOnly Property Picture02() As System.Drawing.Bitmap
+        Friend Shared ReadOnly Property Browse() As System.Drawing.Bitmap
             Get
                 Dim obj As Object = Resources.GetObject("browse", resourceCulture)
                 Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
-        Friend Shared ReadOnly Property Picture03() As System.Drawing.Bitmap
+        Friend Shared ReadOnly Property Forward() As System.Drawing.Bitmap
             Get
                 Dim obj As Object = Resources.GetObject("forward", resourceCulture)
                 Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
-        Friend Shared ReadOnly Property Picture04() As System.Drawing.Bitmap
+        Friend Shared ReadOnly Property Close() As System.Drawing.Bitmap
             Get
                 Dim obj As Object = Resources.GetObject("close", resourceCulture)
                 Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
-        Friend Shared ReadOnly Property Picture05() As System.Drawing.Bitmap
+        Friend Shared ReadOnly Property Max() As System.Drawing.Bitmap
             Get
                 Dim obj As Object = Resources.GetObject("max", resourceCulture)
                 Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
-        Friend Shared ReadOnly Property Picture06() As System.Drawing.Bitmap
+        Friend Shared ReadOnly Property Min() As System.Drawing.Bitmap
             Get
                 Dim obj As Object = Resources.GetObject("min", resourceCulture)
                 Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
-        Friend Shared ReadOnly Property Picture07() As System.Drawing.Bitmap
+        Friend Shared ReadOnly Property Normal() As System.Drawing.Bitmap
             Get
                 Dim obj As Object = Resources.GetObject("normal", resourceCulture)
                 Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
-        Friend Shared ReadOnly Property Picture08() As System.Drawing.Bitmap
+        Friend Shared ReadOnly Property Pause() As System.Drawing.Bitmap
             Get
                 Dim obj As Object = Resources.GetObject("pause", resourceCulture)
                 Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
-        Friend Shared ReadOnly Property Picture09() As System.Drawing.Bitmap
+        Friend Shared ReadOnly Property Play() As System.Drawing.Bitmap
             Get
                 Dim obj As Object = Resources.GetObject("play", resourceCulture)
                 Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
-        Friend Shared ReadOnly Property Picture10() As System.Drawing.Bitmap
+        Friend Shared ReadOnly Property Right() As System.Drawing.Bitmap
             Get
                 Dim obj As Object = Resources.GetObject("right", resourceCulture)
                 Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
-        Friend Shared ReadOnly Property Picture11() As System.Drawing.Bitmap
+        Friend Shared ReadOnly Property ToggleFullScreen() As System.Drawing.Bitmap
             Get
                 Dim obj As Object = Resources.GetObject("togglefullscreen", resourceCulture)
                 Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
-        Friend Shared ReadOnly Property Picture12() As System.Drawing.Bitmap
+        Friend Shared ReadOnly Property Pause2() As System.Drawing.Bitmap
             Get
                 Dim obj As Object = Resources.GetObject("pause2", resourceCulture)
                 Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
-        Friend Shared ReadOnly Property Picture13() As System.Drawing.Bitmap
+        Friend Shared ReadOnly Property Maximize() As System.Drawing.Bitmap
             Get
                 Dim obj As Object = Resources.GetObject("maximize", resourceCulture)
                 Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
-        Friend Shared ReadOnly Property Picture14() As System.Drawing.Bitmap
+        Friend Shared ReadOnly Property Eye() As System.Drawing.Bitmap
             Get
                 Dim obj As Object = Resources.GetObject("eye", resourceCulture)
                 Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
-        Friend Shared ReadOnly Property Picture15() As System.Drawing.Bitmap
+        Friend Shared ReadOnly Property SkullMark() As System.Drawing.Bitmap
             Get
                 Dim obj As Object = Resources.GetObject("skullmark", resourceCulture)
                 Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
-        Friend Shared ReadOnly Property Picture16() As System.Drawing.Bitmap
+        Friend Shared ReadOnly Property Pencil() As System.Drawing.Bitmap
             Get
                 Dim obj As Object = Resources.GetObject("pencil", resourceCulture)
                 Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
-        Friend Shared ReadOnly Property Picture17() As System.Drawing.Bitmap
+        Friend Shared ReadOnly Property Hook() As System.Drawing.Bitmap
             Get
                 Dim obj As Object = Resources.GetObject("hook", resourceCulture)
                 Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
-        Friend Shared ReadOnly Property Picture18() As System.Drawing.Bitmap
+        Friend Shared ReadOnly Property ArrowsMove() As System.Drawing.Bitmap
             Get
                 Dim obj As Object = Resources.GetObject("arrowsmove", resourceCulture)
                 Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
-        Friend Shared ReadOnly Property Picture19() As System.Drawing.Bitmap
+        Friend Shared ReadOnly Property Glass() As System.Drawing.Bitmap
             Get
                 Dim obj As Object = Resources.GetObject("glass", resourceCulture)
                 Return CType(obj, System.Drawing.Bitmap)

@@ -51,7 +51,7 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized resource of type System.Drawing.Bitmap.
         '''</summary>
-        Friend Shared Function GetBitmap01() As System.Drawing.Bitmap
+        Friend Shared Function GetAddNotificationBitmap() As System.Drawing.Bitmap
             Dim obj As Object = ResourceManager.GetObject("icons8-add-notification-64", resourceCulture)
             Return CType(obj,System.Drawing.Bitmap)
         End Function
@@ -59,7 +59,7 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized resource of type System.Drawing.Bitmap.
         '''</summary>
-        Friend Shared Function GetBitmap02() As System.Drawing.Bitmap
+        Friend Shared Function GetAveragePriceBitmap() As System.Drawing.Bitmap
             Dim obj As Object = ResourceManager.GetObject("icons8-average-price-64", resourceCulture)
             Return CType(obj,System.Drawing.Bitmap)
         End Function
@@ -67,7 +67,7 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized resource of type System.Drawing.Bitmap.
         '''</summary>
-        Friend Shared Function GetBitmap03() As System.Drawing.Bitmap
+        Friend Shared Function GetBackgroundBitmap() As System.Drawing.Bitmap
             Dim obj As Object = ResourceManager.GetObject("icons8-background-48", resourceCulture)
             Return CType(obj,System.Drawing.Bitmap)
         End Function
@@ -75,7 +75,7 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized resource of type System.Drawing.Bitmap.
         '''</summary>
-        Friend Shared Function GetBitmap04() As System.Drawing.Bitmap
+        Friend Shared Function GetBingeWatchingNavBitmap() As System.Drawing.Bitmap
             Dim obj As Object = ResourceManager.GetObject("icons8-binge-watching_nav-1-32", resourceCulture)
             Return CType(obj,System.Drawing.Bitmap)
         End Function
@@ -83,7 +83,7 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized resource of type System.Drawing.Bitmap.
         '''</summary>
-        Friend Shared Function GetBitmap05() As System.Drawing.Bitmap
+        Friend Shared Function GetBrightnessBitmap() As System.Drawing.Bitmap
             Dim obj As Object = ResourceManager.GetObject("icons8-brightness-64", resourceCulture)
             Return CType(obj,System.Drawing.Bitmap)
         End Function
@@ -91,7 +91,7 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized resource of type System.Drawing.Bitmap.
         '''</summary>
-        Friend Shared Function GetBitmap06() As System.Drawing.Bitmap
+        Friend Shared Function GetCleaningBitmap() As System.Drawing.Bitmap
             Dim obj As Object = ResourceManager.GetObject("icons8-cleaning-100", resourceCulture)
             Return CType(obj,System.Drawing.Bitmap)
         End Function
@@ -99,7 +99,7 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized resource of type System.Drawing.Bitmap.
         '''</summary>
-        Friend Shared Function GetBitmap07() As System.Drawing.Bitmap
+        Friend Shared Function GetCloseBitmap() As System.Drawing.Bitmap
             Dim obj As Object = ResourceManager.GetObject("icons8-close-96", resourceCulture)
             Return CType(obj,System.Drawing.Bitmap)
         End Function
@@ -107,7 +107,7 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized resource of type System.Drawing.Bitmap.
         '''</summary>
-        Friend Shared Function GetBitmap08() As System.Drawing.Bitmap
+        Friend Shared Function GetCopyrightBitmap() As System.Drawing.Bitmap
             Dim obj As Object = ResourceManager.GetObject("icons8-copyright-64", resourceCulture)
             Return CType(obj,System.Drawing.Bitmap)
         End Function
@@ -115,7 +115,7 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized resource of type System.Drawing.Bitmap.
         '''</summary>
-        Friend Shared Function GetBitmap09() As System.Drawing.Bitmap
+        Friend Shared Function GetDiscDriveBitmap() As System.Drawing.Bitmap
             Dim obj As Object = ResourceManager.GetObject("icons8-disc-drive-64", resourceCulture)
             Return CType(obj,System.Drawing.Bitmap)
         End Function
@@ -123,7 +123,7 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized resource of type System.Drawing.Bitmap.
         '''</summary>
-        Friend Shared Function GetBitmap10() As System.Drawing.Bitmap
+        Friend Shared Function GetEqualizerBitmap() As System.Drawing.Bitmap
             Dim obj As Object = ResourceManager.GetObject("icons8-equalizer-64", resourceCulture)
             Return CType(obj,System.Drawing.Bitmap)
         End Function
@@ -131,7 +131,7 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized resource of type System.Drawing.Bitmap.
         '''</summary>
-        Friend Shared Function GetBitmap11() As System.Drawing.Bitmap
+        Friend Shared Function GetFilmReelBitmap() As System.Drawing.Bitmap
             Dim obj As Object = ResourceManager.GetObject("icons8-Film_Reel-48", resourceCulture)
             Return CType(obj,System.Drawing.Bitmap)
         End Function
@@ -139,7 +139,7 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized resource of type System.Drawing.Bitmap.
         '''</summary>
-        Friend Shared Function GetBitmap12() As System.Drawing.Bitmap
+        Friend Shared Function GetFingerprintBitmap() As System.Drawing.Bitmap
             Dim obj As Object = ResourceManager.GetObject("icons8-fingerprint-96", resourceCulture)
             Return CType(obj,System.Drawing.Bitmap)
         End Function
@@ -147,7 +147,7 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized resource of type System.Drawing.Bitmap.
         '''</summary>
-        Friend Shared Function GetBitmap13() As System.Drawing.Bitmap
+        Friend Shared Function GetFrozenBitmap() As System.Drawing.Bitmap
             Dim obj As Object = ResourceManager.GetObject("icons8-frozen-100", resourceCulture)
             Return CType(obj,System.Drawing.Bitmap)
         End Function
@@ -155,7 +155,7 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized resource of type System.Drawing.Bitmap.
         '''</summary>
-        Friend Shared Function GetBitmap14() As System.Drawing.Bitmap
+        Friend Shared Function GetFullScreenBitmap() As System.Drawing.Bitmap
             Dim obj As Object = ResourceManager.GetObject("icons8-full-screen-64", resourceCulture)
             Return CType(obj,System.Drawing.Bitmap)
         End Function
@@ -163,7 +163,7 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized resource of type System.Drawing.Bitmap.
         '''</summary>
-        Friend Shared Function GetBitmap15() As System.Drawing.Bitmap
+        Friend Shared Function GetIdeaBitmap() As System.Drawing.Bitmap
             Dim obj As Object = ResourceManager.GetObject("icons8-idea-64", resourceCulture)
             Return CType(obj,System.Drawing.Bitmap)
         End Function
@@ -171,7 +171,7 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized resource of type System.Drawing.Bitmap.
         '''</summary>
-        Friend Shared Function GetBitmap16() As System.Drawing.Bitmap
+        Friend Shared Function GetMinusBitmap() As System.Drawing.Bitmap
             Dim obj As Object = ResourceManager.GetObject("icons8-minus-144", resourceCulture)
             Return CType(obj,System.Drawing.Bitmap)
         End Function
@@ -179,7 +179,7 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized resource of type System.Drawing.Bitmap.
         '''</summary>
-        Friend Shared Function GetBitmap17() As System.Drawing.Bitmap
+        Friend Shared Function GetMoreBitmap() As System.Drawing.Bitmap
             Dim obj As Object = ResourceManager.GetObject("icons8-more-64", resourceCulture)
             Return CType(obj,System.Drawing.Bitmap)
         End Function
@@ -187,7 +187,7 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized resource of type System.Drawing.Bitmap.
         '''</summary>
-        Friend Shared Function GetBitmap18() As System.Drawing.Bitmap
+        Friend Shared Function GetMuteBitmap() As System.Drawing.Bitmap
             Dim obj As Object = ResourceManager.GetObject("icons8-mute-80", resourceCulture)
             Return CType(obj,System.Drawing.Bitmap)
         End Function
@@ -195,7 +195,7 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized resource of type System.Drawing.Bitmap.
         '''</summary>
-        Friend Shared Function GetBitmap19() As System.Drawing.Bitmap
+        Friend Shared Function GetOilCanBitmap() As System.Drawing.Bitmap
             Dim obj As Object = ResourceManager.GetObject("icons8-Oil_can-64", resourceCulture)
             Return CType(obj,System.Drawing.Bitmap)
         End Function
