@@ -20,8 +20,8 @@ Namespace Resources
         Friend Shared ReadOnly Property ResourceManager() As Global.System.Resources.ResourceManager
             Get
                 If Object.ReferenceEquals(resourceMan, Nothing) Then
-                    Dim e As New Global.System.Resources.ResourceManager(Lookup.ResourceKeys.TvbPVEy7nX(4606), GetType(ImageResources).Assembly)
-                    resourceMan = e
+                    Dim temp As New Global.System.Resources.ResourceManager(Lookup.ResourceKeys.TvbPVEy7nX(4606), GetType(ImageResources).Assembly)
+                    resourceMan = temp
                 End If
                 Return resourceMan
             End Get
@@ -36,8 +36,8 @@ Namespace Resources
             Get
                 Return resourceCulture
             End Get
-            Set(ByVal e As Global.System.Globalization.CultureInfo)
-                resourceCulture = e
+            Set(ByVal value As Global.System.Globalization.CultureInfo)
+                resourceCulture = value
             End Set
         End Property
 
@@ -46,8 +46,8 @@ Namespace Resources
         '''</summary>
         Friend Shared ReadOnly Property Image01() As System.Drawing.Bitmap
             Get
-                Dim e As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4666), resourceCulture)
-                Return CType(e, System.Drawing.Bitmap)
+                Dim obj As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4666), resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
@@ -56,8 +56,8 @@ Namespace Resources
         '''</summary>
         Friend Shared ReadOnly Property Image02() As System.Drawing.Bitmap
             Get
-                Dim e As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4680), resourceCulture)
-                Return CType(e, System.Drawing.Bitmap)
+                Dim obj As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4680), resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
@@ -66,8 +66,8 @@ Namespace Resources
         '''</summary>
         Friend Shared ReadOnly Property Image03() As System.Drawing.Bitmap
             Get
-                Dim e As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4158), resourceCulture)
-                Return CType(e, System.Drawing.Bitmap)
+                Dim obj As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4158), resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
@@ -76,8 +76,8 @@ Namespace Resources
         '''</summary>
         Friend Shared ReadOnly Property Image04() As System.Drawing.Bitmap
             Get
-                Dim e As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4182), resourceCulture)
-                Return CType(e, System.Drawing.Bitmap)
+                Dim obj As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4182), resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
@@ -86,8 +86,8 @@ Namespace Resources
         '''</summary>
         Friend Shared ReadOnly Property Image05() As System.Drawing.Bitmap
             Get
-                Dim e As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4210), resourceCulture)
-                Return CType(e, System.Drawing.Bitmap)
+                Dim obj As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4210), resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
@@ -96,8 +96,8 @@ Namespace Resources
         '''</summary>
         Friend Shared ReadOnly Property Image06() As System.Drawing.Bitmap
             Get
-                Dim e As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4694), resourceCulture)
-                Return CType(e, System.Drawing.Bitmap)
+                Dim obj As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4694), resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
@@ -106,8 +106,8 @@ Namespace Resources
         '''</summary>
         Friend Shared ReadOnly Property Image07() As System.Drawing.Bitmap
             Get
-                Dim e As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4226), resourceCulture)
-                Return CType(e, System.Drawing.Bitmap)
+                Dim obj As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4226), resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
@@ -116,8 +116,8 @@ Namespace Resources
         '''</summary>
         Friend Shared ReadOnly Property Image08() As System.Drawing.Bitmap
             Get
-                Dim e As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4252), resourceCulture)
-                Return CType(e, System.Drawing.Bitmap)
+                Dim obj As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4252), resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
@@ -126,8 +126,8 @@ Namespace Resources
         '''</summary>
         Friend Shared ReadOnly Property Image09() As System.Drawing.Bitmap
             Get
-                Dim e As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4276), resourceCulture)
-                Return CType(e, System.Drawing.Bitmap)
+                Dim obj As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4276), resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
@@ -136,8 +136,8 @@ Namespace Resources
         '''</summary>
         Friend Shared ReadOnly Property Image10() As System.Drawing.Bitmap
             Get
-                Dim e As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4296), resourceCulture)
-                Return CType(e, System.Drawing.Bitmap)
+                Dim obj As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4296), resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
@@ -146,8 +146,8 @@ Namespace Resources
         '''</summary>
         Friend Shared ReadOnly Property Image11() As System.Drawing.Bitmap
             Get
-                Dim e As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4310), resourceCulture)
-                Return CType(e, System.Drawing.Bitmap)
+                Dim obj As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4310), resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
@@ -156,8 +156,8 @@ Namespace Resources
         '''</summary>
         Friend Shared ReadOnly Property Image12() As System.Drawing.Bitmap
             Get
-                Dim e As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4322), resourceCulture)
-                Return CType(e, System.Drawing.Bitmap)
+                Dim obj As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4322), resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
@@ -166,8 +166,8 @@ Namespace Resources
         '''</summary>
         Friend Shared ReadOnly Property Image13() As System.Drawing.Bitmap
             Get
-                Dim e As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4350), resourceCulture)
-                Return CType(e, System.Drawing.Bitmap)
+                Dim obj As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4350), resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
@@ -176,8 +176,8 @@ Namespace Resources
         '''</summary>
         Friend Shared ReadOnly Property Image14() As System.Drawing.Bitmap
             Get
-                Dim e As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4388), resourceCulture)
-                Return CType(e, System.Drawing.Bitmap)
+                Dim obj As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4388), resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
@@ -186,8 +186,8 @@ Namespace Resources
         '''</summary>
         Friend Shared ReadOnly Property Image15() As System.Drawing.Bitmap
             Get
-                Dim e As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4408), resourceCulture)
-                Return CType(e, System.Drawing.Bitmap)
+                Dim obj As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4408), resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
@@ -196,8 +196,8 @@ Namespace Resources
         '''</summary>
         Friend Shared ReadOnly Property Image16() As System.Drawing.Bitmap
             Get
-                Dim e As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4436), resourceCulture)
-                Return CType(e, System.Drawing.Bitmap)
+                Dim obj As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4436), resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
@@ -206,8 +206,8 @@ Namespace Resources
         '''</summary>
         Friend Shared ReadOnly Property Image17() As System.Drawing.Bitmap
             Get
-                Dim e As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4464), resourceCulture)
-                Return CType(e, System.Drawing.Bitmap)
+                Dim obj As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4464), resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
@@ -216,8 +216,8 @@ Namespace Resources
         '''</summary>
         Friend Shared ReadOnly Property Image18() As System.Drawing.Bitmap
             Get
-                Dim e As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4492), resourceCulture)
-                Return CType(e, System.Drawing.Bitmap)
+                Dim obj As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4492), resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
@@ -226,8 +226,8 @@ Namespace Resources
         '''</summary>
         Friend Shared ReadOnly Property Image19() As System.Drawing.Bitmap
             Get
-                Dim e As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4520), resourceCulture)
-                Return CType(e, System.Drawing.Bitmap)
+                Dim obj As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4520), resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
@@ -236,8 +236,8 @@ Namespace Resources
         '''</summary>
         Friend Shared ReadOnly Property Image20() As System.Drawing.Bitmap
             Get
-                Dim e As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4544), resourceCulture)
-                Return CType(e, System.Drawing.Bitmap)
+                Dim obj As Object = ResourceManager.GetObject(Lookup.ResourceKeys.TvbPVEy7nX(4544), resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
     End Class
