@@ -55,7 +55,7 @@ namespace MVRecording
             Guid  IID_IMVFilterEvents = new Guid(0x9c33ecd8, 0x33c1, 0x4a37, 0x90, 0x76, 0xaa, 0xd0, 0x99, 0xf7, 0x77, 0x8b);
             
             m_ConnectionPointContainer.FindConnectionPoint(ref IID_IMVFilterEvents, out oConnectionPoint);
-            m_ConnectionPoint = (IConnectionPoint) oConnectionPoint;
+            m_ConnectionPoint = oConnectionPoint;
             m_aEventSinkHelpers = new System.Collections.ArrayList();
         }
 
@@ -130,9 +130,9 @@ namespace MVRecording
         /// Only casts and stores the container here; the connection point is looked up on the first
         /// subscription.
         /// </summary>
-        public IMVFilterEvents_EventProvider(object obj0)
+        public IMVFilterEvents_EventProvider(object connectionPointContainer)
         {
-            m_ConnectionPointContainer= (IConnectionPointContainer) obj0;
+            m_ConnectionPointContainer= (IConnectionPointContainer) connectionPointContainer;
         }
 
         public void Dispose()
