@@ -40,7 +40,7 @@ namespace TestEngine
 					if ((Height2 == 0 | Height2 > 2500))
 					{
 						LastException = new System.Exception("Invalid audio or video streams for valid file");
-						messageLines = MessageCatalog.Messages.aby4uZEGiL().Split('*');
+						messageLines = MessageCatalog.Messages.InvalidStreamsMessage().Split('*');
 						GlobalsMod.LastError = ErrorMessage.InvalidAudioVideoStreams;
 						failed = true;
 						return false;
@@ -49,7 +49,7 @@ namespace TestEngine
 				else
 				{
 					LastException = new System.Exception("Invalid audio or video streams for valid file");
-					messageLines = MessageCatalog.Messages.aby4uZEGiL().Split('*');
+					messageLines = MessageCatalog.Messages.InvalidStreamsMessage().Split('*');
 					GlobalsMod.LastError = ErrorMessage.InvalidAudioVideoStreams;
 					failed = true;
 					return false;
@@ -559,7 +559,7 @@ namespace TestEngine
 				{
 					profile = "1 or 1ss";
 				}
-				messageLines = System.String.Format(System.Globalization.CultureInfo.InvariantCulture, MessageCatalog.Messages.hxnUCFHZL1(), profile).Split('*');
+				messageLines = System.String.Format(System.Globalization.CultureInfo.InvariantCulture, MessageCatalog.Messages.MpegProfileNotSupportedMessage(), profile).Split('*');
 				GlobalsMod.LastError = ErrorMessage.UnsupportedVideoCodec;
 				failed = true;
 				// Every path returns false; callers must read the failed flag, not the return

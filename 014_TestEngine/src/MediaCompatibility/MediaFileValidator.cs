@@ -342,7 +342,7 @@ namespace MediaCompatibility
 						// The formatted text must contain a '*'. The part before it becomes the
 						// note and the part after it the reason; without one, messages[1] throws
 						// into the catch and the result stays false.
-						string[] messages = string.Format(CultureInfo.InvariantCulture, Messages.H6TOwqBu5R(), formatName, RuntimeHelpers.GetObjectValue(GlobalsMod.ErrorArguments[0]), ResourceStrings.ibDlAA8CF5(3220)).Split(new char[]
+						string[] messages = string.Format(CultureInfo.InvariantCulture, Messages.FormatNotSupported(), formatName, RuntimeHelpers.GetObjectValue(GlobalsMod.ErrorArguments[0]), ResourceStrings.ibDlAA8CF5(3220)).Split(new char[]
 						{
 							'*'
 						});
@@ -748,12 +748,12 @@ namespace MediaCompatibility
 		/// </summary>
 		private void ShowAudioServiceError()
 		{
-			string[] messages = string.Format(CultureInfo.InvariantCulture, Messages.vuHU4Gwu3B(), ResourceStrings.ibDlAA8CF5(3220)).Split(new char[]
+			string[] messages = string.Format(CultureInfo.InvariantCulture, Messages.AudioServiceStoppedMessage(), ResourceStrings.ibDlAA8CF5(3220)).Split(new char[]
 			{
 				'*'
 			});
 			GlobalsMod.LastError = GlobalsMod.ErrorMessage.NoAudioServiceRunning;
-			MoreInfoDialog.lnklblSolution.Text = Messages.ADd4igNIUH();
+			MoreInfoDialog.lnklblSolution.Text = Messages.StartServiceLinkText;
 			MoreInfoDialog.pnlLinkContainer.Visible = true;
 			GlobalsMod.ErrorArguments[1] = messages[0];
 			GlobalsMod.ErrorArguments[2] = messages[1];
@@ -768,7 +768,7 @@ namespace MediaCompatibility
 			string[] messages;
 			if (!File.Exists(_filePath))
 			{
-				messages = Messages.RkR47XZSZc().Split(new char[]
+				messages = Messages.FileNotFoundMessage().Split(new char[]
 				{
 					'*'
 				});
@@ -787,7 +787,7 @@ namespace MediaCompatibility
 					DriveInfo driveInfo = new DriveInfo(Path.GetPathRoot(_filePath));
 					if (driveInfo.DriveType == DriveType.Removable)
 					{
-						messages = Messages.B4aU6LAoSG().Split(new char[]
+						messages = Messages.RemovableDriveMessage().Split(new char[]
 						{
 							'*'
 						});
@@ -806,7 +806,7 @@ namespace MediaCompatibility
 							{
 								if (IsCddaTrack())
 								{
-									messages = Messages.UTBWSvFc4U().Split(new char[]
+									messages = Messages.CddaLoadRedirectMessage().Split(new char[]
 									{
 										'*'
 									});
@@ -815,7 +815,7 @@ namespace MediaCompatibility
 									GlobalsMod.ErrorArguments[2] = messages[1];
 									return 2;
 								}
-								messages = Messages.zq7OfOcJn8().Split(new char[]
+								messages = Messages.OpticalDriveMessage().Split(new char[]
 								{
 									'*'
 								});
@@ -826,7 +826,7 @@ namespace MediaCompatibility
 							}
 							else
 							{
-								messages = Messages.zq7OfOcJn8().Split(new char[]
+								messages = Messages.OpticalDriveMessage().Split(new char[]
 								{
 									'*'
 								});
@@ -842,7 +842,7 @@ namespace MediaCompatibility
 							{
 								if (IsDvdVideoDisc())
 								{
-									messages = Messages.RMPWix3LNu().Split(new char[]
+									messages = Messages.DvdVideoRedirectMessage().Split(new char[]
 									{
 										'*'
 									});
@@ -851,7 +851,7 @@ namespace MediaCompatibility
 									GlobalsMod.ErrorArguments[2] = messages[1];
 									return 2;
 								}
-								messages = Messages.zq7OfOcJn8().Split(new char[]
+								messages = Messages.OpticalDriveMessage().Split(new char[]
 								{
 									'*'
 								});
@@ -862,7 +862,7 @@ namespace MediaCompatibility
 							}
 							else
 							{
-								messages = Messages.zq7OfOcJn8().Split(new char[]
+								messages = Messages.OpticalDriveMessage().Split(new char[]
 								{
 									'*'
 								});
@@ -874,7 +874,7 @@ namespace MediaCompatibility
 						}
 						else
 						{
-							messages = Messages.zq7OfOcJn8().Split(new char[]
+							messages = Messages.OpticalDriveMessage().Split(new char[]
 							{
 								'*'
 							});
@@ -906,7 +906,7 @@ namespace MediaCompatibility
 				// A name of exactly 107 characters passes, and 108 fails.
 				if (Path.GetFileName(_filePath).Length > 107)
 				{
-					string[] messages = Messages.kTa4PZv4q7().Split(new char[]
+					string[] messages = Messages.NameLengthDapMessage().Split(new char[]
 					{
 						'*'
 					});
@@ -927,7 +927,7 @@ namespace MediaCompatibility
 				{
 					return 1;
 				}
-				string[] messages = Messages.AGh4xDsQVk().Split(new char[]
+				string[] messages = Messages.NameLengthMessage().Split(new char[]
 				{
 					'*'
 				});
@@ -952,7 +952,7 @@ namespace MediaCompatibility
 			{
 				return 1;
 			}
-			string[] messages = Messages.o514ldCOB6().Split(new char[]
+			string[] messages = Messages.EmptyFileMessage().Split(new char[]
 			{
 				'*'
 			});
@@ -979,7 +979,7 @@ namespace MediaCompatibility
 			catch (UnauthorizedAccessException ex)
 			{
 				ProjectData.SetProjectError(ex);
-				string[] messages = Messages.xoaWvLTiu8().Split(new char[]
+				string[] messages = Messages.AccessDeniedMessage().Split(new char[]
 				{
 					'*'
 				});
@@ -993,7 +993,7 @@ namespace MediaCompatibility
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				string[] messages = Messages.xoaWvLTiu8().Split(new char[]
+				string[] messages = Messages.AccessDeniedMessage().Split(new char[]
 				{
 					'*'
 				});
@@ -1046,11 +1046,11 @@ namespace MediaCompatibility
 					moreInfoForm.btnRetry.Visible = true;
 					if (GlobalsMod.LastError == GlobalsMod.ErrorMessage.Mpeg43GPFoundWithError)
 					{
-						moreInfoForm.btnRetry.Text = Messages.q674TPPAkU();
+						moreInfoForm.btnRetry.Text = Messages.CheckAgainCaption();
 					}
 					else
 					{
-						moreInfoForm.btnRetry.Text = Messages.tUq4EYnxlJ();
+						moreInfoForm.btnRetry.Text = Messages.Retry;
 					}
 					AdjustRetryButtonWidth();
 					// Continue is offered only when the file renders with a non-negative result
@@ -1060,19 +1060,19 @@ namespace MediaCompatibility
 					{
 						if (GlobalsMod.sOjFRFpvl2)
 						{
-							moreInfoForm.btnContinue.Text = Messages.EvR4bSKPCV();
+							moreInfoForm.btnContinue.Text = Messages.OkCaption();
 							continueAllowed = false;
 						}
 						else
 						{
-							moreInfoForm.btnContinue.Text = Messages.zaA4NwyZ4d();
+							moreInfoForm.btnContinue.Text = Messages.Continue;
 							continueAllowed = true;
 						}
 						forceDialog = false;
 					}
 					else
 					{
-						moreInfoForm.btnContinue.Text = Messages.EvR4bSKPCV();
+						moreInfoForm.btnContinue.Text = Messages.OkCaption();
 						continueAllowed = false;
 						forceDialog = true;
 					}
@@ -1089,7 +1089,7 @@ namespace MediaCompatibility
 						showCheckbox = false;
 						moreInfoForm.Height -= moreInfoForm.pnlCheckbox.Height;
 					}
-					moreInfoForm.lnklblSolution.Text = string.Format(CultureInfo.InvariantCulture, Messages.lM84HN86E2(), new object[]
+					moreInfoForm.lnklblSolution.Text = string.Format(CultureInfo.InvariantCulture, Messages.DwnldAppLinkText1, new object[]
 					{
 						ResourceStrings.ibDlAA8CF5(7588)
 					});
@@ -1103,13 +1103,13 @@ namespace MediaCompatibility
 					// reason stays hidden even when the file does not render.
 					if (GlobalsMod.IsFileRenders(_filePath) >= 0 & (GlobalsMod.IsDirectShowUsed | GlobalsMod.IsMediaInfoLoaded & GlobalsMod.IsDecoderReset & GlobalsMod.IsMpegRecommended))
 					{
-						moreInfoForm.btnContinue.Text = Messages.zaA4NwyZ4d();
+						moreInfoForm.btnContinue.Text = Messages.Continue;
 						continueAllowed = true;
 						forceDialog = false;
 					}
 					else
 					{
-						moreInfoForm.btnContinue.Text = Messages.EvR4bSKPCV();
+						moreInfoForm.btnContinue.Text = Messages.OkCaption();
 						continueAllowed = false;
 						forceDialog = false;
 					}
@@ -1124,7 +1124,7 @@ namespace MediaCompatibility
 						showCheckbox = false;
 						moreInfoForm.Height -= moreInfoForm.pnlCheckbox.Height;
 					}
-					moreInfoForm.lnklblSolution.Text = string.Format(CultureInfo.InvariantCulture, Messages.lM84HN86E2(), new object[]
+					moreInfoForm.lnklblSolution.Text = string.Format(CultureInfo.InvariantCulture, Messages.DwnldAppLinkText1, new object[]
 					{
 						ResourceStrings.ibDlAA8CF5(7628)
 					});
@@ -1138,14 +1138,14 @@ namespace MediaCompatibility
 					{
 						if (GlobalsMod.LastError == GlobalsMod.ErrorMessage.SonyFormatFoundWithError)
 						{
-							moreInfoForm.btnRetry.Text = Messages.q674TPPAkU();
-							moreInfoForm.btnContinue.Text = Messages.EvR4bSKPCV();
+							moreInfoForm.btnRetry.Text = Messages.CheckAgainCaption();
+							moreInfoForm.btnContinue.Text = Messages.OkCaption();
 							continueAllowed = false;
 						}
 						else
 						{
-							moreInfoForm.btnRetry.Text = Messages.tUq4EYnxlJ();
-							moreInfoForm.btnContinue.Text = Messages.zaA4NwyZ4d();
+							moreInfoForm.btnRetry.Text = Messages.Retry;
+							moreInfoForm.btnContinue.Text = Messages.Continue;
 							continueAllowed = true;
 						}
 						AdjustRetryButtonWidth();
@@ -1153,20 +1153,20 @@ namespace MediaCompatibility
 					}
 					else
 					{
-						moreInfoForm.btnContinue.Text = Messages.EvR4bSKPCV();
+						moreInfoForm.btnContinue.Text = Messages.OkCaption();
 						if (GlobalsMod.LastError == GlobalsMod.ErrorMessage.SonyFormatFoundWithError)
 						{
-							moreInfoForm.btnRetry.Text = Messages.q674TPPAkU();
-							moreInfoForm.btnContinue.Text = Messages.EvR4bSKPCV();
+							moreInfoForm.btnRetry.Text = Messages.CheckAgainCaption();
+							moreInfoForm.btnContinue.Text = Messages.OkCaption();
 							continueAllowed = false;
 						}
 						else
 						{
-							moreInfoForm.btnRetry.Text = Messages.tUq4EYnxlJ();
-							moreInfoForm.btnContinue.Text = Messages.EvR4bSKPCV();
+							moreInfoForm.btnRetry.Text = Messages.Retry;
+							moreInfoForm.btnContinue.Text = Messages.OkCaption();
 							continueAllowed = true;
 						}
-						moreInfoForm.lnklblSolution.Text = string.Format(CultureInfo.InvariantCulture, Messages.lM84HN86E2(), new object[]
+						moreInfoForm.lnklblSolution.Text = string.Format(CultureInfo.InvariantCulture, Messages.DwnldAppLinkText1, new object[]
 						{
 							ResourceStrings.ibDlAA8CF5(7664)
 						});
@@ -1258,11 +1258,11 @@ namespace MediaCompatibility
 			{
 				// The caption comparison lets an OK press count as continue whenever the button
 				// shows the continue text, even if continueAllowed is false.
-				if (continueAllowed | string.Compare(MoreInfoDialog.btnContinue.Text, Messages.zaA4NwyZ4d(), true, CultureInfo.InvariantCulture) == 0)
+				if (continueAllowed | string.Compare(MoreInfoDialog.btnContinue.Text, Messages.Continue, true, CultureInfo.InvariantCulture) == 0)
 				{
 					result = 3;
 				}
-				else if (GlobalsMod.LastError == GlobalsMod.ErrorMessage.NoAudioServiceRunning && string.Compare(MoreInfoDialog.btnContinue.Text, Messages.uVn4KcXFn7(), true, CultureInfo.InvariantCulture) == 0)
+				else if (GlobalsMod.LastError == GlobalsMod.ErrorMessage.NoAudioServiceRunning && string.Compare(MoreInfoDialog.btnContinue.Text, Messages.ContinueText, true, CultureInfo.InvariantCulture) == 0)
 				{
 					result = 4;
 				}
@@ -1303,11 +1303,11 @@ namespace MediaCompatibility
 		private void ConfigureAudioServiceDialog(ref bool forceDialog, ref bool showCheckbox)
 		{
 			MoreInfoForm moreInfoForm = MoreInfoDialog;
-			moreInfoForm.btnContinue.Text = Messages.EvR4bSKPCV();
+			moreInfoForm.btnContinue.Text = Messages.OkCaption();
 			moreInfoForm.pnlLinkContainer.Visible = false;
 			moreInfoForm.Height = checked(moreInfoForm.Height - moreInfoForm.pnlLinkContainer.Height);
 			moreInfoForm.btnRetry.Visible = false;
-			if (MoreInfoDialog.lnklblSolution.Text.Contains(Messages.ADd4igNIUH()))
+			if (MoreInfoDialog.lnklblSolution.Text.Contains(Messages.StartServiceLinkText))
 			{
 				moreInfoForm.pnlLinkContainer.Visible = true;
 				moreInfoForm.Height = checked(moreInfoForm.Height + moreInfoForm.pnlLinkContainer.Height);
@@ -1352,7 +1352,7 @@ namespace MediaCompatibility
 				{
 					if (renderResult != 262722)
 					{
-						moreInfoForm.btnContinue.Text = Messages.EvR4bSKPCV();
+						moreInfoForm.btnContinue.Text = Messages.OkCaption();
 						continueAllowed = false;
 						// Hidden here, but the TELVOZO block below shows the check box again for
 						// other products.
@@ -1362,7 +1362,7 @@ namespace MediaCompatibility
 					}
 					else
 					{
-						string[] messages = string.Format(CultureInfo.InvariantCulture, Messages.FcL4J6b7hR(), new object[]
+						string[] messages = string.Format(CultureInfo.InvariantCulture, Messages.PartialRenderingMessage(), new object[]
 						{
 							RuntimeHelpers.GetObjectValue(GlobalsMod.ErrorArguments[0])
 						}).Split(new char[]
@@ -1378,14 +1378,14 @@ namespace MediaCompatibility
 						((RichTextBox)MoreInfoDialog.rtbxMoreInfoNote).Text = Conversions.ToString(GlobalsMod.ErrorArguments[1]);
 						MoreInfoDialog.Text = Conversions.ToString(GlobalsMod.ErrorArguments[0]);
 						MoreInfoDialog.lblReasonToShow.Text = Conversions.ToString(GlobalsMod.ErrorArguments[2]);
-						moreInfoForm.btnContinue.Text = Messages.zaA4NwyZ4d();
+						moreInfoForm.btnContinue.Text = Messages.Continue;
 						continueAllowed = true;
 						forceDialog = true;
 					}
 				}
 				else
 				{
-					moreInfoForm.btnContinue.Text = Messages.EvR4bSKPCV();
+					moreInfoForm.btnContinue.Text = Messages.OkCaption();
 					continueAllowed = false;
 					forceDialog = true;
 				}
@@ -1400,7 +1400,7 @@ namespace MediaCompatibility
 					showCheckbox = false;
 					moreInfoForm.Height -= moreInfoForm.pnlCheckbox.Height;
 				}
-				moreInfoForm.lnklblSolution.Text = string.Format(CultureInfo.InvariantCulture, Messages.lM84HN86E2(), new object[]
+				moreInfoForm.lnklblSolution.Text = string.Format(CultureInfo.InvariantCulture, Messages.DwnldAppLinkText1, new object[]
 				{
 					ResourceStrings.ibDlAA8CF5(7988)
 				});
@@ -1416,12 +1416,12 @@ namespace MediaCompatibility
 		{
 			if (Operators.CompareString(GlobalsMod.ProductTitle, ResourceStrings.ibDlAA8CF5(8020), false) != 0 && ((RichTextBox)MoreInfoDialog.rtbxMoreInfoNote).Text.Contains(ResourceStrings.ibDlAA8CF5(8032)))
 			{
-				MoreInfoDialog.lnklblSolution.Text = Messages.sEx4w70HlY();
+				MoreInfoDialog.lnklblSolution.Text = Messages.DownloadDmcpLinkText();
 			}
 			MoreInfoForm moreInfoForm = MoreInfoDialog;
-			moreInfoForm.btnContinue.Text = Messages.EvR4bSKPCV();
+			moreInfoForm.btnContinue.Text = Messages.OkCaption();
 			moreInfoForm.btnRetry.Visible = false;
-			if (string.Compare(MoreInfoDialog.lnklblSolution.Text, Messages.sEx4w70HlY(), StringComparison.OrdinalIgnoreCase) == 0)
+			if (string.Compare(MoreInfoDialog.lnklblSolution.Text, Messages.DownloadDmcpLinkText(), StringComparison.OrdinalIgnoreCase) == 0)
 			{
 				moreInfoForm.pnlLinkContainer.Visible = true;
 				moreInfoForm.lnklblSolution.Visible = true;
@@ -1486,7 +1486,7 @@ namespace MediaCompatibility
 				GlobalsMod.WriteIntoLog(ResourceStrings.ibDlAA8CF5(8076) + duration.ToString(CultureInfo.InvariantCulture));
 				if (string.Compare(Path.GetExtension(_filePath), ResourceStrings.ibDlAA8CF5(8136), StringComparison.OrdinalIgnoreCase) != 0 && string.Compare(Path.GetExtension(_filePath), ResourceStrings.ibDlAA8CF5(8148), StringComparison.OrdinalIgnoreCase) != 0 && string.Compare(Path.GetExtension(_filePath), ResourceStrings.ibDlAA8CF5(7410), StringComparison.OrdinalIgnoreCase) != 0 && string.Compare(Path.GetExtension(_filePath), ResourceStrings.ibDlAA8CF5(2734), StringComparison.OrdinalIgnoreCase) != 0)
 				{
-					messages = string.Format(CultureInfo.InvariantCulture, Messages.OeU4WTUegf(), RuntimeHelpers.GetObjectValue(GlobalsMod.ErrorArguments[0])).Split(new char[]
+					messages = string.Format(CultureInfo.InvariantCulture, Messages.ShorterThanOneSecondMessage(), RuntimeHelpers.GetObjectValue(GlobalsMod.ErrorArguments[0])).Split(new char[]
 					{
 						'*'
 					});
@@ -1521,7 +1521,7 @@ namespace MediaCompatibility
 					}));
 					if (string.Compare(osName, ResourceStrings.ibDlAA8CF5(1088), StringComparison.OrdinalIgnoreCase) == 0 & !IsTvPackInstalled())
 					{
-						messages = string.Format(CultureInfo.InvariantCulture, Messages.U94UgrVMs8(), new object[]
+						messages = string.Format(CultureInfo.InvariantCulture, Messages.WtvTvPackMissingMessage(), new object[]
 						{
 							osName
 						}).Split(new char[]
@@ -1536,7 +1536,7 @@ namespace MediaCompatibility
 					}
 					if (string.Compare(osName, ResourceStrings.ibDlAA8CF5(8212), StringComparison.OrdinalIgnoreCase) != 0 & string.Compare(osName, ResourceStrings.ibDlAA8CF5(1088), StringComparison.OrdinalIgnoreCase) != 0)
 					{
-						messages = string.Format(CultureInfo.InvariantCulture, Messages.e3G48IslI7(), new object[]
+						messages = string.Format(CultureInfo.InvariantCulture, Messages.WtvOsMessage(), new object[]
 						{
 							osName
 						}).Split(new char[]
@@ -1560,7 +1560,7 @@ namespace MediaCompatibility
 			// Fails only when the extension matches and the TIVO bit is set in a non-empty mask.
 			if (string.Compare(Path.GetExtension(_filePath), ResourceStrings.ibDlAA8CF5(8234), StringComparison.OrdinalIgnoreCase) == 0 && _unsupportedFormats != GlobalsMod.MediaFileFormats.None && (_unsupportedFormats & GlobalsMod.MediaFileFormats.TIVO) == GlobalsMod.MediaFileFormats.TIVO)
 			{
-				messages = Messages.FxpOCPTydr().Split(new char[]
+				messages = Messages.FileNotSupportedMessage().Split(new char[]
 				{
 					'*'
 				});
@@ -1604,7 +1604,7 @@ namespace MediaCompatibility
 					// A non-empty audio protection field fails as DRM before any decoder test.
 					if (!string.IsNullOrEmpty(audioProtection))
 					{
-						messages = Messages.PFhU7VeP59().Split(new char[]
+						messages = Messages.ProtectedMp4Message().Split(new char[]
 						{
 							'*'
 						});
@@ -1637,7 +1637,7 @@ namespace MediaCompatibility
 						// continue for this error, and ShowMoreInfoForm clears the flag once the
 						// dialog closes.
 						GlobalsMod.sOjFRFpvl2 = true;
-						messages = string.Format(CultureInfo.InvariantCulture, Messages.Bo2Uv0PiDC(), new object[]
+						messages = string.Format(CultureInfo.InvariantCulture, Messages.Mpeg4DecoderFailedMessage(), new object[]
 						{
 							RuntimeHelpers.GetObjectValue(GlobalsMod.ErrorArguments[0])
 						}).Split(new char[]
@@ -1654,7 +1654,7 @@ namespace MediaCompatibility
 					// missing audio hardware.
 					if (GlobalsMod.DecoderFailed)
 					{
-						messages = string.Format(CultureInfo.InvariantCulture, Messages.yVmUWkpNba(), new object[]
+						messages = string.Format(CultureInfo.InvariantCulture, Messages.NoAudioHardwareMessage(), new object[]
 						{
 							ResourceStrings.ibDlAA8CF5(3220)
 						}).Split(new char[]
@@ -1662,7 +1662,7 @@ namespace MediaCompatibility
 							'*'
 						});
 						GlobalsMod.LastError = GlobalsMod.ErrorMessage.NoAudioHardware;
-						MoreInfoDialog.lnklblSolution.Text = Messages.sEx4w70HlY();
+						MoreInfoDialog.lnklblSolution.Text = Messages.DownloadDmcpLinkText();
 						MoreInfoDialog.pnlLinkContainer.Visible = true;
 						GlobalsMod.ErrorArguments[1] = messages[0];
 						GlobalsMod.ErrorArguments[2] = messages[1];
@@ -1674,7 +1674,7 @@ namespace MediaCompatibility
 				}
 				else
 				{
-					messages = string.Format(CultureInfo.InvariantCulture, Messages.c5SUuOMssC(), new object[]
+					messages = string.Format(CultureInfo.InvariantCulture, Messages.Mpeg4DecoderMissingMessage(), new object[]
 					{
 						RuntimeHelpers.GetObjectValue(GlobalsMod.ErrorArguments[0])
 					}).Split(new char[]
@@ -1754,7 +1754,7 @@ namespace MediaCompatibility
 								ResourceStrings.ibDlAA8CF5(6814)
 							}));
 						}
-						messages = string.Format(CultureInfo.InvariantCulture, Messages.J4Z4aHlhSx(), new object[0]).Split(new char[]
+						messages = string.Format(CultureInfo.InvariantCulture, Messages.Mpeg2DecoderMissingMessage(), new object[0]).Split(new char[]
 						{
 							'*'
 						});
@@ -1768,7 +1768,7 @@ namespace MediaCompatibility
 						handled = true;
 						return 2;
 					}
-					messages = Messages.gRJ43BwWn5().Split(new char[]
+					messages = Messages.DirectXMessage().Split(new char[]
 					{
 						'*'
 					});
@@ -1785,7 +1785,7 @@ namespace MediaCompatibility
 					{
 						osName.ToLower(CultureInfo.InvariantCulture)
 					}) + ResourceStrings.ibDlAA8CF5(3220));
-					messages = string.Format(CultureInfo.InvariantCulture, Messages.vNH44PiURb(), new object[]
+					messages = string.Format(CultureInfo.InvariantCulture, Messages.DvrmsOsMessage(), new object[]
 					{
 						osName
 					}).Split(new char[]
@@ -1805,14 +1805,14 @@ namespace MediaCompatibility
 				// passes.
 				if (!GlobalsMod.AllowFallbackProbe && IsDrmProtected(_filePath, 0))
 				{
-					messages = Messages.mLDUPEJylZ().Split(new char[]
+					messages = Messages.ProtectedAsfMessage().Split(new char[]
 					{
 						'*'
 					});
 					GlobalsMod.LastError = GlobalsMod.ErrorMessage.ProtectedWithDRMASF;
 					GlobalsMod.ErrorArguments[1] = messages[0];
 					GlobalsMod.ErrorArguments[2] = messages[1];
-					MoreInfoDialog.lnklblSolution.Text = Messages.sEx4w70HlY();
+					MoreInfoDialog.lnklblSolution.Text = Messages.DownloadDmcpLinkText();
 					MoreInfoDialog.pnlLinkContainer.Visible = true;
 					handled = true;
 					return 2;
@@ -1836,7 +1836,7 @@ namespace MediaCompatibility
 				// same text.
 				if (error.Message.Contains(ResourceStrings.ibDlAA8CF5(9260)))
 				{
-					messages = string.Format(CultureInfo.InvariantCulture, Messages.J4Z4aHlhSx(), new object[]
+					messages = string.Format(CultureInfo.InvariantCulture, Messages.Mpeg2DecoderMissingMessage(), new object[]
 					{
 						RuntimeHelpers.GetObjectValue(GlobalsMod.ErrorArguments[0])
 					}).Split(new char[]
@@ -1851,7 +1851,7 @@ namespace MediaCompatibility
 				}
 				if (Operators.CompareString(error.Message, ResourceStrings.ibDlAA8CF5(9300), false) == 0)
 				{
-					messages = Messages.J4Z4aHlhSx().Split(new char[]
+					messages = Messages.Mpeg2DecoderMissingMessage().Split(new char[]
 					{
 						'*'
 					});
@@ -1863,7 +1863,7 @@ namespace MediaCompatibility
 				}
 				if (Operators.CompareString(error.Message, ResourceStrings.ibDlAA8CF5(9348), false) == 0)
 				{
-					messages = string.Format(CultureInfo.InvariantCulture, Messages.c5SUuOMssC(), new object[]
+					messages = string.Format(CultureInfo.InvariantCulture, Messages.Mpeg4DecoderMissingMessage(), new object[]
 					{
 						RuntimeHelpers.GetObjectValue(GlobalsMod.ErrorArguments[0])
 					}).Split(new char[]
@@ -1880,12 +1880,12 @@ namespace MediaCompatibility
 				{
 					if (GlobalsMod.TestForApp != ProductName.DMCP)
 					{
-						MoreInfoDialog.lnklblSolution.Text = Messages.sEx4w70HlY();
+						MoreInfoDialog.lnklblSolution.Text = Messages.DownloadDmcpLinkText();
 						MoreInfoDialog.pnlLinkContainer.Visible = true;
 					}
 					if (GlobalsMod.HasFormatError)
 					{
-						messages = Messages.h1mUEphdIe().Split(new char[]
+						messages = Messages.UnsupportedFileFormatMessage().Split(new char[]
 						{
 							'*'
 						});
@@ -1893,7 +1893,7 @@ namespace MediaCompatibility
 					}
 					else
 					{
-						messages = Messages.NPCO6TYMHl().Split(new char[]
+						messages = Messages.DamagedFileMessage().Split(new char[]
 						{
 							'*'
 						});
@@ -1901,16 +1901,16 @@ namespace MediaCompatibility
 					}
 					// The note gets a separator and a second message appended after the first
 					// half.
-					GlobalsMod.ErrorArguments[1] = messages[0] + ResourceStrings.ibDlAA8CF5(9450) + Messages.VRu4eU7WUH();
+					GlobalsMod.ErrorArguments[1] = messages[0] + ResourceStrings.ibDlAA8CF5(9450) + Messages.InstallDecoderHint();
 					GlobalsMod.ErrorArguments[2] = string.Empty + messages[1];
 					handled = true;
 					return 2;
 				}
 				if (error.Message.Contains(ResourceStrings.ibDlAA8CF5(2980)))
 				{
-					MoreInfoDialog.lnklblSolution.Text = Messages.sEx4w70HlY();
+					MoreInfoDialog.lnklblSolution.Text = Messages.DownloadDmcpLinkText();
 					MoreInfoDialog.pnlLinkContainer.Visible = true;
-					messages = string.Format(CultureInfo.InvariantCulture, Messages.yVmUWkpNba(), new object[]
+					messages = string.Format(CultureInfo.InvariantCulture, Messages.NoAudioHardwareMessage(), new object[]
 					{
 						ResourceStrings.ibDlAA8CF5(3220)
 					}).Split(new char[]
@@ -1940,7 +1940,7 @@ namespace MediaCompatibility
 					// whichever one is present, or a codec-free message when both are empty.
 					if (!string.IsNullOrEmpty(videoCodec) && !string.IsNullOrEmpty(videoFormat))
 					{
-						messages = string.Format(CultureInfo.InvariantCulture, Messages.Kk9Uwk7qQK(), new object[]
+						messages = string.Format(CultureInfo.InvariantCulture, Messages.VideoFormatNotRenderedMessage(), new object[]
 						{
 							string.Format(CultureInfo.InvariantCulture, ResourceStrings.ibDlAA8CF5(9462), new object[]
 							{
@@ -1955,7 +1955,7 @@ namespace MediaCompatibility
 					}
 					else if (!string.IsNullOrEmpty(videoCodec) & string.IsNullOrEmpty(videoFormat))
 					{
-						messages = string.Format(CultureInfo.InvariantCulture, Messages.Kk9Uwk7qQK(), new object[]
+						messages = string.Format(CultureInfo.InvariantCulture, Messages.VideoFormatNotRenderedMessage(), new object[]
 						{
 							videoCodec,
 							ResourceStrings.ibDlAA8CF5(3220)
@@ -1966,7 +1966,7 @@ namespace MediaCompatibility
 					}
 					else if (string.IsNullOrEmpty(videoCodec) & !string.IsNullOrEmpty(videoFormat))
 					{
-						messages = string.Format(CultureInfo.InvariantCulture, Messages.Kk9Uwk7qQK(), new object[]
+						messages = string.Format(CultureInfo.InvariantCulture, Messages.VideoFormatNotRenderedMessage(), new object[]
 						{
 							videoFormat,
 							ResourceStrings.ibDlAA8CF5(3220)
@@ -1977,7 +1977,7 @@ namespace MediaCompatibility
 					}
 					else
 					{
-						messages = string.Format(CultureInfo.InvariantCulture, Messages.n11URl3ZnK(), new object[]
+						messages = string.Format(CultureInfo.InvariantCulture, Messages.VideoNotRenderedMessage(), new object[]
 						{
 							ResourceStrings.ibDlAA8CF5(3220)
 						}).Split(new char[]
@@ -1985,7 +1985,7 @@ namespace MediaCompatibility
 							'*'
 						});
 					}
-					MoreInfoDialog.lnklblSolution.Text = Messages.sEx4w70HlY();
+					MoreInfoDialog.lnklblSolution.Text = Messages.DownloadDmcpLinkText();
 					MoreInfoDialog.pnlLinkContainer.Visible = true;
 				}
 				else if (GlobalsMod.LastError == GlobalsMod.ErrorMessage.AudioNotRendered)
@@ -1994,7 +1994,7 @@ namespace MediaCompatibility
 					string audioFormat = GlobalsMod.CheckAudioFormatNameMediaInfo();
 					if (!string.IsNullOrEmpty(audioCodec) && !string.IsNullOrEmpty(audioFormat))
 					{
-						messages = string.Format(CultureInfo.InvariantCulture, Messages.SYrW7rGXMG(), new object[]
+						messages = string.Format(CultureInfo.InvariantCulture, Messages.AudioFormatNotRenderedMessage(), new object[]
 						{
 							string.Format(CultureInfo.InvariantCulture, ResourceStrings.ibDlAA8CF5(9462), new object[]
 							{
@@ -2009,7 +2009,7 @@ namespace MediaCompatibility
 					}
 					else if (!string.IsNullOrEmpty(audioCodec) & string.IsNullOrEmpty(audioFormat))
 					{
-						messages = string.Format(CultureInfo.InvariantCulture, Messages.SYrW7rGXMG(), new object[]
+						messages = string.Format(CultureInfo.InvariantCulture, Messages.AudioFormatNotRenderedMessage(), new object[]
 						{
 							audioCodec,
 							ResourceStrings.ibDlAA8CF5(3220)
@@ -2020,7 +2020,7 @@ namespace MediaCompatibility
 					}
 					else if (string.IsNullOrEmpty(audioCodec) & !string.IsNullOrEmpty(audioFormat))
 					{
-						messages = string.Format(CultureInfo.InvariantCulture, Messages.SYrW7rGXMG(), new object[]
+						messages = string.Format(CultureInfo.InvariantCulture, Messages.AudioFormatNotRenderedMessage(), new object[]
 						{
 							audioFormat,
 							ResourceStrings.ibDlAA8CF5(3220)
@@ -2031,7 +2031,7 @@ namespace MediaCompatibility
 					}
 					else
 					{
-						messages = string.Format(CultureInfo.InvariantCulture, Messages.UjRWtHjrWZ(), new object[]
+						messages = string.Format(CultureInfo.InvariantCulture, Messages.AudioNotRenderedMessage(), new object[]
 						{
 							ResourceStrings.ibDlAA8CF5(3220)
 						}).Split(new char[]
@@ -2039,12 +2039,12 @@ namespace MediaCompatibility
 							'*'
 						});
 					}
-					MoreInfoDialog.lnklblSolution.Text = Messages.sEx4w70HlY();
+					MoreInfoDialog.lnklblSolution.Text = Messages.DownloadDmcpLinkText();
 					MoreInfoDialog.pnlLinkContainer.Visible = true;
 				}
 				else if (GlobalsMod.HasFormatError)
 				{
-					messages = Messages.h1mUEphdIe().Split(new char[]
+					messages = Messages.UnsupportedFileFormatMessage().Split(new char[]
 					{
 						'*'
 					});
@@ -2052,7 +2052,7 @@ namespace MediaCompatibility
 				}
 				else
 				{
-					messages = Messages.NPCO6TYMHl().Split(new char[]
+					messages = Messages.DamagedFileMessage().Split(new char[]
 					{
 						'*'
 					});
@@ -2073,7 +2073,7 @@ namespace MediaCompatibility
 					{
 						if (GlobalsMod.TestForApp == ProductName.DMCP)
 						{
-							messages = string.Format(CultureInfo.InvariantCulture, Messages.U94UgrVMs8(), new object[]
+							messages = string.Format(CultureInfo.InvariantCulture, Messages.WtvTvPackMissingMessage(), new object[]
 							{
 								osName
 							}).Split(new char[]
@@ -2086,7 +2086,7 @@ namespace MediaCompatibility
 							handled = true;
 							return 2;
 						}
-						messages = string.Format(CultureInfo.InvariantCulture, Messages.H6TOwqBu5R(), new object[]
+						messages = string.Format(CultureInfo.InvariantCulture, Messages.FormatNotSupported(), new object[]
 						{
 							ResourceStrings.ibDlAA8CF5(9482),
 							RuntimeHelpers.GetObjectValue(GlobalsMod.ErrorArguments[0]),
@@ -2105,7 +2105,7 @@ namespace MediaCompatibility
 					{
 						if (GlobalsMod.TestForApp == ProductName.DMCP)
 						{
-							messages = string.Format(CultureInfo.InvariantCulture, Messages.e3G48IslI7(), new object[]
+							messages = string.Format(CultureInfo.InvariantCulture, Messages.WtvOsMessage(), new object[]
 							{
 								osName
 							}).Split(new char[]
@@ -2118,7 +2118,7 @@ namespace MediaCompatibility
 						}
 						else
 						{
-							messages = string.Format(CultureInfo.InvariantCulture, Messages.H6TOwqBu5R(), new object[]
+							messages = string.Format(CultureInfo.InvariantCulture, Messages.FormatNotSupported(), new object[]
 							{
 								ResourceStrings.ibDlAA8CF5(9482),
 								RuntimeHelpers.GetObjectValue(GlobalsMod.ErrorArguments[0]),
@@ -2138,7 +2138,7 @@ namespace MediaCompatibility
 					// stream message at the end.
 					if (GlobalsMod.TestForApp != ProductName.DMCP)
 					{
-						messages = string.Format(CultureInfo.InvariantCulture, Messages.H6TOwqBu5R(), new object[]
+						messages = string.Format(CultureInfo.InvariantCulture, Messages.FormatNotSupported(), new object[]
 						{
 							ResourceStrings.ibDlAA8CF5(9482),
 							RuntimeHelpers.GetObjectValue(GlobalsMod.ErrorArguments[0]),
@@ -2162,7 +2162,7 @@ namespace MediaCompatibility
 						osName.ToUpperInvariant(),
 						ResourceStrings.ibDlAA8CF5(3220)
 					}));
-					messages = string.Format(CultureInfo.InvariantCulture, Messages.e3G48IslI7(), new object[]
+					messages = string.Format(CultureInfo.InvariantCulture, Messages.WtvOsMessage(), new object[]
 					{
 						osName
 					}).Split(new char[]
@@ -2206,7 +2206,7 @@ namespace MediaCompatibility
 				}
 				if (created & allCreated)
 				{
-					messages = Messages.KQ8UTxqVFq().Split(new char[]
+					messages = Messages.CamcorderNotPlayableMessage().Split(new char[]
 					{
 						'*'
 					});
@@ -2214,7 +2214,7 @@ namespace MediaCompatibility
 				}
 				else
 				{
-					messages = Messages.dgnUKejVoQ().Split(new char[]
+					messages = Messages.CamcorderDecoderMissingMessage().Split(new char[]
 					{
 						'*'
 					});
@@ -2225,7 +2225,7 @@ namespace MediaCompatibility
 				handled = true;
 				return 2;
 			}
-			messages = Messages.aby4uZEGiL().Split(new char[]
+			messages = Messages.InvalidStreamsMessage().Split(new char[]
 			{
 				'*'
 			});
@@ -2245,7 +2245,7 @@ namespace MediaCompatibility
 			handled = false;
 			if (GlobalsMod.TestForApp == ProductName.DMC)
 			{
-				messages = string.Format(CultureInfo.InvariantCulture, Messages.H6TOwqBu5R(), new object[]
+				messages = string.Format(CultureInfo.InvariantCulture, Messages.FormatNotSupported(), new object[]
 				{
 					ResourceStrings.ibDlAA8CF5(9768),
 					RuntimeHelpers.GetObjectValue(GlobalsMod.ErrorArguments[0]),
@@ -2269,7 +2269,7 @@ namespace MediaCompatibility
 			handled = false;
 			if (GlobalsMod.TestForApp == ProductName.DMC)
 			{
-				messages = string.Format(CultureInfo.InvariantCulture, Messages.H6TOwqBu5R(), new object[]
+				messages = string.Format(CultureInfo.InvariantCulture, Messages.FormatNotSupported(), new object[]
 				{
 					ResourceStrings.ibDlAA8CF5(9780),
 					RuntimeHelpers.GetObjectValue(GlobalsMod.ErrorArguments[0]),
@@ -2300,7 +2300,7 @@ namespace MediaCompatibility
 				handled = true;
 				return 1;
 			}
-			messages = string.Format(CultureInfo.InvariantCulture, Messages.J4Z4aHlhSx(), new object[]
+			messages = string.Format(CultureInfo.InvariantCulture, Messages.Mpeg2DecoderMissingMessage(), new object[]
 			{
 				RuntimeHelpers.GetObjectValue(GlobalsMod.ErrorArguments[0])
 			}).Split(new char[]
@@ -2401,7 +2401,7 @@ namespace MediaCompatibility
 						}
 						if (Operators.CompareString(format, ResourceStrings.ibDlAA8CF5(10484), false) == 0)
 						{
-							messages = Messages.th2UHd8RTE().Split(new char[]
+							messages = Messages.UnknownMpegMessage().Split(new char[]
 							{
 								'*'
 							});
@@ -2488,7 +2488,7 @@ namespace MediaCompatibility
 						// Formats not listed pass.
 						return 1;
 					}
-					messages = Messages.i7V42Pn0dx().Split(new char[]
+					messages = Messages.DurationUnreadableMessage().Split(new char[]
 					{
 						'*'
 					});
@@ -2523,7 +2523,7 @@ namespace MediaCompatibility
 				// the format-error flag.
 				if (GlobalsMod.HasFormatError)
 				{
-					messages = Messages.h1mUEphdIe().Split(new char[]
+					messages = Messages.UnsupportedFileFormatMessage().Split(new char[]
 					{
 						'*'
 					});
@@ -2531,7 +2531,7 @@ namespace MediaCompatibility
 				}
 				else
 				{
-					messages = Messages.NPCO6TYMHl().Split(new char[]
+					messages = Messages.DamagedFileMessage().Split(new char[]
 					{
 						'*'
 					});
@@ -2578,7 +2578,7 @@ namespace MediaCompatibility
 				{
 					if (GlobalsMod.TestForApp == ProductName.DMC && Operators.CompareString(format.ToLower(CultureInfo.InvariantCulture), ResourceStrings.ibDlAA8CF5(10462), false) == 0)
 					{
-						messages = string.Format(CultureInfo.InvariantCulture, Messages.H6TOwqBu5R(), new object[]
+						messages = string.Format(CultureInfo.InvariantCulture, Messages.FormatNotSupported(), new object[]
 						{
 							ResourceStrings.ibDlAA8CF5(11504),
 							RuntimeHelpers.GetObjectValue(GlobalsMod.ErrorArguments[0]),
@@ -2614,7 +2614,7 @@ namespace MediaCompatibility
 				{
 					if (GlobalsMod.TestForApp == ProductName.DMC && Operators.CompareString(format.ToLower(CultureInfo.InvariantCulture), ResourceStrings.ibDlAA8CF5(10462), false) == 0)
 					{
-						messages = string.Format(CultureInfo.InvariantCulture, Messages.H6TOwqBu5R(), new object[]
+						messages = string.Format(CultureInfo.InvariantCulture, Messages.FormatNotSupported(), new object[]
 						{
 							ResourceStrings.ibDlAA8CF5(11504),
 							RuntimeHelpers.GetObjectValue(GlobalsMod.ErrorArguments[0]),
@@ -2676,7 +2676,7 @@ namespace MediaCompatibility
 						}
 						if (!decoderMissing & !GlobalsMod.AllowFallbackProbe)
 						{
-							messages = string.Format(CultureInfo.InvariantCulture, Messages.KGoUSJ5XUY(), new object[]
+							messages = string.Format(CultureInfo.InvariantCulture, Messages.RealMediaDecoderFailedMessage(), new object[]
 							{
 								RuntimeHelpers.GetObjectValue(GlobalsMod.ErrorArguments[0])
 							}).Split(new char[]
@@ -2689,7 +2689,7 @@ namespace MediaCompatibility
 						}
 						else
 						{
-							string messageFormat = string.Format(CultureInfo.InvariantCulture, Messages.FvVU8gNnNH(), new object[]
+							string messageFormat = string.Format(CultureInfo.InvariantCulture, Messages.RealMediaDecoderMissingMessage(), new object[]
 							{
 								videoCodec
 							});
@@ -2753,7 +2753,7 @@ namespace MediaCompatibility
 							osName.ToLower(CultureInfo.InvariantCulture),
 							ResourceStrings.ibDlAA8CF5(6814)
 						}));
-						messages = string.Format(CultureInfo.InvariantCulture, Messages.J4Z4aHlhSx(), new object[]
+						messages = string.Format(CultureInfo.InvariantCulture, Messages.Mpeg2DecoderMissingMessage(), new object[]
 						{
 							RuntimeHelpers.GetObjectValue(GlobalsMod.ErrorArguments[0])
 						}).Split(new char[]
@@ -2770,7 +2770,7 @@ namespace MediaCompatibility
 						// so this check cannot be true here.
 						if (GlobalsMod.DecoderFailed)
 						{
-							messages = string.Format(CultureInfo.InvariantCulture, Messages.yVmUWkpNba(), new object[]
+							messages = string.Format(CultureInfo.InvariantCulture, Messages.NoAudioHardwareMessage(), new object[]
 							{
 								ResourceStrings.ibDlAA8CF5(3220)
 							}).Split(new char[]
@@ -2778,7 +2778,7 @@ namespace MediaCompatibility
 								'*'
 							});
 							GlobalsMod.LastError = GlobalsMod.ErrorMessage.NoAudioHardware;
-							MoreInfoDialog.lnklblSolution.Text = Messages.sEx4w70HlY();
+							MoreInfoDialog.lnklblSolution.Text = Messages.DownloadDmcpLinkText();
 							MoreInfoDialog.pnlLinkContainer.Visible = true;
 							GlobalsMod.ErrorArguments[1] = messages[0];
 							GlobalsMod.ErrorArguments[2] = messages[1];
@@ -2851,7 +2851,7 @@ namespace MediaCompatibility
 				catch (Exception ex)
 				{
 					ProjectData.SetProjectError(ex);
-					messages = Messages.yedUiSV8ys().Split(new char[]
+					messages = Messages.DetailsUnreadableMessage().Split(new char[]
 					{
 						'*'
 					});
