@@ -240,7 +240,7 @@ namespace TestEngine
 					string audioCodec = MediaInfoHandle.Get(MediaInfoLib.StreamKind.Audio, 0, MediaInfoLib.Parameters.Codec);
 					if (String.Compare(audioCodec, "wmav2", StringComparison.OrdinalIgnoreCase) == 0 | String.Compare(audioCodec, "wmapro", true, CultureInfo.InvariantCulture) == 0)
 					{
-						dDiFnoliFU = true;
+						HasWmaV2OrProAudio = true;
 					}
 				}
 			}

@@ -317,7 +317,7 @@ namespace TestEngine
         /// <summary>
         /// Set while an MPEG-4 file's decoder probe failed; ShowMoreInfo then offers no continue.
         /// </summary>
-        internal static bool sOjFRFpvl2;
+        internal static bool Mpeg4DecoderFailed;
 
         internal static System.Windows.Forms.Control ParentControl;
 
@@ -450,7 +450,7 @@ namespace TestEngine
         /// <summary>
         /// Set for an ASF file whose audio is WMA v2 or WMA Pro.
         /// </summary>
-        private static bool dDiFnoliFU;
+        private static bool HasWmaV2OrProAudio;
 
         private static int BitRate;
 

@@ -1058,7 +1058,7 @@ namespace MediaCompatibility
 					// user suppressed this reason.
 					if (GlobalsMod.IsFileRenders(_filePath) >= 0 & (GlobalsMod.IsDirectShowUsed | GlobalsMod.IsMediaInfoLoaded & GlobalsMod.IsDecoderReset & GlobalsMod.IsMpegRecommended))
 					{
-						if (GlobalsMod.sOjFRFpvl2)
+						if (GlobalsMod.Mpeg4DecoderFailed)
 						{
 							moreInfoForm.btnContinue.Text = Messages.OkCaption();
 							continueAllowed = false;
@@ -1464,7 +1464,7 @@ namespace MediaCompatibility
 			try
 			{
 				MoreInfoDialog.ShowDialog(GlobalsMod.ParentControl);
-				GlobalsMod.sOjFRFpvl2 = false;
+				GlobalsMod.Mpeg4DecoderFailed = false;
 			}
 			catch (Exception ex)
 			{
@@ -1636,7 +1636,7 @@ namespace MediaCompatibility
 						// Sets a global flag before reporting. ShowMoreInfo then offers no
 						// continue for this error, and ShowMoreInfoForm clears the flag once the
 						// dialog closes.
-						GlobalsMod.sOjFRFpvl2 = true;
+						GlobalsMod.Mpeg4DecoderFailed = true;
 						messages = string.Format(CultureInfo.InvariantCulture, Messages.Mpeg4DecoderFailedMessage(), new object[]
 						{
 							RuntimeHelpers.GetObjectValue(GlobalsMod.ErrorArguments[0])
