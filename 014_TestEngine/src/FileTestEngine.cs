@@ -279,7 +279,7 @@ namespace TestEngine
             this.api = addFileDelegate;
             this.dlgAddFile = new AddFileForm();
 
-            GlobalsMod.TestMode2 = mediaMode;
+            GlobalsMod.MediaMode = mediaMode;
             GlobalsMod.TestMode = fileTypeMode;
             GlobalsMod.TestForApp = testForApp;
 
@@ -547,7 +547,7 @@ namespace TestEngine
                 dlgAddFile.threadSafeSetter.SetCtrlProperty<string>(dlgAddFile.lblFileAddedCount, "Text",
                     string.Format(CultureInfo.InvariantCulture, "Added \'{0}\'\r\nScanned \'{1}\'", _FilesAdded, fileNames.Length));
 
-                if (GlobalsMod.TestMode2 == MediaTestMode.Data)
+                if (GlobalsMod.MediaMode == MediaTestMode.Data)
                 {
                     dlgAddFile.Invoke(new MediaModeHandler(UpdateTable), MediaTestMode.Data);
                 }

@@ -19,11 +19,11 @@ namespace TestEngine
 		public static string CheckVideoCodecFormatFromMediaInfo()
 		{
 			string value = MediaInfoHandle.Get(StreamKind.Video, 0, MediaInfoLib.Parameters.Codec);
-			if (SwfCompressionMode == 2 & string.IsNullOrEmpty(value))
+			if (VideoStreamCount == 2 & string.IsNullOrEmpty(value))
 			{
 				value = MediaInfoHandle.Get(StreamKind.Video, 1, MediaInfoLib.Parameters.Codec);
 			}
-			if (SwfCompressionMode == 3 & string.IsNullOrEmpty(value))
+			if (VideoStreamCount == 3 & string.IsNullOrEmpty(value))
 			{
 				value = MediaInfoHandle.Get(StreamKind.Video, 2, MediaInfoLib.Parameters.Codec);
 			}

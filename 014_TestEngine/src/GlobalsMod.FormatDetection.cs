@@ -63,8 +63,8 @@ namespace TestEngine
             }
 
             // Every file that gets this far is checked against exactly one of RMVB or RealMedia.
-            // AudioCodec must not be null.
-            if (AudioCodec.ToLower(System.Globalization.CultureInfo.InvariantCulture).Contains("real"))
+            // VideoCodec must not be null.
+            if (VideoCodec.ToLower(System.Globalization.CultureInfo.InvariantCulture).Contains("real"))
             {
                 if (!IsFormatAllowed(GlobalsMod.MediaFileFormats.RealMedia_RMVB, "RMVB", sType))
                 {
@@ -277,8 +277,8 @@ namespace TestEngine
 
                     case "AVI":
                         {
-                            // AudioCodec must not be null. A DVSD audio codec marks the AVI as DV.
-                            if (AudioCodec.ToUpperInvariant() == "DVSD")
+                            // VideoCodec must not be null. A DVSD video codec marks the AVI as DV.
+                            if (VideoCodec.ToUpperInvariant() == "DVSD")
                             {
                                 return GlobalsMod.MediaFileFormats.DVAVI;
                             }

@@ -24,12 +24,12 @@ namespace TestEngine
             HasCodec = false;
             HasAudioStream = false;
             DecoderFailed = false;
-            FrameCount = 0;
+            StreamCount = 0;
             Duration = 0.0;
             HasVideo = false;
             AudioStreamFound = false;
             VideoStreamFound = false;
-            BitRate = 0;
+            FrameRate = 0;
             Width2 = 0;
             Height2 = 0;
             VideoCodecName = string.Empty;
@@ -40,13 +40,12 @@ namespace TestEngine
             MediaInfoOpened = false;
             AllowFallbackProbe = false;
             FilePath = filePath;
-            AudioCodec2 = string.Empty;
+            AudioCodec = string.Empty;
             Category = string.Empty;
             ContainerFormat = string.Empty;
-            // HasFormatError starts true and is expected to be cleared only once a later step
-            // confirms the format.
-            HasFormatError = true;
-            AudioCodec = string.Empty;
+            // IsFormatAccepted starts true and is cleared when a later step rejects the format.
+            IsFormatAccepted = true;
+            VideoCodec = string.Empty;
             // ProductTitle is set only for the five listed products; for any other product it
             // keeps the value left from the previous call.
             if (CurrentProduct == ProductName.DMCP)
@@ -217,7 +216,7 @@ namespace TestEngine
 
             // In DirectShow mode, a failed stream check with no fallback and no fatal failure gets
             // a generic error so the caller always receives a reason.
-            if (TestMode2 == MediaTestMode.Directshow)
+            if (MediaMode == MediaTestMode.Directshow)
             {
                 // handled is passed both by value and by ref; the by-value copy holds its state
                 // before the call.
@@ -259,8 +258,8 @@ namespace TestEngine
             {
                 Swf swf = new Swf(filePath);
                 // A compressed SWF is always rejected; an uncompressed one is rejected only in
-                // compression mode 1 when no audio codec was found.
-                if (swf.IsCompressed || SwfCompressionMode == 1 && string.IsNullOrEmpty(AudioCodec))
+                // a file with one video stream when no video codec was found.
+                if (swf.IsCompressed || VideoStreamCount == 1 && string.IsNullOrEmpty(VideoCodec))
                 {
                     error = new Exception(MessageCatalog.Messages.SwfInteractiveContent());
                     LastError = ErrorMessage.SwfInteractiveContentNoCodec;
@@ -357,10 +356,10 @@ namespace TestEngine
                 || string.Compare(Category, StringResources.ResourceStrings.GetString(10196), true, CultureInfo.InvariantCulture) == 0
                 || string.Compare(Category, StringResources.ResourceStrings.GetString(10138), true, CultureInfo.InvariantCulture) == 0)
             {
-                // This branch handles category and audio combinations that are not decided as
+                // This branch handles category and video codec combinations that are not decided as
                 // MPEG-1 below, provided the decoder did not fail; the other combinations fall to
                 // the MPEG-1 permission check.
-                if (!(Operators.CompareString(AudioCodec.ToLower(CultureInfo.InvariantCulture), StringResources.ResourceStrings.GetString(11950), false) == 0
+                if (!(Operators.CompareString(VideoCodec.ToLower(CultureInfo.InvariantCulture), StringResources.ResourceStrings.GetString(11950), false) == 0
                       || Operators.CompareString(Category, StringResources.ResourceStrings.GetString(10078), false) == 0)
                     && !DecoderFailed)
                 {
@@ -374,7 +373,7 @@ namespace TestEngine
 
                     if (CurrentProduct == ProductName.DMC
                         && (Category.ToLower(CultureInfo.InvariantCulture).Contains(StringResources.ResourceStrings.GetString(18722))
-                            || Operators.CompareString(AudioCodec.ToLower(CultureInfo.InvariantCulture), StringResources.ResourceStrings.GetString(10138), false) == 0)
+                            || Operators.CompareString(VideoCodec.ToLower(CultureInfo.InvariantCulture), StringResources.ResourceStrings.GetString(10138), false) == 0)
                         && Operators.CompareString(Path.GetExtension(filePath).TrimStart('.').ToLower(CultureInfo.InvariantCulture),
                             StringResources.ResourceStrings.GetString(18722), false) == 0)
                     {
@@ -391,7 +390,7 @@ namespace TestEngine
                     // its test has no further effect.
                     if (!DecoderFailed
                         && Category.ToLower(CultureInfo.InvariantCulture).Contains(StringResources.ResourceStrings.GetString(10214))
-                        && AudioCodec.ToLower(CultureInfo.InvariantCulture).Contains(StringResources.ResourceStrings.GetString(10138))
+                        && VideoCodec.ToLower(CultureInfo.InvariantCulture).Contains(StringResources.ResourceStrings.GetString(10138))
                         && !IsFormatAllowed(MediaFileFormats.MPEG2, StringResources.ResourceStrings.GetString(12046), allowedFormats))
                     {
                         WriteIntoLog(StringResources.ResourceStrings.GetString(3220) + string.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(12062)));
@@ -436,9 +435,9 @@ namespace TestEngine
             }
 
             // Any of three signals marks MPEG-4: the container name, a second container pattern
-            // that also has an audio codec, or the video codec name.
+            // that also has a video codec, or the video codec name.
             if (text.Contains(StringResources.ResourceStrings.GetString(10290))
-                || (ContainerFormat.ToLower(CultureInfo.InvariantCulture).Contains(StringResources.ResourceStrings.GetString(10280)) && !string.IsNullOrEmpty(AudioCodec))
+                || (ContainerFormat.ToLower(CultureInfo.InvariantCulture).Contains(StringResources.ResourceStrings.GetString(10280)) && !string.IsNullOrEmpty(VideoCodec))
                 || VideoCodecName.ToLower(CultureInfo.InvariantCulture).Trim().Contains(StringResources.ResourceStrings.GetString(8248)))
             {
                 if (!IsFormatAllowed(MediaFileFormats.MPEG4, StringResources.ResourceStrings.GetString(19500), allowedFormats))
@@ -477,9 +476,9 @@ namespace TestEngine
                 return true;
             }
 
-            // When only the second audio codec field is set, the extension decides between the ASF
+            // When only the audio codec is set, the extension decides between the ASF
             // video and ASF audio permissions.
-            if (!string.IsNullOrEmpty(AudioCodec2) && string.IsNullOrEmpty(AudioCodec))
+            if (!string.IsNullOrEmpty(AudioCodec) && string.IsNullOrEmpty(VideoCodec))
             {
                 if (string.Compare(Path.GetExtension(filePath).ToLower(CultureInfo.InvariantCulture), StringResources.ResourceStrings.GetString(19820), StringComparison.OrdinalIgnoreCase) == 0)
                 {
@@ -496,17 +495,17 @@ namespace TestEngine
                 }
             }
 
-            if (AudioCodec.ToLower(CultureInfo.InvariantCulture).Trim().Contains(StringResources.ResourceStrings.GetString(20008))
+            if (VideoCodec.ToLower(CultureInfo.InvariantCulture).Trim().Contains(StringResources.ResourceStrings.GetString(20008))
                 && !IsFormatAllowed(MediaFileFormats.G2M3, StringResources.ResourceStrings.GetString(20020), allowedFormats))
             {
                 WriteIntoLog(StringResources.ResourceStrings.GetString(3220) + string.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(20062)));
                 return false;
             }
 
-            // Any file with a primary audio codec is treated as ASF video here, whatever its
+            // Any file with a video codec is treated as ASF video here, whatever its
             // category or container.
             if (Category.ToLower(CultureInfo.InvariantCulture).Trim().Contains(StringResources.ResourceStrings.GetString(10558))
-                || !string.IsNullOrEmpty(AudioCodec)
+                || !string.IsNullOrEmpty(VideoCodec)
                 || ContainerFormat.ToLower(CultureInfo.InvariantCulture).Trim().Contains(StringResources.ResourceStrings.GetString(10558)))
             {
                 if (!IsFormatAllowed(MediaFileFormats.ASF_VIDEO, StringResources.ResourceStrings.GetString(20218), allowedFormats))

@@ -187,7 +187,7 @@ namespace TestEngine
 			{
 				try
 				{
-					GlobalsMod.BitRate = GlobalsMod.MediaInfoServices.FrameRate;
+					GlobalsMod.FrameRate = GlobalsMod.MediaInfoServices.FrameRate;
 				}
 				catch (System.Exception ex)
 				{
@@ -205,17 +205,17 @@ namespace TestEngine
 				}
 				if (GlobalsMod.LastHResult < 0 && GlobalsMod.FatalFailure)
 				{
-					GlobalsMod.BitRate = (int)System.Math.Round(System.Math.Floor(GlobalsMod.DirectShowSource.FrameRate));
-					if (GlobalsMod.BitRate == 0 && GlobalsMod.MediaInfoOpened)
+					GlobalsMod.FrameRate = (int)System.Math.Round(System.Math.Floor(GlobalsMod.DirectShowSource.FrameRate));
+					if (GlobalsMod.FrameRate == 0 && GlobalsMod.MediaInfoOpened)
 					{
-						GlobalsMod.BitRate = Conversions.ToInteger(GlobalsMod.ReadMediaValue("FrameRate", GlobalsMod.InfoKindSelector.Video));
+						GlobalsMod.FrameRate = Conversions.ToInteger(GlobalsMod.ReadMediaValue("FrameRate", GlobalsMod.InfoKindSelector.Video));
 					}
 				}
 				try
 				{
-					if (GlobalsMod.BitRate == 0 && GlobalsMod.MediaInfoOpened)
+					if (GlobalsMod.FrameRate == 0 && GlobalsMod.MediaInfoOpened)
 					{
-						GlobalsMod.BitRate = Conversions.ToInteger(GlobalsMod.ReadMediaValue("FrameRate", GlobalsMod.InfoKindSelector.Video));
+						GlobalsMod.FrameRate = Conversions.ToInteger(GlobalsMod.ReadMediaValue("FrameRate", GlobalsMod.InfoKindSelector.Video));
 					}
 				}
 				catch (System.Exception ex3)
@@ -236,10 +236,10 @@ namespace TestEngine
 					double mediaInfoRate = Conversions.ToDouble(GlobalsMod.ReadMediaValue("FrameRate", GlobalsMod.InfoKindSelector.Video));
 					if (mediaInfoRate != 0.0)
 					{
-						int difference = (int)System.Math.Round(System.Math.Abs((double)GlobalsMod.BitRate - mediaInfoRate));
+						int difference = (int)System.Math.Round(System.Math.Abs((double)GlobalsMod.FrameRate - mediaInfoRate));
 						if (difference > 5 && difference <= 60)
 						{
-							GlobalsMod.BitRate = (int)System.Math.Round(mediaInfoRate);
+							GlobalsMod.FrameRate = (int)System.Math.Round(mediaInfoRate);
 						}
 					}
 				}

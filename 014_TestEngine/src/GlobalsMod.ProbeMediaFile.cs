@@ -137,14 +137,14 @@ namespace TestEngine
 					// string 16412.
 					if (fileInfoAnalysis1.Extension.ToLower(CultureInfo.InvariantCulture) == StringResources.ResourceStrings.GetString(16412))
 					{
-						BitRate = Conversions.ToInteger(ReadMediaValue(StringResources.ResourceStrings.GetString(22538), GlobalsMod.InfoKindSelector.ByRef));
+						FrameRate = Conversions.ToInteger(ReadMediaValue(StringResources.ResourceStrings.GetString(22538), GlobalsMod.InfoKindSelector.ByRef));
 						if (!string.IsNullOrEmpty(stationName))
 						{
 							if (lowerStationName.Contains(StringResources.ResourceStrings.GetString(24570)) || lowerStationName.Contains(StringResources.ResourceStrings.GetString(24584)))
 							{
 								useStationCodec = true;
 							}
-							else if (!(BitRate >= 5 && !(lowerStationName.Contains(StringResources.ResourceStrings.GetString(24598)) & !lowerStationName.Contains(StringResources.ResourceStrings.GetString(24612)))))
+							else if (!(FrameRate >= 5 && !(lowerStationName.Contains(StringResources.ResourceStrings.GetString(24598)) & !lowerStationName.Contains(StringResources.ResourceStrings.GetString(24612)))))
 							{
 								useStationCodec = true;
 							}
@@ -188,11 +188,10 @@ namespace TestEngine
 								ReadVideoBitrate(ref record, ref bitrateText, streamIndex);
 								ReadAspectRatio(ref record);
 								ReadRotationAngle(ref record);
-								// BitRate fills the frame-rate slot here, and MediaFps on the next
-								// lines takes the same value.
-								videoSummary = String.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(24628), Width2, Height2, BitRate);
+								// MediaFps on the next lines takes the same frame rate.
+								videoSummary = String.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(24628), Width2, Height2, FrameRate);
 								record.Video = videoSummary;
-								record.MediaFps = BitRate;
+								record.MediaFps = FrameRate;
 								record.VideoMediaInfo = VideoHeader;
 								HasVideo = true;
 								IsPlayable = true;
@@ -318,11 +317,9 @@ namespace TestEngine
 								ReadAspectRatio(ref record);
 								ReadRotationAngle(ref record);
 								HasVideo = true;
-								// As on the DirectShow path, BitRate is used as the frame-rate
-								// value.
-								videoSummary = String.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(24628), Width2, Height2, BitRate);
+								videoSummary = String.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(24628), Width2, Height2, FrameRate);
 								record.Video = videoSummary;
-								record.MediaFps = BitRate;
+								record.MediaFps = FrameRate;
 								record.VideoCodecName = MediaInfoHandle.Get(TestEngine.MediaInfoLib.StreamKind.Video, 0, TestEngine.MediaInfoLib.Parameters.Codec);
 								if (string.IsNullOrEmpty(record.VideoCodecName))
 								{
@@ -757,9 +754,8 @@ namespace TestEngine
 					// For example 3725 seconds gives 1, 2 and 5.
 					record.Duration = String.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(25002), Math.Floor(Duration / 3600.0), Math.Floor(Duration / 60.0 % 60.0), Math.Floor(Duration % 60.0));
 				}
-				// VideoCount is set from SwfCompressionMode.
-				record.VideoCount = SwfCompressionMode;
-				record.AudioCount = audioStreamCount;
+				record.VideoCount = VideoStreamCount;
+				record.AudioCount = AudioStreamCount;
 				record.Name = fileInfoAnalysis1.Name;
 				record.Path = fileInfoAnalysis1.FullName;
 				record.MediaType = fileInfoAnalysis1.Extension.TrimStart('.').ToUpperInvariant();

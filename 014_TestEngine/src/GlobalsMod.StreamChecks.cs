@@ -26,12 +26,12 @@ namespace TestEngine
 				{
 					mediaDet = (IMediaDet)new MediaDet();
 					LastHResult = mediaDet.put_Filename(fileToTest);
-					LastHResult = mediaDet.get_OutputStreams(out FrameCount);
+					LastHResult = mediaDet.get_OutputStreams(out StreamCount);
 					DESError.ThrowExceptionForHR(LastHResult);
 					int firstStreamIndex = 0;
 					// When there are zero streams, lastStreamIndex is -1 and the loop body never
 					// runs. checked makes an underflow throw instead of wrapping.
-					lastStreamIndex = checked(FrameCount - 1);
+					lastStreamIndex = checked(StreamCount - 1);
 					CurrentStreamIndex = firstStreamIndex;
 					while (CurrentStreamIndex <= lastStreamIndex)
 					{
@@ -148,7 +148,7 @@ namespace TestEngine
 				{
 					HasAudioStream = MediaInfoServices.HasAudio;
 				}
-				FrameCount = MediaInfoServices.StreamCount;
+				StreamCount = MediaInfoServices.StreamCount;
 				// VideoHeader is replaced only when MediaInfo supplies a BmiHeader. Otherwise the
 				// header taken from the last video stream above is kept.
 				if (!Information.IsNothing(MediaInfoServices.VideoInfoHeader.BmiHeader))
@@ -244,7 +244,7 @@ namespace TestEngine
 				LastError = GlobalsMod.ErrorMessage.FormatNotSupportedInDMCP;
 				ErrorArguments[1] = parts[0];
 				ErrorArguments[2] = parts[1];
-				HasFormatError = false;
+				IsFormatAccepted = false;
 				WriteIntoLog(StringResources.ResourceStrings.GetString(3220) + string.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(16504), new object[]
 				{
 					StringResources.ResourceStrings.GetString(3220)
@@ -297,7 +297,7 @@ namespace TestEngine
 			isMediaTestRequired = false;
 			// Mode checks apply only when both MediaInfo and DirectShow are used. In any other
 			// mode, the method accepts the file.
-			if (TestMode2 == MediaTestMode.MediaInfoAndDirectshow)
+			if (MediaMode == MediaTestMode.MediaInfoAndDirectshow)
 			{
 				if (TestMode == FileTestMode.AudioOnly)
 				{
@@ -432,25 +432,24 @@ namespace TestEngine
 		private static void DetectCodecs(string fileToTest)
 		{
 			// The codecs are re-read from MediaInfo whenever the fallback probe is allowed.
-			// Otherwise they are read only if either one is still empty. The video codec format is
-			// stored in AudioCodec.
+			// Otherwise they are read only if either one is still empty.
 			if (!Information.IsNothing(MediaInfoServices) & AllowFallbackProbe)
 			{
 				if (MediaInfoServices.HasVideo & MediaInfoOpened)
 				{
-					AudioCodec = CheckVideoCodecFormatFromMediaInfo();
+					VideoCodec = CheckVideoCodecFormatFromMediaInfo();
 				}
 				if (MediaInfoServices.HasAudio & MediaInfoOpened)
 				{
-					AudioCodec2 = CheckAudioCodecNameMediaInfo();
+					AudioCodec = CheckAudioCodecNameMediaInfo();
 				}
 			}
-			else if (string.IsNullOrEmpty(AudioCodec) || string.IsNullOrEmpty(AudioCodec2))
+			else if (string.IsNullOrEmpty(VideoCodec) || string.IsNullOrEmpty(AudioCodec))
 			{
 				if (MediaInfoOpened)
 				{
-					AudioCodec = CheckVideoCodecFormatFromMediaInfo();
-					AudioCodec2 = CheckAudioCodecNameMediaInfo();
+					VideoCodec = CheckVideoCodecFormatFromMediaInfo();
+					AudioCodec = CheckAudioCodecNameMediaInfo();
 				}
 			}
 			Category = CheckFormat(fileToTest);
@@ -572,7 +571,7 @@ namespace TestEngine
 							});
 							ErrorArguments[1] = parts[0];
 							ErrorArguments[2] = parts[1];
-							HasFormatError = false;
+							IsFormatAccepted = false;
 							returnType = true;
 							return false;
 						}
@@ -641,13 +640,11 @@ namespace TestEngine
 			DetectCodecs(fileToTest);
 			if (!IsSupportedFile(parsedFileFormatViaHeaderParse, fileToTest))
 			{
-				// HasFormatError is false on rejection and true on acceptance. Callers read it as
-				// a pass flag despite its name.
-				HasFormatError = false;
+				IsFormatAccepted = false;
 				isMediaTestRequired = true;
 				return false;
 			}
-			HasFormatError = true;
+			IsFormatAccepted = true;
 			return true;
 		}
 	}

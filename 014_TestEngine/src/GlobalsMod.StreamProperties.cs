@@ -444,7 +444,7 @@ namespace TestEngine
 						{
 							if ((AllowFallbackProbe) & (VideoHeader != null))
 							{
-								BitRate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.ibDlAA8CF5(22538), GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
+								FrameRate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.ibDlAA8CF5(22538), GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
 							}
 						}
 						else
@@ -456,14 +456,14 @@ namespace TestEngine
 								// e.g. 3000 frames over 100 gives 30; a zero Duration yields a
 								// non-finite result and the conversion throws, sending control to
 								// the catch below.
-								BitRate = Convert.ToInt32(Math.Round(frameCount / Duration));
+								FrameRate = Convert.ToInt32(Math.Round(frameCount / Duration));
 							}
 							catch (System.Exception parseError)
 							{
 								Microsoft.VisualBasic.CompilerServices.ProjectData.SetProjectError(parseError);
 								if ((AllowFallbackProbe) & (VideoHeader != null))
 								{
-									BitRate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.ibDlAA8CF5(22538), GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
+									FrameRate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.ibDlAA8CF5(22538), GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
 								}
 								Microsoft.VisualBasic.CompilerServices.ProjectData.ClearProjectError();
 							}
@@ -471,9 +471,8 @@ namespace TestEngine
 					}
 					else
 					{
-						// The frame rate is rounded to an integer, e.g. 29.97 becomes 30, and
-						// stored in BitRate.
-						BitRate = System.Convert.ToInt32(decimal.Parse(frameRate, System.Globalization.CultureInfo.InvariantCulture));
+						// The frame rate is rounded to an integer, e.g. 29.97 becomes 30.
+						FrameRate = System.Convert.ToInt32(decimal.Parse(frameRate, System.Globalization.CultureInfo.InvariantCulture));
 					}
 				}
 				catch (System.Exception readError)
@@ -486,13 +485,13 @@ namespace TestEngine
 						{
 							if (AllowFallbackProbe & (VideoHeader != null))
 							{
-								BitRate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.ibDlAA8CF5(22538), GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
+								FrameRate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.ibDlAA8CF5(22538), GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
 							}
 						}
 						else
 						{
 							int fallbackCount = int.Parse(fallbackCountText, System.Globalization.CultureInfo.InvariantCulture);
-							BitRate = Convert.ToInt32(Math.Round(fallbackCount / Duration));
+							FrameRate = Convert.ToInt32(Math.Round(fallbackCount / Duration));
 						}
 					}
 					catch (System.Exception fallbackError)
@@ -500,7 +499,7 @@ namespace TestEngine
 						Microsoft.VisualBasic.CompilerServices.ProjectData.SetProjectError(fallbackError);
 						if ((AllowFallbackProbe) & (VideoHeader != null))
 						{
-							BitRate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.ibDlAA8CF5(22538), GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
+							FrameRate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.ibDlAA8CF5(22538), GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
 						}
 						Microsoft.VisualBasic.CompilerServices.ProjectData.ClearProjectError();
 					}

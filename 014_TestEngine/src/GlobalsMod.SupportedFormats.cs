@@ -23,7 +23,7 @@ namespace TestEngine
         static bool IsSupportedFile(MediaFileFormats val, string FilePath)
         {
             // In Data test mode every file is accepted and none of the checks below run.
-            if (GlobalsMod.TestMode2 == TestEngine.MediaTestMode.Data)
+            if (GlobalsMod.MediaMode == TestEngine.MediaTestMode.Data)
             {
                 return true;
             }

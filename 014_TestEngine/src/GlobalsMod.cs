@@ -62,9 +62,9 @@ namespace TestEngine
 
         private static int ExpectedStreamCount;
 
-        private static int SwfCompressionMode;
+        private static int VideoStreamCount;
 
-        private static int audioStreamCount;
+        private static int AudioStreamCount;
 
         private static FileTestMode SecondaryTestMode;
 
@@ -283,13 +283,13 @@ namespace TestEngine
 
         internal static string ContainerFormat;
 
-        internal static string AudioCodec;
+        internal static string VideoCodec;
 
-        internal static string AudioCodec2;
+        internal static string AudioCodec;
 
         internal static string Category;
 
-        internal static bool HasFormatError;
+        internal static bool IsFormatAccepted;
 
         internal static object[] ErrorArguments = new object[3];
 
@@ -323,7 +323,7 @@ namespace TestEngine
 
         internal static FileTestMode TestMode;
 
-        internal static MediaTestMode TestMode2;
+        internal static MediaTestMode MediaMode;
 
         internal static string ProductTitle;
 
@@ -407,7 +407,7 @@ namespace TestEngine
 
         internal static double TotalSeconds;
 
-        private static int FrameCount;
+        private static int StreamCount;
 
         private static double Duration;
 
@@ -452,7 +452,7 @@ namespace TestEngine
         /// </summary>
         private static bool HasWmaV2OrProAudio;
 
-        private static int BitRate;
+        private static int FrameRate;
 
         private static int Width2;
 
@@ -498,7 +498,7 @@ namespace TestEngine
                 else
                 {
                     string format = StringResources.ResourceStrings.GetString(8160);
-                    bool isUnsupported = GlobalsMod.TestMode2 == MediaTestMode.Directshow && !GlobalsMod.IsOsSupportedForDirectShow(ref format);
+                    bool isUnsupported = GlobalsMod.MediaMode == MediaTestMode.Directshow && !GlobalsMod.IsOsSupportedForDirectShow(ref format);
                     if (isUnsupported)
                     {
                         error = new Exception(StringResources.ResourceStrings.GetString(15580));
@@ -527,7 +527,7 @@ namespace TestEngine
                     }
                     else
                     {
-                        bool isDirectShow = GlobalsMod.TestMode2 == MediaTestMode.Directshow;
+                        bool isDirectShow = GlobalsMod.MediaMode == MediaTestMode.Directshow;
                         if (isDirectShow)
                         {
                             error = new Exception(StringResources.ResourceStrings.GetString(15880));
@@ -571,7 +571,7 @@ namespace TestEngine
             if (hasVideoCount)
             {
                 videoCount = int.Parse(countText, CultureInfo.InvariantCulture);
-                GlobalsMod.SwfCompressionMode = videoCount;
+                GlobalsMod.VideoStreamCount = videoCount;
             }
             countText = string.Empty;
             countText = GlobalsMod.MediaInfoHandle.Get(TestEngine.MediaInfoLib.StreamKind.General, 0, TestEngine.MediaInfoLib.Parameters.AudioCount, TestEngine.MediaInfoLib.InfoKind.Text, TestEngine.MediaInfoLib.InfoKind.Name);
@@ -579,7 +579,7 @@ namespace TestEngine
             if (hasAudioCount)
             {
                 audioCount = int.Parse(countText, CultureInfo.InvariantCulture);
-                GlobalsMod.audioStreamCount = audioCount;
+                GlobalsMod.AudioStreamCount = audioCount;
             }
             GlobalsMod.ExpectedStreamCount = checked(videoCount + audioCount);
             bool isAudioVideo = videoCount > 0 & audioCount > 0;

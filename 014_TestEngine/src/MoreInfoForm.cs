@@ -1001,7 +1001,7 @@ namespace TestEngine
         private void lnklblSolution_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
             string assemblyProductName = GetApplicationName;
-            if (GlobalsMod.TestMode2 == MediaTestMode.Directshow | GlobalsMod.TestMode2 == MediaTestMode.MediaInfoAndDirectshow)
+            if (GlobalsMod.MediaMode == MediaTestMode.Directshow | GlobalsMod.MediaMode == MediaTestMode.MediaInfoAndDirectshow)
             {
                 if (string.Compare(lnklblSolution.Text, Messages.PlayInPlayerLinkText, StringComparison.OrdinalIgnoreCase) == 0)
                 {

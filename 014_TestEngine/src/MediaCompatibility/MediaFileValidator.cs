@@ -1883,7 +1883,7 @@ namespace MediaCompatibility
 						MoreInfoDialog.lnklblSolution.Text = Messages.DownloadDmcpLinkText();
 						MoreInfoDialog.pnlLinkContainer.Visible = true;
 					}
-					if (GlobalsMod.HasFormatError)
+					if (GlobalsMod.IsFormatAccepted)
 					{
 						messages = Messages.UnsupportedFileFormatMessage().Split(new char[]
 						{
@@ -2042,7 +2042,7 @@ namespace MediaCompatibility
 					MoreInfoDialog.lnklblSolution.Text = Messages.DownloadDmcpLinkText();
 					MoreInfoDialog.pnlLinkContainer.Visible = true;
 				}
-				else if (GlobalsMod.HasFormatError)
+				else if (GlobalsMod.IsFormatAccepted)
 				{
 					messages = Messages.UnsupportedFileFormatMessage().Split(new char[]
 					{
@@ -2499,7 +2499,7 @@ namespace MediaCompatibility
 				}
 				// Validation failed without a format error: return 2 and keep whatever messages
 				// earlier steps left.
-				if (!GlobalsMod.HasFormatError)
+				if (!GlobalsMod.IsFormatAccepted)
 				{
 					return 2;
 				}
@@ -2521,7 +2521,7 @@ namespace MediaCompatibility
 				}) + ResourceStrings.ibDlAA8CF5(3220));
 				// Any unexpected exception ends as FileNotSupported. The message text depends on
 				// the format-error flag.
-				if (GlobalsMod.HasFormatError)
+				if (GlobalsMod.IsFormatAccepted)
 				{
 					messages = Messages.UnsupportedFileFormatMessage().Split(new char[]
 					{
@@ -2819,7 +2819,7 @@ namespace MediaCompatibility
 		{
 			string[] messages = null;
 			GlobalsMod.CurrentItem = default(GlobalsMod.MediaInfoRecord);
-			if (GlobalsMod.TestMode2 == MediaTestMode.Data)
+			if (GlobalsMod.MediaMode == MediaTestMode.Data)
 			{
 				int result;
 				try
