@@ -436,8 +436,8 @@ namespace TestEngine
         [SecurityPermission(SecurityAction.LinkDemand, Flags = SecurityPermissionFlag.UnmanagedCode)]
         static internal void DetectMediaDecoders()
         {
-            GlobalsMod.AllowUnsupportedFormat = false;
-            GlobalsMod.IsDirectShowUsed = false;
+            GlobalsMod.HasMpeg12Decoder = false;
+            GlobalsMod.HasMpegableDecoder = false;
 
             string productKey = "DMCP";
             if (GlobalsMod.TestForApp == ProductName.DMCP)
@@ -455,8 +455,8 @@ namespace TestEngine
             {
                 try
                 {
-                    GlobalsMod.AllowUnsupportedFormat = services.IsMPEG12DecoderPresent;
-                    GlobalsMod.IsDirectShowUsed = services.IsMPEGableDecoderPresent;
+                    GlobalsMod.HasMpeg12Decoder = services.IsMPEG12DecoderPresent;
+                    GlobalsMod.HasMpegableDecoder = services.IsMPEGableDecoderPresent;
                     return;
                 }
                 catch (Exception ex)
@@ -475,12 +475,12 @@ namespace TestEngine
                     decoder = ClassId.COCreateInstance(ClassId.AC3Decoder);
                     if (decoder != null)
                     {
-                        GlobalsMod.AllowUnsupportedFormat = true;
+                        GlobalsMod.HasMpeg12Decoder = true;
                         Marshal.ReleaseComObject(decoder);
                     }
                     else
                     {
-                        GlobalsMod.AllowUnsupportedFormat = false;
+                        GlobalsMod.HasMpeg12Decoder = false;
                     }
                     decoder = null;
                 }
@@ -488,37 +488,37 @@ namespace TestEngine
                 decoder = ClassId.COCreateInstance(ClassId.DicasMpeg4VideoDecoder);
                 if (decoder != null)
                 {
-                    GlobalsMod.IsMpegRecommended = true;
+                    GlobalsMod.HasMpeg4VideoDecoder = true;
                     Marshal.ReleaseComObject(decoder);
                     decoder = null;
                 }
                 else
                 {
-                    GlobalsMod.IsMpegRecommended = false;
+                    GlobalsMod.HasMpeg4VideoDecoder = false;
                 }
 
                 decoder = ClassId.COCreateInstance(ClassId.DicasMpeg4AudioDecoder);
                 if (decoder != null)
                 {
-                    GlobalsMod.IsDecoderReset = true;
+                    GlobalsMod.HasMpeg4AudioDecoder = true;
                     Marshal.ReleaseComObject(decoder);
                     decoder = null;
                 }
                 else
                 {
-                    GlobalsMod.IsDecoderReset = false;
+                    GlobalsMod.HasMpeg4AudioDecoder = false;
                 }
 
                 decoder = ClassId.COCreateInstance(ClassId.DecoderDicasAMR);
                 if (decoder != null)
                 {
-                    GlobalsMod.IsMediaInfoLoaded = true;
+                    GlobalsMod.HasAmrDecoder = true;
                     Marshal.ReleaseComObject(decoder);
                     decoder = null;
                     return;
                 }
 
-                GlobalsMod.IsMediaInfoLoaded = false;
+                GlobalsMod.HasAmrDecoder = false;
             }
             catch (Exception ex)
             {

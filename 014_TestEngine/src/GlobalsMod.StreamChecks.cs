@@ -192,7 +192,7 @@ namespace TestEngine
 							outerEx.StackTrace
 						}) + StringResources.ResourceStrings.GetString(3220));
 						FatalFailure = false;
-						if (string.Compare(Path.GetExtension(fileToTest), StringResources.ResourceStrings.GetString(16412), true, CultureInfo.InvariantCulture) == 0 && !AllowUnsupportedFormat)
+						if (string.Compare(Path.GetExtension(fileToTest), StringResources.ResourceStrings.GetString(16412), true, CultureInfo.InvariantCulture) == 0 && !HasMpeg12Decoder)
 						{
 							ex = new Exception(StringResources.ResourceStrings.GetString(16430));
 							isMediaTestRequired = true;
@@ -208,7 +208,7 @@ namespace TestEngine
 					FatalFailure = false;
 					if (string.Compare(Path.GetExtension(fileToTest), StringResources.ResourceStrings.GetString(16412), true, CultureInfo.InvariantCulture) != 0 && string.Compare(Path.GetExtension(fileToTest), StringResources.ResourceStrings.GetString(16412), true, CultureInfo.InvariantCulture) != 0)
 					{
-						if (!AllowUnsupportedFormat)
+						if (!HasMpeg12Decoder)
 						{
 							ex = new Exception(StringResources.ResourceStrings.GetString(16430));
 							isMediaTestRequired = true;

@@ -297,15 +297,15 @@ namespace TestEngine
 
         internal static ErrorMessage LastError;
 
-        internal static bool AllowUnsupportedFormat;
+        internal static bool HasMpeg12Decoder;
 
-        internal static bool IsDecoderReset;
+        internal static bool HasMpeg4AudioDecoder;
 
-        internal static bool IsMpegRecommended;
+        internal static bool HasMpeg4VideoDecoder;
 
-        internal static bool IsDirectShowUsed;
+        internal static bool HasMpegableDecoder;
 
-        internal static bool IsMediaInfoLoaded;
+        internal static bool HasAmrDecoder;
 
         internal static bool IsCancelRequested;
 

@@ -483,7 +483,7 @@ namespace TestEngine
             {
                 if (string.Compare(lnklblSolution.Text, string.Format(CultureInfo.InvariantCulture, Messages.DwnldAppLinkText1, "DAP"), true, CultureInfo.InvariantCulture) == 0)
                 {
-                    if (GlobalsMod.AllowUnsupportedFormat)
+                    if (GlobalsMod.HasMpeg12Decoder)
                     {
                         btnContinue.Text = Messages.Continue;
                         DialogResult = DialogResult.OK;
@@ -492,7 +492,7 @@ namespace TestEngine
                 }
                 else if (string.Compare(lnklblSolution.Text, string.Format(CultureInfo.InvariantCulture, Messages.DwnldAppLinkText1, "DMCP"), true, CultureInfo.InvariantCulture) == 0)
                 {
-                    if (GlobalsMod.IsDirectShowUsed | GlobalsMod.IsMediaInfoLoaded & GlobalsMod.IsDecoderReset & GlobalsMod.IsMpegRecommended)
+                    if (GlobalsMod.HasMpegableDecoder | GlobalsMod.HasAmrDecoder & GlobalsMod.HasMpeg4AudioDecoder & GlobalsMod.HasMpeg4VideoDecoder)
                     {
                         btnContinue.Text = Messages.Continue;
                         DialogResult = DialogResult.OK;
@@ -898,7 +898,7 @@ namespace TestEngine
                 if (g_process.ExitCode == 0)
                 {
                     FileTestEngine.DetectMediaDecoders();
-                    if (GlobalsMod.IsDirectShowUsed | GlobalsMod.IsMediaInfoLoaded & GlobalsMod.IsDecoderReset & GlobalsMod.IsMpegRecommended)
+                    if (GlobalsMod.HasMpegableDecoder | GlobalsMod.HasAmrDecoder & GlobalsMod.HasMpeg4AudioDecoder & GlobalsMod.HasMpeg4VideoDecoder)
                     {
                         if (GlobalsMod.IsFileRenders(Path.Combine(this.lblPathValue.Text, this.lblFileNameValue.Text)) < 0)
                         {
@@ -1057,7 +1057,7 @@ namespace TestEngine
                         if (g_process.ExitCode == 0)
                         {
                             FileTestEngine.DetectMediaDecoders();
-                            if (GlobalsMod.AllowUnsupportedFormat)
+                            if (GlobalsMod.HasMpeg12Decoder)
                             {
                                 btnContinue.Text = Messages.Continue;
                                 btnContinue.Focus();

@@ -1054,9 +1054,9 @@ namespace MediaCompatibility
 					}
 					AdjustRetryButtonWidth();
 					// Continue is offered only when the file renders with a non-negative result
-					// and the global condition holds. Otherwise the dialog is forced even if the
+					// and the decoders are present. Otherwise the dialog is forced even if the
 					// user suppressed this reason.
-					if (GlobalsMod.IsFileRenders(_filePath) >= 0 & (GlobalsMod.IsDirectShowUsed | GlobalsMod.IsMediaInfoLoaded & GlobalsMod.IsDecoderReset & GlobalsMod.IsMpegRecommended))
+					if (GlobalsMod.IsFileRenders(_filePath) >= 0 & (GlobalsMod.HasMpegableDecoder | GlobalsMod.HasAmrDecoder & GlobalsMod.HasMpeg4AudioDecoder & GlobalsMod.HasMpeg4VideoDecoder))
 					{
 						if (GlobalsMod.Mpeg4DecoderFailed)
 						{
@@ -1101,7 +1101,7 @@ namespace MediaCompatibility
 					moreInfoForm.btnRetry.Visible = true;
 					// Unlike the MPEG-4 branch, RealMedia never forces the dialog, so a suppressed
 					// reason stays hidden even when the file does not render.
-					if (GlobalsMod.IsFileRenders(_filePath) >= 0 & (GlobalsMod.IsDirectShowUsed | GlobalsMod.IsMediaInfoLoaded & GlobalsMod.IsDecoderReset & GlobalsMod.IsMpegRecommended))
+					if (GlobalsMod.IsFileRenders(_filePath) >= 0 & (GlobalsMod.HasMpegableDecoder | GlobalsMod.HasAmrDecoder & GlobalsMod.HasMpeg4AudioDecoder & GlobalsMod.HasMpeg4VideoDecoder))
 					{
 						moreInfoForm.btnContinue.Text = Messages.Continue;
 						continueAllowed = true;
@@ -1587,7 +1587,7 @@ namespace MediaCompatibility
 			// once. Every operand is computed because & does not short-circuit.
 			if (!(Operators.CompareString(videoCodec.ToLower(CultureInfo.InvariantCulture).Trim(), ResourceStrings.ibDlAA8CF5(8248), false) == 0) & !(Operators.CompareString(generalFormat.ToLower(CultureInfo.InvariantCulture).Trim(), ResourceStrings.ibDlAA8CF5(8258), false) == 0) & !(Operators.CompareString(generalFormat.ToLower(CultureInfo.InvariantCulture).Trim(), ResourceStrings.ibDlAA8CF5(8280), false) == 0) & !(Operators.CompareString(generalFormat.ToLower(CultureInfo.InvariantCulture).Trim(), ResourceStrings.ibDlAA8CF5(8292), false) == 0) & !(Operators.CompareString(generalFormat.ToLower(CultureInfo.InvariantCulture).Trim(), ResourceStrings.ibDlAA8CF5(8300), false) == 0) & !(Operators.CompareString(generalFormat.ToLower(CultureInfo.InvariantCulture).Trim(), ResourceStrings.ibDlAA8CF5(8312), false) == 0) & !(Operators.CompareString(Path.GetExtension(_filePath).ToLower(CultureInfo.InvariantCulture), ResourceStrings.ibDlAA8CF5(8324), false) == 0))
 			{
-				if (GlobalsMod.IsDirectShowUsed | GlobalsMod.IsMpegRecommended & GlobalsMod.IsDecoderReset & GlobalsMod.IsMediaInfoLoaded)
+				if (GlobalsMod.HasMpegableDecoder | GlobalsMod.HasMpeg4VideoDecoder & GlobalsMod.HasMpeg4AudioDecoder & GlobalsMod.HasAmrDecoder)
 				{
 					string generalInfo = GlobalsMod.GetInfoFromMediaInfo(MediaInfoLib.StreamKind.General, ResourceStrings.ibDlAA8CF5(8336));
 					string audioProtection = GlobalsMod.GetInfoFromMediaInfo(MediaInfoLib.StreamKind.Audio, ResourceStrings.ibDlAA8CF5(8356));
@@ -1716,7 +1716,7 @@ namespace MediaCompatibility
 					if (IsDirectXVersionSupported())
 					{
 						FileTestEngine.DetectMediaDecoders();
-						if (GlobalsMod.AllowUnsupportedFormat)
+						if (GlobalsMod.HasMpeg12Decoder)
 						{
 							GlobalsMod.WriteIntoLog(ResourceStrings.ibDlAA8CF5(3220) + string.Format(CultureInfo.InvariantCulture, ResourceStrings.ibDlAA8CF5(8664), new object[]
 							{
@@ -2289,13 +2289,13 @@ namespace MediaCompatibility
 		}
 
 		/// <summary>
-		/// Passes when the global override allows the format; otherwise reports Mpeg2Found.
+		/// Passes when an MPEG-1/2 decoder is present; otherwise reports Mpeg2Found.
 		/// </summary>
 		private int CheckMpeg2Decoder(ref string[] messages, ref bool handled)
 		{
 			handled = false;
 			FileTestEngine.DetectMediaDecoders();
-			if (GlobalsMod.AllowUnsupportedFormat)
+			if (GlobalsMod.HasMpeg12Decoder)
 			{
 				handled = true;
 				return 1;
@@ -2733,7 +2733,7 @@ namespace MediaCompatibility
 				string videoCodec = GlobalsMod.CheckVideoCodecFormatFromMediaInfo();
 				if (!(Operators.CompareString(videoCodec.ToLowerInvariant(), ResourceStrings.ibDlAA8CF5(11950), false) == 0 | Operators.CompareString(format.ToLowerInvariant(), ResourceStrings.ibDlAA8CF5(10078), false) == 0) & !GlobalsMod.DecoderFailed)
 				{
-					if (!GlobalsMod.AllowUnsupportedFormat)
+					if (!GlobalsMod.HasMpeg12Decoder)
 					{
 						string osName = string.Empty;
 						// & evaluates the OS lookup even when the fallback flag is false, so
