@@ -62,18 +62,18 @@ namespace TestEngine {
 			//This gets the current scaling; on some systems the resolution may not be integer-divisible by 100, so we need to check explicitly.
 			//This works by taking the label width (or height) and dividing it by the baseline 200 (@100% DPI, the width of the label is 200px).
 			try {
-				GlobalsMod.ElapsedSeconds = lblDpiCheck.Width / 200d;
-				GlobalsMod.TotalSeconds = lblDpiCheck.Height / 200d;
+				GlobalsMod.DpiScaleX = lblDpiCheck.Width / 200d;
+				GlobalsMod.DpiScaleY = lblDpiCheck.Height / 200d;
 				
 				//Sometimes we may get a size of 0 at launch; set the scaling factor back to baseline if this happens.
-				if ((GlobalsMod.ElapsedSeconds == 0d) | (GlobalsMod.TotalSeconds == 0d)) {
-					GlobalsMod.ElapsedSeconds = 1d;
-					GlobalsMod.TotalSeconds = 1d;
+				if ((GlobalsMod.DpiScaleX == 0d) | (GlobalsMod.DpiScaleY == 0d)) {
+					GlobalsMod.DpiScaleX = 1d;
+					GlobalsMod.DpiScaleY = 1d;
 				}
 			}
 			catch (ArithmeticException) {
-				GlobalsMod.ElapsedSeconds = 1d;
-				GlobalsMod.TotalSeconds = 1d;
+				GlobalsMod.DpiScaleX = 1d;
+				GlobalsMod.DpiScaleY = 1d;
 			}
         }
     }

@@ -38,7 +38,7 @@ public partial class DownloadProgressForm
 		InitializeComponent();
 		if (runAfterDownload)
 		{
-			strFilePath = Environment.GetEnvironmentVariable("TEMP") + "\\" + GlobalsMod.Status2.UpdateFileName() + StringResources.ResourceStrings.GetString(898);
+			strFilePath = Environment.GetEnvironmentVariable("TEMP") + "\\" + GlobalsMod.DownloadItem.UpdateFileName() + StringResources.ResourceStrings.GetString(898);
 		}
 		else
 		{
@@ -205,7 +205,7 @@ public partial class DownloadProgressForm
 		try
 		{
 			objWebClient = new WebClient();
-			objWebClient.DownloadFileAsync(new Uri(GlobalsMod.Status2.DownloadURL()), strFilePath);
+			objWebClient.DownloadFileAsync(new Uri(GlobalsMod.DownloadItem.DownloadURL()), strFilePath);
 			objConnectTimer.Start();
 			startTimer();
 		}

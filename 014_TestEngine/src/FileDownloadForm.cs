@@ -52,9 +52,9 @@ namespace TestEngine
 
 		private void Choose(bool runAfterDownload)
 		{
-			string folder = string.IsNullOrEmpty(GlobalsMod.Status2.installDir) ? Path.GetTempPath() : GlobalsMod.Status2.installDir;
+			string folder = string.IsNullOrEmpty(GlobalsMod.DownloadItem.installDir) ? Path.GetTempPath() : GlobalsMod.DownloadItem.installDir;
 			RunAfterDownload = runAfterDownload;
-			FileToSave = Path.Combine(folder, GlobalsMod.Status2.UpdateFileName());
+			FileToSave = Path.Combine(folder, GlobalsMod.DownloadItem.UpdateFileName());
 			DialogResult = DialogResult.OK;
 		}
 	}

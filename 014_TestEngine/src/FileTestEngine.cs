@@ -267,13 +267,13 @@ namespace TestEngine
             if (minVidW == 0)
                 GlobalsMod.MinWidth = -1;
 
-            GlobalsMod.IsCancelRequested = gbl_ShowMoreInfo;
+            GlobalsMod.ShowMoreInfo = gbl_ShowMoreInfo;
 
             GlobalsMod.IsLoaded = false;
 
             GlobalsMod.WriteIntoLog("FileTestEngine.VerifyFile()");
 
-            GlobalsMod.WriteIntoLog("GlobalsMod.ShowMoreInfo = " + GlobalsMod.IsCancelRequested.ToString());
+            GlobalsMod.WriteIntoLog("GlobalsMod.ShowMoreInfo = " + GlobalsMod.ShowMoreInfo.ToString());
 
             this.fileNames = fileNames;
             this.api = addFileDelegate;

@@ -269,7 +269,7 @@ namespace TestEngine
             }
         }
 
-        internal static GlobalsMod.FilterKey Status2;
+        internal static GlobalsMod.FilterKey DownloadItem;
 
         internal static int MaxWidth;
 
@@ -307,7 +307,7 @@ namespace TestEngine
 
         internal static bool HasAmrDecoder;
 
-        internal static bool IsCancelRequested;
+        internal static bool ShowMoreInfo;
 
         /// <summary>
         /// True while VerifyFile waits for the adding thread; "File abort" and the last file clear it.
@@ -403,9 +403,9 @@ namespace TestEngine
             return result;
         }
 
-        internal static double ElapsedSeconds;
+        internal static double DpiScaleX;
 
-        internal static double TotalSeconds;
+        internal static double DpiScaleY;
 
         private static int StreamCount;
 

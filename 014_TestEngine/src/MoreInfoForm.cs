@@ -38,7 +38,7 @@ namespace TestEngine
             Load += new EventHandler(MoreInfoForm_Load);
             GlobalsMod.ApplyCurrentCulture(GlobalsMod.Culture.Name);
             InitializeComponent();
-            ThreadSafePropertySetter2 = new ThreadSafePropertySetter(this);
+            ThreadSafeSetter = new ThreadSafePropertySetter(this);
         }
 
         protected override void Dispose(bool disposing)
@@ -414,7 +414,7 @@ namespace TestEngine
         internal virtual Label lblPath { get; set; }
         internal virtual Label lblFileName { get; set; }
         internal virtual Label lblFileNameValue { get; set; }
-        public ThreadSafePropertySetter ThreadSafePropertySetter2 { get; set; }
+        public ThreadSafePropertySetter ThreadSafeSetter { get; set; }
 
         public event EventHandler<DoNotShowCheckBoxEventArgs> DoNotShowCheckedChanged;
 
@@ -549,7 +549,7 @@ namespace TestEngine
 
         private void MoreInfoForm_Load(object sender, EventArgs e)
         {
-            if (GlobalsMod.TotalSeconds > 1d)
+            if (GlobalsMod.DpiScaleY > 1d)
             {
                 lnklblSolution.Location = new Point(lnklblSolution.Location.X, lnklblSolution.Location.Y - 1);
             }
@@ -938,9 +938,9 @@ namespace TestEngine
             bool downloadInitiated = default;
             try
             {
-                GlobalsMod.Status2.downloadedFileName = caption;
-                GlobalsMod.Status2.Extension = searchLocation;
-                GlobalsMod.Status2.installDir = Environment.GetEnvironmentVariable("TEMP");
+                GlobalsMod.DownloadItem.downloadedFileName = caption;
+                GlobalsMod.DownloadItem.Extension = searchLocation;
+                GlobalsMod.DownloadItem.installDir = Environment.GetEnvironmentVariable("TEMP");
                 using (var pDownloadForm = new FileDownloadForm(GetApplicationName))
                 {
                     if (pDownloadForm.ShowDialog() == DialogResult.OK)
@@ -1099,7 +1099,7 @@ namespace TestEngine
                     if (File.Exists(iisPath))
                     {
                         GlobalsMod.WriteIntoLog(string.Format(CultureInfo.InvariantCulture, "*** HTTP Download v2 - In More Info, online & file present.{0}", Constants.vbNewLine));
-                        GlobalsMod.Status2.downloadedFileName = "DMCPInstallerDependency";
+                        GlobalsMod.DownloadItem.downloadedFileName = "DMCPInstallerDependency";
                         FileDownloadForm aFileDownloadForm = null;
                         try
                         {

@@ -88,7 +88,7 @@ namespace TestEngine {
             try
             {
                 mXDoc = new XmlDocument();
-                mXDoc.LoadXml(global::Properties.LocalizedResources.GetLabel());
+                mXDoc.LoadXml(global::Properties.LocalizedResources.GetStepScript());
 
                 mXTestSequencesRoot = mXDoc.DocumentElement;
                 mCurrentTestSequence = mXTestSequencesRoot.Attributes["StartSequence"].Value;

@@ -111,7 +111,7 @@ namespace TestEngine.Tests
 					Func<int> answered = Media.Answer<NetworkErrorForm>(dialog => dialog.btnOk.PerformClick(), dialog => dialog.btnOk.PerformClick());
 					foreach (string name in new[] { "setup.bin", "missing.bin" })
 					{
-						GlobalsMod.Status2.downloadedFileName = name;
+						GlobalsMod.DownloadItem.downloadedFileName = name;
 						using (DownloadProgressForm download = new DownloadProgressForm(Path.Combine(folder, "saved " + name), false))
 						{
 							download.ShowDialog();
@@ -176,7 +176,7 @@ namespace TestEngine.Tests
 			{
 				Media.OnUiThread(() =>
 				{
-					GlobalsMod.Status2.downloadedFileName = "setup.bin";
+					GlobalsMod.DownloadItem.downloadedFileName = "setup.bin";
 					using (DownloadProgressForm download = new DownloadProgressForm(Path.Combine(folder, "saved setup.bin"), false))
 					{
 						download.ShowDialog();

@@ -221,7 +221,7 @@ namespace MediaCompatibility
 		{
 			bool result = false;
 			bool notSuppressed = true;
-			if (!GlobalsMod.IsCancelRequested)
+			if (!GlobalsMod.ShowMoreInfo)
 			{
 				GlobalsMod.WriteIntoLog(ResourceStrings.ibDlAA8CF5(3220) + ResourceStrings.ibDlAA8CF5(5286) + ResourceStrings.ibDlAA8CF5(3220));
 				return false;
@@ -1180,7 +1180,7 @@ namespace MediaCompatibility
 					showCheckbox = false;
 					// Removes the check box height plus a scaled extra amount, rounded to whole
 					// pixels.
-					moreInfoForm.Height = (int)Math.Round(moreInfoForm.Height - (moreInfoForm.pnlCheckbox.Height + 1.0 * GlobalsMod.TotalSeconds));
+					moreInfoForm.Height = (int)Math.Round(moreInfoForm.Height - (moreInfoForm.pnlCheckbox.Height + 1.0 * GlobalsMod.DpiScaleY));
 				}
 				else if (GlobalsMod.LastError == GlobalsMod.ErrorMessage.NoAudioServiceRunning)
 				{
@@ -1216,7 +1216,7 @@ namespace MediaCompatibility
 				}
 				// Clears a property of the solution link through the thread-safe setter, because
 				// the dialog may have run on the UI thread.
-				MoreInfoDialog.ThreadSafePropertySetter2.SetCtrlProperty<string>(MoreInfoDialog.lnklblSolution, ResourceStrings.ibDlAA8CF5(7976), string.Format(CultureInfo.InvariantCulture, ResourceStrings.ibDlAA8CF5(3220), new object[0]));
+				MoreInfoDialog.ThreadSafeSetter.SetCtrlProperty<string>(MoreInfoDialog.lnklblSolution, ResourceStrings.ibDlAA8CF5(7976), string.Format(CultureInfo.InvariantCulture, ResourceStrings.ibDlAA8CF5(3220), new object[0]));
 			}
 			else if (GlobalsMod.LastError == GlobalsMod.ErrorMessage.Mpeg2Found)
 			{

@@ -87,7 +87,7 @@ namespace Properties
         }
 
         [MethodImpl(MethodImplOptions.NoInlining), SpecialName]
-        internal static string GetLabel()
+        internal static string GetStepScript()
         {
             return ResourceStore.GetString(StringResources.ResourceStrings.GetString(32018), resourceCulture);
         }
