@@ -134,7 +134,7 @@ namespace TestEngine
             set
             {
                 maxVidH = value;
-                GlobalsMod.MaxHeightLimit = value;
+                GlobalsMod.MaxHeight = value;
             }
         }
 
@@ -256,7 +256,7 @@ namespace TestEngine
         public bool VerifyFile(ProductName testForApp, string[] fileNames, object addFileDelegate, IntPtr mainUIHandle, MediaTestMode mediaMode, FileTestMode fileTypeMode)
         {
             if (maxVidH == 0)
-                GlobalsMod.MaxHeightLimit = -1;
+                GlobalsMod.MaxHeight = -1;
 
             if (maxVidW == 0)
                 GlobalsMod.MaxWidth = -1;

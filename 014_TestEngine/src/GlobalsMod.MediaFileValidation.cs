@@ -30,8 +30,8 @@ namespace TestEngine
             AudioStreamFound = false;
             VideoStreamFound = false;
             FrameRate = 0;
-            Width2 = 0;
-            Height2 = 0;
+            VideoWidth = 0;
+            VideoHeight = 0;
             VideoCodecName = string.Empty;
             ChannelCount = 0;
             AudioPresent = false;

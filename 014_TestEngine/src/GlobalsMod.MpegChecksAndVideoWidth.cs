@@ -256,24 +256,24 @@ namespace TestEngine
 			failed = false;
 			if (Operators.CompareString(file.Extension.ToLower(CultureInfo.InvariantCulture), ".yuv", false) == 0)
 			{
-				GlobalsMod.Width2 = GlobalsMod.MediaInfoServices.Width;
+				GlobalsMod.VideoWidth = GlobalsMod.MediaInfoServices.Width;
 			}
 			else
 			{
-				GlobalsMod.Width2 = GlobalsMod.VideoHeader.BmiHeader.Width;
+				GlobalsMod.VideoWidth = GlobalsMod.VideoHeader.BmiHeader.Width;
 			}
 			checked
 			{
-				if (GlobalsMod.Width2 == 0 || Operators.CompareString(file.Extension.ToLower(CultureInfo.InvariantCulture), "EXTENSION_PLACEHOLDER", false) == 0 || (GlobalsMod.Width2 == 704 & Operators.CompareString(file.Extension.ToLower(CultureInfo.InvariantCulture), ".yuv", false) == 0))
+				if (GlobalsMod.VideoWidth == 0 || Operators.CompareString(file.Extension.ToLower(CultureInfo.InvariantCulture), "EXTENSION_PLACEHOLDER", false) == 0 || (GlobalsMod.VideoWidth == 704 & Operators.CompareString(file.Extension.ToLower(CultureInfo.InvariantCulture), ".yuv", false) == 0))
 				{
 					if (GlobalsMod.MediaInfoOpened)
 					{
 						int mediaInfoWidth = Conversions.ToInteger(GlobalsMod.ReadMediaValue("Width", GlobalsMod.InfoKindSelector.Video));
-						if (mediaInfoWidth > GlobalsMod.Width2 & (GlobalsMod.Width2 == 704 | GlobalsMod.Width2 == 0))
+						if (mediaInfoWidth > GlobalsMod.VideoWidth & (GlobalsMod.VideoWidth == 704 | GlobalsMod.VideoWidth == 0))
 						{
-							GlobalsMod.Width2 = mediaInfoWidth;
+							GlobalsMod.VideoWidth = mediaInfoWidth;
 						}
-						if (GlobalsMod.Width2 == 0)
+						if (GlobalsMod.VideoWidth == 0)
 						{
 							GlobalsMod.LastException = new System.Exception("One of the Audio Stream or Video Stream not present (or) both the Audio and Video Streams are not present.");
 							errorLines = MessageCatalog.Messages.InvalidStreamsMessage().Split(new char[]
@@ -297,7 +297,7 @@ namespace TestEngine
 						return false;
 					}
 				}
-				record.Width = GlobalsMod.Width2;
+				record.Width = GlobalsMod.VideoWidth;
 				return false;
 			}
 		}
@@ -307,9 +307,9 @@ namespace TestEngine
 			failed = false;
 			checked
 			{
-				if (GlobalsMod.MaxWidth != -1 || GlobalsMod.MaxHeightLimit != -1)
+				if (GlobalsMod.MaxWidth != -1 || GlobalsMod.MaxHeight != -1)
 				{
-					if ((GlobalsMod.MaxWidth != -1 && width > GlobalsMod.MaxWidth) || (GlobalsMod.MaxHeightLimit != -1 && height > GlobalsMod.MaxHeightLimit))
+					if ((GlobalsMod.MaxWidth != -1 && width > GlobalsMod.MaxWidth) || (GlobalsMod.MaxHeight != -1 && height > GlobalsMod.MaxHeight))
 					{
 						errorLines = string.Format(CultureInfo.InvariantCulture, MessageCatalog.Messages.DimensionAboveMaxMessage(), new object[]
 						{
@@ -317,7 +317,7 @@ namespace TestEngine
 							height,
 							"",
 							GlobalsMod.MaxWidth,
-							GlobalsMod.MaxHeightLimit,
+							GlobalsMod.MaxHeight,
 							GlobalsMod.ErrorArguments[0]
 						}).Split(new char[]
 						{

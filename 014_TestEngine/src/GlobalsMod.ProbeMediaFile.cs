@@ -189,7 +189,7 @@ namespace TestEngine
 								ReadAspectRatio(ref record);
 								ReadRotationAngle(ref record);
 								// MediaFps on the next lines takes the same frame rate.
-								videoSummary = String.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(24628), Width2, Height2, FrameRate);
+								videoSummary = String.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(24628), VideoWidth, VideoHeight, FrameRate);
 								record.Video = videoSummary;
 								record.MediaFps = FrameRate;
 								record.VideoMediaInfo = VideoHeader;
@@ -252,14 +252,14 @@ namespace TestEngine
 								// or less counts as unread.
 								if (AllowFallbackProbe & Information.IsNothing(VideoHeader) == false)
 								{
-									Width2 = Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22548), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
-									if (Width2 <= 0)
+									VideoWidth = Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22548), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
+									if (VideoWidth <= 0)
 									{
 										dimensionsRead = false;
 									}
 									else
 									{
-										record.Width = Width2;
+										record.Width = VideoWidth;
 									}
 								}
 								else
@@ -285,14 +285,14 @@ namespace TestEngine
 									// Same fallback rule as for the width.
 									if (AllowFallbackProbe & Information.IsNothing(VideoHeader) == false)
 									{
-										Height2 = Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22562), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
-										if (Height2 <= 0)
+										VideoHeight = Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22562), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
+										if (VideoHeight <= 0)
 										{
 											dimensionsRead = false;
 										}
 										else
 										{
-											record.Height = Height2;
+											record.Height = VideoHeight;
 										}
 									}
 									else
@@ -317,7 +317,7 @@ namespace TestEngine
 								ReadAspectRatio(ref record);
 								ReadRotationAngle(ref record);
 								HasVideo = true;
-								videoSummary = String.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(24628), Width2, Height2, FrameRate);
+								videoSummary = String.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(24628), VideoWidth, VideoHeight, FrameRate);
 								record.Video = videoSummary;
 								record.MediaFps = FrameRate;
 								record.VideoCodecName = MediaInfoHandle.Get(TestEngine.MediaInfoLib.StreamKind.Video, 0, TestEngine.MediaInfoLib.Parameters.Codec);

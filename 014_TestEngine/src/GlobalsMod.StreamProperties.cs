@@ -21,23 +21,23 @@ namespace TestEngine
 			failed = false;
 			if (file.Extension.ToLower(System.Globalization.CultureInfo.InvariantCulture) == StringResources.ResourceStrings.ibDlAA8CF5(2588))
 			{
-				Height2 = TestEngine.GlobalsMod.MediaInfoServices.Height;
+				VideoHeight = TestEngine.GlobalsMod.MediaInfoServices.Height;
 			}
 			else
 			{
-				Height2 = TestEngine.GlobalsMod.VideoHeader.BmiHeader.Height;
+				VideoHeight = TestEngine.GlobalsMod.VideoHeader.BmiHeader.Height;
 			}
 			// The probe is consulted when the header height is zero, the extension matches the
-			// resource-selected type, or the height exceeds MaxHeightLimit; a limit of -1 disables
+			// resource-selected type, or the height exceeds MaxHeight; a limit of -1 disables
 			// the size check.
-			if (Height2 == 0 | ((file.Extension.ToLower(System.Globalization.CultureInfo.InvariantCulture) == StringResources.ResourceStrings.ibDlAA8CF5(16412))) | (Height2 > MaxHeightLimit & (MaxHeightLimit != -1)))
+			if (VideoHeight == 0 | ((file.Extension.ToLower(System.Globalization.CultureInfo.InvariantCulture) == StringResources.ResourceStrings.ibDlAA8CF5(16412))) | (VideoHeight > MaxHeight & (MaxHeight != -1)))
 			{
 				if (MediaInfoOpened)
 				{
-					Height2 = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(ReadMediaValue("Height", GlobalsMod.InfoKindSelector._1_VideoStream));
+					VideoHeight = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(ReadMediaValue("Height", GlobalsMod.InfoKindSelector._1_VideoStream));
 					// A probed height of zero or above 2500 counts as invalid, e.g. 2160 passes
 					// and 4320 fails.
-					if ((Height2 == 0 | Height2 > 2500))
+					if ((VideoHeight == 0 | VideoHeight > 2500))
 					{
 						LastException = new System.Exception("Invalid audio or video streams for valid file");
 						messageLines = MessageCatalog.Messages.InvalidStreamsMessage().Split('*');
@@ -55,7 +55,7 @@ namespace TestEngine
 					return false;
 				}
 			}
-			record.Height = Height2;
+			record.Height = VideoHeight;
 			// The return value is always false; the outcome is carried by failed, and
 			// record.Height is written only when no error path was taken.
 			return false;
@@ -311,14 +311,14 @@ namespace TestEngine
 			{
 				if ((AllowFallbackProbe) & (VideoHeader != null))
 				{
-					Width2 = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue("Width", GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
-					if (Width2 <= 0)
+					VideoWidth = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue("Width", GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
+					if (VideoWidth <= 0)
 					{
 						failed = true;
 					}
 					else
 					{
-						return Convert.ToString(Width2);
+						return Convert.ToString(VideoWidth);
 					}
 				}
 				else
@@ -328,21 +328,21 @@ namespace TestEngine
 			}
 			else
 			{
-				Width2 = int.Parse(widthText, System.Globalization.CultureInfo.InvariantCulture);
+				VideoWidth = int.Parse(widthText, System.Globalization.CultureInfo.InvariantCulture);
 				// Widths under 10 are treated as unreliable and replaced by the fallback probe
 				// when allowed; otherwise failed is set, but a positive width is still returned.
-				if (Width2 < 10)
+				if (VideoWidth < 10)
 				{
 					if ((AllowFallbackProbe) & (VideoHeader != null))
 					{
-						Width2 = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue("Width", GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
-						if (Width2 <= 0)
+						VideoWidth = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue("Width", GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
+						if (VideoWidth <= 0)
 						{
 							failed = true;
 						}
 						else
 						{
-							return Convert.ToString(Width2);
+							return Convert.ToString(VideoWidth);
 						}
 					}
 					else
@@ -350,13 +350,13 @@ namespace TestEngine
 						failed = true;
 					}
 				}
-				if (Width2 <= 0)
+				if (VideoWidth <= 0)
 				{
 					failed = true;
 				}
 				else
 				{
-					return Convert.ToString(Width2);
+					return Convert.ToString(VideoWidth);
 				}
 			}
 			return string.Empty;
@@ -370,14 +370,14 @@ namespace TestEngine
 			{
 				if (AllowFallbackProbe & (VideoHeader != null))
 				{
-					Height2 = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue("Height", GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
-					if (Height2 == 0)
+					VideoHeight = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue("Height", GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
+					if (VideoHeight == 0)
 					{
 						failed = true;
 					}
 					else
 					{
-						return Convert.ToString(Height2);
+						return Convert.ToString(VideoHeight);
 					}
 				}
 				else
@@ -387,21 +387,21 @@ namespace TestEngine
 			}
 			else
 			{
-				Height2 = int.Parse(heightText, System.Globalization.CultureInfo.InvariantCulture);
+				VideoHeight = int.Parse(heightText, System.Globalization.CultureInfo.InvariantCulture);
 				// Same rule as for width, though here only zero fails; a negative height from the
 				// probe is returned as valid.
-				if (Height2 < 10)
+				if (VideoHeight < 10)
 				{
 					if ((AllowFallbackProbe) & (VideoHeader != null))
 					{
-						Height2 = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue("Height", GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
-						if (Height2 == 0)
+						VideoHeight = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue("Height", GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
+						if (VideoHeight == 0)
 						{
 							failed = true;
 						}
 						else
 						{
-							return Convert.ToString(Height2);
+							return Convert.ToString(VideoHeight);
 						}
 					}
 					else
@@ -409,13 +409,13 @@ namespace TestEngine
 						failed = true;
 					}
 				}
-				if (Height2 == 0)
+				if (VideoHeight == 0)
 				{
 					failed = true;
 				}
 				else
 				{
-					return Convert.ToString(Height2);
+					return Convert.ToString(VideoHeight);
 				}
 			}
 			return string.Empty;

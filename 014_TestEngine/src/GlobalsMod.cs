@@ -273,7 +273,7 @@ namespace TestEngine
 
         internal static int MaxWidth;
 
-        internal static int MaxHeightLimit;
+        internal static int MaxHeight;
 
         internal static int MinWidth;
 
@@ -454,9 +454,9 @@ namespace TestEngine
 
         private static int FrameRate;
 
-        private static int Width2;
+        private static int VideoWidth;
 
-        private static int Height2;
+        private static int VideoHeight;
 
         private static string VideoCodecName;
 
