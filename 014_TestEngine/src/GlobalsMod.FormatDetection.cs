@@ -19,17 +19,17 @@ namespace TestEngine
         /// <summary>
         /// Checks if the file properties are valid for transcode.
         /// </summary>
-        /// <param name="sMediaFileName">The Name of the file to verify.</param>
-        /// <param name="sType">The Media File Format to verify.</param>
+        /// <param name="filePath">The Name of the file to verify.</param>
+        /// <param name="unsupportedFormats">The Media File Formats that are not supported.</param>
         /// <returns>True if successful.</returns>
         [MethodImpl(MethodImplOptions.NoInlining)]
-        private static bool ValidateFormat(string sMediaFileName, GlobalsMod.MediaFileFormats sType)
+        private static bool ValidateFormat(string filePath, GlobalsMod.MediaFileFormats unsupportedFormats)
         {
             // Category must not be null here. The Category test is made before the extension test,
             // so a cp3 file with a .wmv extension is checked only against MKV.
             if (Category.ToLower(System.Globalization.CultureInfo.InvariantCulture).Trim().Contains("cp3"))
             {
-                if (!IsFormatAllowed(GlobalsMod.MediaFileFormats.MKV, "MKV", sType))
+                if (!IsFormatAllowed(GlobalsMod.MediaFileFormats.MKV, "MKV", unsupportedFormats))
                 {
                     // The format string has no placeholders, so string.Format returns the text
                     // unchanged.
@@ -37,9 +37,9 @@ namespace TestEngine
                     return false;
                 }
             }
-            else if (string.Compare(Path.GetExtension(sMediaFileName), ".wm", StringComparison.OrdinalIgnoreCase) == 0 | string.Compare(Path.GetExtension(sMediaFileName), ".wmv", StringComparison.OrdinalIgnoreCase) == 0)
+            else if (string.Compare(Path.GetExtension(filePath), ".wm", StringComparison.OrdinalIgnoreCase) == 0 | string.Compare(Path.GetExtension(filePath), ".wmv", StringComparison.OrdinalIgnoreCase) == 0)
             {
-                if (!IsFormatAllowed(GlobalsMod.MediaFileFormats.RM, ".wmv", sType))
+                if (!IsFormatAllowed(GlobalsMod.MediaFileFormats.RM, ".wmv", unsupportedFormats))
                 {
                     WriteIntoLog("TranscodeValidation Failed because " + string.Format(System.Globalization.CultureInfo.InvariantCulture, "CRIT_SEVERE_TRANSCODE_CP3", new object[] { }));
                     return false;
@@ -66,13 +66,13 @@ namespace TestEngine
             // VideoCodec must not be null.
             if (VideoCodec.ToLower(System.Globalization.CultureInfo.InvariantCulture).Contains("real"))
             {
-                if (!IsFormatAllowed(GlobalsMod.MediaFileFormats.RealMedia_RMVB, "RMVB", sType))
+                if (!IsFormatAllowed(GlobalsMod.MediaFileFormats.RealMedia_RMVB, "RMVB", unsupportedFormats))
                 {
                     WriteIntoLog("TranscodeValidation Failed because " + string.Format(System.Globalization.CultureInfo.InvariantCulture, "CRIT_SEVERE_TRANSCODE_CP3", new object[] { }));
                     return false;
                 }
             }
-            else if (!IsFormatAllowed(GlobalsMod.MediaFileFormats.RealMedia, ".rm", sType))
+            else if (!IsFormatAllowed(GlobalsMod.MediaFileFormats.RealMedia, ".rm", unsupportedFormats))
             {
                 WriteIntoLog("TranscodeValidation Failed because " + string.Format(System.Globalization.CultureInfo.InvariantCulture, "CRIT_SEVERE_TRANSCODE_CP3", new object[] { }));
                 return false;

@@ -121,7 +121,7 @@ namespace TestEngine
 
         [SecurityPermission(SecurityAction.LinkDemand, Flags = SecurityPermissionFlag.UnmanagedCode)]
         [MethodImpl(MethodImplOptions.NoInlining)]
-        internal static bool ValidateMediaFile(string filePath, ref Exception error, MediaFileFormats allowedFormats)
+        internal static bool ValidateMediaFile(string filePath, ref Exception error, MediaFileFormats unsupportedFormats)
         {
             // probeResult is filled by InspectMediaFile and later passed to
             // ValidateStreamsForMode; it stays false if inspection throws before setting it.
@@ -208,7 +208,7 @@ namespace TestEngine
                 return false;
             }
 
-            result = TryValidateFile(filePath, allowedFormats, ref handled);
+            result = TryValidateFile(filePath, unsupportedFormats, ref handled);
             if (handled)
             {
                 return result;
@@ -254,7 +254,7 @@ namespace TestEngine
                 || string.Compare(Path.GetExtension(filePath), StringResources.ResourceStrings.GetString(18244), StringComparison.OrdinalIgnoreCase) == 0;
             // The non-short-circuit & means IsFormatAllowed is always evaluated, even for files
             // that are not SWF.
-            if (isSwf & IsFormatAllowed(MediaFileFormats.SWF, StringResources.ResourceStrings.GetString(18256), allowedFormats))
+            if (isSwf & IsFormatAllowed(MediaFileFormats.SWF, StringResources.ResourceStrings.GetString(18256), unsupportedFormats))
             {
                 Swf swf = new Swf(filePath);
                 // A compressed SWF is always rejected; an uncompressed one is rejected only in
@@ -317,12 +317,12 @@ namespace TestEngine
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
-        private static bool ValidateMpegFormat(string filePath, MediaFileFormats allowedFormats)
+        private static bool ValidateMpegFormat(string filePath, MediaFileFormats unsupportedFormats)
         {
             // The checks run in order and the first match decides the result; the product-specific
             // DMC checks come after the format-permission checks.
             if (Category.Contains(StringResources.ResourceStrings.GetString(10232))
-                && !IsFormatAllowed(MediaFileFormats.MPEG2_AVCHD, StringResources.ResourceStrings.GetString(18442), allowedFormats))
+                && !IsFormatAllowed(MediaFileFormats.MPEG2_AVCHD, StringResources.ResourceStrings.GetString(18442), unsupportedFormats))
             {
                 WriteIntoLog(StringResources.ResourceStrings.GetString(3220) + string.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(18458)));
                 return false;
@@ -330,7 +330,7 @@ namespace TestEngine
 
             if (Category.Contains(StringResources.ResourceStrings.GetString(10214))
                 && string.Compare(Path.GetExtension(filePath), StringResources.ResourceStrings.GetString(7410), StringComparison.OrdinalIgnoreCase) == 0
-                && !IsFormatAllowed(MediaFileFormats.MPEG2_VOB, StringResources.ResourceStrings.GetString(18588), allowedFormats))
+                && !IsFormatAllowed(MediaFileFormats.MPEG2_VOB, StringResources.ResourceStrings.GetString(18588), unsupportedFormats))
             {
                 WriteIntoLog(StringResources.ResourceStrings.GetString(3220) + string.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(18598)));
                 return false;
@@ -365,7 +365,7 @@ namespace TestEngine
                 {
                     if ((Category.Contains(StringResources.ResourceStrings.GetString(18722))
                          || string.Compare(Path.GetExtension(filePath), StringResources.ResourceStrings.GetString(18730), StringComparison.OrdinalIgnoreCase) == 0)
-                        && !IsFormatAllowed(MediaFileFormats.MPEG2_TS, StringResources.ResourceStrings.GetString(18740), allowedFormats))
+                        && !IsFormatAllowed(MediaFileFormats.MPEG2_TS, StringResources.ResourceStrings.GetString(18740), unsupportedFormats))
                     {
                         WriteIntoLog(StringResources.ResourceStrings.GetString(3220) + string.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(18764)));
                         return false;
@@ -391,13 +391,13 @@ namespace TestEngine
                     if (!DecoderFailed
                         && Category.ToLower(CultureInfo.InvariantCulture).Contains(StringResources.ResourceStrings.GetString(10214))
                         && VideoCodec.ToLower(CultureInfo.InvariantCulture).Contains(StringResources.ResourceStrings.GetString(10138))
-                        && !IsFormatAllowed(MediaFileFormats.MPEG2, StringResources.ResourceStrings.GetString(12046), allowedFormats))
+                        && !IsFormatAllowed(MediaFileFormats.MPEG2, StringResources.ResourceStrings.GetString(12046), unsupportedFormats))
                     {
                         WriteIntoLog(StringResources.ResourceStrings.GetString(3220) + string.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(12062)));
                         return false;
                     }
                 }
-                else if (!IsFormatAllowed(MediaFileFormats.MPEG1, StringResources.ResourceStrings.GetString(18902), allowedFormats))
+                else if (!IsFormatAllowed(MediaFileFormats.MPEG1, StringResources.ResourceStrings.GetString(18902), unsupportedFormats))
                 {
                     WriteIntoLog(StringResources.ResourceStrings.GetString(3220) + string.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(18918)));
                     return false;
@@ -408,27 +408,27 @@ namespace TestEngine
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
-        private static bool ValidateContainerFormat(MediaFileFormats allowedFormats)
+        private static bool ValidateContainerFormat(MediaFileFormats unsupportedFormats)
         {
             // Matching is done on a lower-cased copy so the resource strings compared against it
             // must be lower case.
             string text = ContainerFormat.ToLower(CultureInfo.InvariantCulture);
             if (text.Trim().Contains(StringResources.ResourceStrings.GetString(19048))
-                && !IsFormatAllowed(MediaFileFormats.ThirdGen3G2, StringResources.ResourceStrings.GetString(19058), allowedFormats))
+                && !IsFormatAllowed(MediaFileFormats.ThirdGen3G2, StringResources.ResourceStrings.GetString(19058), unsupportedFormats))
             {
                 WriteIntoLog(StringResources.ResourceStrings.GetString(3220) + string.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(19068)));
                 return false;
             }
 
             if (text.Trim().Contains(StringResources.ResourceStrings.GetString(8502))
-                && !IsFormatAllowed(MediaFileFormats.ThirdGen3GP, StringResources.ResourceStrings.GetString(19192), allowedFormats))
+                && !IsFormatAllowed(MediaFileFormats.ThirdGen3GP, StringResources.ResourceStrings.GetString(19192), unsupportedFormats))
             {
                 WriteIntoLog(StringResources.ResourceStrings.GetString(3220) + string.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(19202)));
                 return false;
             }
 
             if (text.Trim().Contains(StringResources.ResourceStrings.GetString(8292))
-                && !IsFormatAllowed(MediaFileFormats.MPEG4_MOV, StringResources.ResourceStrings.GetString(19326), allowedFormats))
+                && !IsFormatAllowed(MediaFileFormats.MPEG4_MOV, StringResources.ResourceStrings.GetString(19326), unsupportedFormats))
             {
                 WriteIntoLog(StringResources.ResourceStrings.GetString(3220) + string.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(19356)));
                 return false;
@@ -440,7 +440,7 @@ namespace TestEngine
                 || (ContainerFormat.ToLower(CultureInfo.InvariantCulture).Contains(StringResources.ResourceStrings.GetString(10280)) && !string.IsNullOrEmpty(VideoCodec))
                 || VideoCodecName.ToLower(CultureInfo.InvariantCulture).Trim().Contains(StringResources.ResourceStrings.GetString(8248)))
             {
-                if (!IsFormatAllowed(MediaFileFormats.MPEG4, StringResources.ResourceStrings.GetString(19500), allowedFormats))
+                if (!IsFormatAllowed(MediaFileFormats.MPEG4, StringResources.ResourceStrings.GetString(19500), unsupportedFormats))
                 {
                     WriteIntoLog(StringResources.ResourceStrings.GetString(3220) + string.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(19516)));
                     return false;
@@ -451,7 +451,7 @@ namespace TestEngine
             // same message as the rule above.
             if (text.Trim().Contains(StringResources.ResourceStrings.GetString(19646))
                 && ContainerFormat.ToLower(CultureInfo.InvariantCulture).Trim().Contains(StringResources.ResourceStrings.GetString(19664))
-                && !IsFormatAllowed(MediaFileFormats.MPEG4, StringResources.ResourceStrings.GetString(19500), allowedFormats))
+                && !IsFormatAllowed(MediaFileFormats.MPEG4, StringResources.ResourceStrings.GetString(19500), unsupportedFormats))
             {
                 WriteIntoLog(StringResources.ResourceStrings.GetString(3220) + string.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(19516)));
                 return false;
@@ -461,13 +461,13 @@ namespace TestEngine
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
-        private static bool ValidateWindowsMediaFormat(string filePath, MediaFileFormats allowedFormats)
+        private static bool ValidateWindowsMediaFormat(string filePath, MediaFileFormats unsupportedFormats)
         {
             // The extension rule takes priority: a matching file is decided here alone and skips
             // every other Windows Media check.
             if (string.Compare(Path.GetExtension(filePath), StringResources.ResourceStrings.GetString(16412), true, CultureInfo.InvariantCulture) == 0)
             {
-                if (!IsFormatAllowed(MediaFileFormats.DVRMS, StringResources.ResourceStrings.GetString(19674), allowedFormats))
+                if (!IsFormatAllowed(MediaFileFormats.DVRMS, StringResources.ResourceStrings.GetString(19674), unsupportedFormats))
                 {
                     WriteIntoLog(StringResources.ResourceStrings.GetString(3220) + string.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(19690)));
                     return false;
@@ -482,13 +482,13 @@ namespace TestEngine
             {
                 if (string.Compare(Path.GetExtension(filePath).ToLower(CultureInfo.InvariantCulture), StringResources.ResourceStrings.GetString(19820), StringComparison.OrdinalIgnoreCase) == 0)
                 {
-                    if (!IsFormatAllowed(MediaFileFormats.ASF_VIDEO, StringResources.ResourceStrings.GetString(19832), allowedFormats))
+                    if (!IsFormatAllowed(MediaFileFormats.ASF_VIDEO, StringResources.ResourceStrings.GetString(19832), unsupportedFormats))
                     {
                         WriteIntoLog(StringResources.ResourceStrings.GetString(3220) + string.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(19842)));
                         return false;
                     }
                 }
-                else if (!IsFormatAllowed(MediaFileFormats.ASF_Audio, StringResources.ResourceStrings.GetString(19998), allowedFormats))
+                else if (!IsFormatAllowed(MediaFileFormats.ASF_Audio, StringResources.ResourceStrings.GetString(19998), unsupportedFormats))
                 {
                     WriteIntoLog(StringResources.ResourceStrings.GetString(3220) + string.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(19842)));
                     return false;
@@ -496,7 +496,7 @@ namespace TestEngine
             }
 
             if (VideoCodec.ToLower(CultureInfo.InvariantCulture).Trim().Contains(StringResources.ResourceStrings.GetString(20008))
-                && !IsFormatAllowed(MediaFileFormats.G2M3, StringResources.ResourceStrings.GetString(20020), allowedFormats))
+                && !IsFormatAllowed(MediaFileFormats.G2M3, StringResources.ResourceStrings.GetString(20020), unsupportedFormats))
             {
                 WriteIntoLog(StringResources.ResourceStrings.GetString(3220) + string.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(20062)));
                 return false;
@@ -508,7 +508,7 @@ namespace TestEngine
                 || !string.IsNullOrEmpty(VideoCodec)
                 || ContainerFormat.ToLower(CultureInfo.InvariantCulture).Trim().Contains(StringResources.ResourceStrings.GetString(10558)))
             {
-                if (!IsFormatAllowed(MediaFileFormats.ASF_VIDEO, StringResources.ResourceStrings.GetString(20218), allowedFormats))
+                if (!IsFormatAllowed(MediaFileFormats.ASF_VIDEO, StringResources.ResourceStrings.GetString(20218), unsupportedFormats))
                 {
                     WriteIntoLog(StringResources.ResourceStrings.GetString(3220) + string.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(20260)));
                     return false;

@@ -632,13 +632,13 @@ namespace TestEngine
 			return result;
 		}
 		[MethodImpl(MethodImplOptions.NoInlining)]
-		private static bool TryValidateFile(string fileToTest, GlobalsMod.MediaFileFormats parsedFileFormatViaHeaderParse, ref bool isMediaTestRequired)
+		private static bool TryValidateFile(string fileToTest, GlobalsMod.MediaFileFormats unsupportedFormats, ref bool isMediaTestRequired)
 		{
 			isMediaTestRequired = false;
 			// Codecs and the container format must be detected first, because IsSupportedFile is
 			// evaluated after this call and may read them.
 			DetectCodecs(fileToTest);
-			if (!IsSupportedFile(parsedFileFormatViaHeaderParse, fileToTest))
+			if (!IsSupportedFile(unsupportedFormats, fileToTest))
 			{
 				IsFormatAccepted = false;
 				isMediaTestRequired = true;

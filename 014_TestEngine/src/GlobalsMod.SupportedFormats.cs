@@ -15,12 +15,12 @@ namespace TestEngine
     public sealed partial class GlobalsMod
     {
         /// <summary>
-        /// Decides whether the file at FilePath may be loaded, given val, a set of MediaFileFormats
+        /// Decides whether the file at FilePath may be loaded, given unsupportedFormats, a set of MediaFileFormats
         /// flags for the current product. A false result leaves the reason in LastError and the two
         /// halves of the message in ErrorArguments[1] and [2].
         /// </summary>
         [MethodImpl(MethodImplOptions.NoInlining)]
-        static bool IsSupportedFile(MediaFileFormats val, string FilePath)
+        static bool IsSupportedFile(MediaFileFormats unsupportedFormats, string FilePath)
         {
             // In Data test mode every file is accepted and none of the checks below run.
             if (GlobalsMod.MediaMode == TestEngine.MediaTestMode.Data)
@@ -54,7 +54,7 @@ namespace TestEngine
             // refused even when that list lets it through.
             if (string.Compare(System.IO.Path.GetExtension(FilePath), ".idx", StringComparison.OrdinalIgnoreCase) == 0)
             {
-                if (!IsFormatAllowed(MediaFileFormats.WTV, MessageCatalog.Messages.WtvFormatName(), val))
+                if (!IsFormatAllowed(MediaFileFormats.WTV, MessageCatalog.Messages.WtvFormatName(), unsupportedFormats))
                 {
                     WriteIntoLog("" + string.Format(CultureInfo.InvariantCulture, "Microsoft WTV ", new object[0]));
                     return false;
@@ -103,7 +103,7 @@ namespace TestEngine
                 case "ivf":
                     {
                         // Uses the static GlobalsMod.FilePath rather than the FilePath parameter.
-                        return ValidateMpegFormat(GlobalsMod.FilePath, val);
+                        return ValidateMpegFormat(GlobalsMod.FilePath, unsupportedFormats);
                     }
 
                 case "mpeg image":
@@ -120,23 +120,23 @@ namespace TestEngine
                 case "ps2 video":
                 case "hdv":
                     {
-                        return ValidateContainerFormat(val);
+                        return ValidateContainerFormat(unsupportedFormats);
                     }
                 case "w":
                     {
-                        return ValidateFormat(FilePath, val);
+                        return ValidateFormat(FilePath, unsupportedFormats);
                     }
 
                 case "mp3":
                 case "mp2":
                 case "mp1":
                     {
-                        return IsFormatAllowed(MediaFileFormats.MPEG1, "3GPP", val);
+                        return IsFormatAllowed(MediaFileFormats.MPEG1, "3GPP", unsupportedFormats);
                     }
 
                 case "aac":
                     {
-                        return IsFormatAllowed(MediaFileFormats.MPEG2, "AAC", val);
+                        return IsFormatAllowed(MediaFileFormats.MPEG2, "AAC", unsupportedFormats);
                     }
 
                 case "wav":
@@ -144,7 +144,7 @@ namespace TestEngine
                 case "audio-video interleaved":
                 case "multiplexed audio-video":
                     {
-                        return ValidateWindowsMediaFormat(FilePath, val);
+                        return ValidateWindowsMediaFormat(FilePath, unsupportedFormats);
                     }
 
                 case "au":
@@ -160,7 +160,7 @@ namespace TestEngine
                         }
                         else
                         {
-                            return IsFormatAllowed(MediaFileFormats.SWF, "au", val);
+                            return IsFormatAllowed(MediaFileFormats.SWF, "au", unsupportedFormats);
                         }
                     }
 
@@ -179,30 +179,30 @@ namespace TestEngine
                         }
                         else
                         {
-                            return IsFormatAllowed(MediaFileFormats.AAC, "raw PCM", val);
+                            return IsFormatAllowed(MediaFileFormats.AAC, "raw PCM", unsupportedFormats);
                         }
                     }
 
                 case "quicktime/ magic header":
                 case "mastroska/ magic header":
                     {
-                        return IsFormatAllowed(MediaFileFormats.QuickTime, "Embedded audio", val);
+                        return IsFormatAllowed(MediaFileFormats.QuickTime, "Embedded audio", unsupportedFormats);
                     }
 
                 case "moto. ad. fix. pws. seq.":
                 case "sdp":
                     {
-                        return IsFormatAllowed(MediaFileFormats.FLV, "RPM", val);
+                        return IsFormatAllowed(MediaFileFormats.FLV, "RPM", unsupportedFormats);
                     }
 
                 case "moto. raw audio":
                     {
-                        return IsFormatAllowed(MediaFileFormats.MP3, "raw audio PCM", val);
+                        return IsFormatAllowed(MediaFileFormats.MP3, "raw audio PCM", unsupportedFormats);
                     }
 
                 case "wma":
                     {
-                        return IsFormatAllowed(MediaFileFormats.AVI, "Windows Media audio", val);
+                        return IsFormatAllowed(MediaFileFormats.AVI, "Windows Media audio", unsupportedFormats);
                     }
 
             }
@@ -211,28 +211,28 @@ namespace TestEngine
         }
 
         /// <summary>
-        /// val works as a block list. The file is refused only when every bit of the format flag is
-        /// set in val. For example, a format flag of 0b0100 is refused when val is 0b0110 and
-        /// allowed when val is 0b0010.
+        /// unsupportedFormats works as a block list. The file is refused only when every bit of the format flag is
+        /// set in unsupportedFormats. For example, a format flag of 0b0100 is refused when unsupportedFormats is 0b0110 and
+        /// allowed when unsupportedFormats is 0b0010.
         /// </summary>
         [MethodImpl(MethodImplOptions.NoInlining)]
-        static bool IsFormatAllowed(MediaFileFormats FormatListReceivedFromProductSettings, string ErrorMessageTextPostFormatNotSupported, MediaFileFormats ValueOfFormatToBeMatchedTheListFor)
+        static bool IsFormatAllowed(MediaFileFormats format, string formatName, MediaFileFormats unsupportedFormats)
         {
             try
             {
                 // MediaFileFormats.None means nothing is blocked, so the file is allowed without
                 // looking at the flags.
-                if (ValueOfFormatToBeMatchedTheListFor != MediaFileFormats.None)
+                if (unsupportedFormats != MediaFileFormats.None)
                 {
-                    if ((ValueOfFormatToBeMatchedTheListFor & FormatListReceivedFromProductSettings) == FormatListReceivedFromProductSettings)
+                    if ((unsupportedFormats & format) == format)
                     {
                         // The display name fills the first placeholder of the catalog message and
                         // ErrorArguments[0] fills the second.
-                        string[] StringArray = string.Format(CultureInfo.InvariantCulture, MessageCatalog.Messages.FormatNotSupportedMessage(), ErrorMessageTextPostFormatNotSupported, ErrorArguments[0], "").Split('*');
+                        string[] StringArray = string.Format(CultureInfo.InvariantCulture, MessageCatalog.Messages.FormatNotSupportedMessage(), formatName, ErrorArguments[0], "").Split('*');
                         LastError = ErrorMessage.FormatNotSupported;
                         ErrorArguments[1] = StringArray[0];
                         ErrorArguments[2] = StringArray[1];
-                        WriteIntoLog("" + string.Format(CultureInfo.InvariantCulture, "{0} format is not supported", ErrorMessageTextPostFormatNotSupported, ""));
+                        WriteIntoLog("" + string.Format(CultureInfo.InvariantCulture, "{0} format is not supported", formatName, ""));
                         return false;
                     }
                     else
