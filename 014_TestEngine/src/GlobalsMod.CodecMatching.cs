@@ -38,20 +38,20 @@ namespace TestEngine
 		[SecurityPermission(SecurityAction.LinkDemand)]
 		public static string CheckGeneralFormatFromMediaInfo()
 		{
-			string text = string.Empty;
+			string format = string.Empty;
 			if (!Information.IsNothing(MediaInfoHandle))
 			{
-				text = MediaInfoHandle.Get(StreamKind.General, 0, MediaInfoLib.Parameters.CodecId);
-				if (string.IsNullOrEmpty(text))
+				format = MediaInfoHandle.Get(StreamKind.General, 0, MediaInfoLib.Parameters.CodecId);
+				if (string.IsNullOrEmpty(format))
 				{
-					text = MediaInfoHandle.Get(StreamKind.General, 0, MediaInfoLib.Parameters.Codec);
-					if (string.IsNullOrEmpty(text))
+					format = MediaInfoHandle.Get(StreamKind.General, 0, MediaInfoLib.Parameters.Codec);
+					if (string.IsNullOrEmpty(format))
 					{
-						text = MediaInfoHandle.Get(StreamKind.Video, 0, MediaInfoLib.Parameters.Codec);
+						format = MediaInfoHandle.Get(StreamKind.Video, 0, MediaInfoLib.Parameters.Codec);
 					}
 				}
 			}
-			return text;
+			return format;
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -258,11 +258,11 @@ namespace TestEngine
             {
                 try
                 {
-                    byte[] array = new byte[7];
+                    byte[] header = new byte[7];
                     fileStream.Seek(8L, SeekOrigin.Begin);
-                    fileStream.Read(array, 0, array.Length);
-                    string @string = Encoding.ASCII.GetString(array);
-                    if (string.Compare(@string, StringResources.ResourceStrings.ibDlAA8CF5(5072), StringComparison.OrdinalIgnoreCase) == 0)
+                    fileStream.Read(header, 0, header.Length);
+                    string signature = Encoding.ASCII.GetString(header);
+                    if (string.Compare(signature, StringResources.ResourceStrings.ibDlAA8CF5(5072), StringComparison.OrdinalIgnoreCase) == 0)
                     {
                         result = candidate;
                         handled = true;
@@ -274,8 +274,7 @@ namespace TestEngine
                 catch (Exception ex)
                 {
                     ProjectData.SetProjectError(ex);
-                    Exception ex2 = ex;
-                    WriteIntoLog(StringResources.ResourceStrings.ibDlAA8CF5(3220) + string.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.ibDlAA8CF5(22848), ex2.Message, StringResources.ResourceStrings.ibDlAA8CF5(3220), StringResources.ResourceStrings.ibDlAA8CF5(3220), ex2.StackTrace) + StringResources.ResourceStrings.ibDlAA8CF5(3220));
+                    WriteIntoLog(StringResources.ResourceStrings.ibDlAA8CF5(3220) + string.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.ibDlAA8CF5(22848), ex.Message, StringResources.ResourceStrings.ibDlAA8CF5(3220), StringResources.ResourceStrings.ibDlAA8CF5(3220), ex.StackTrace) + StringResources.ResourceStrings.ibDlAA8CF5(3220));
                     handled = true;
                     bool matched = false;
                     ProjectData.ClearProjectError();
@@ -416,12 +415,12 @@ namespace TestEngine
         private static bool TryResolveVideoFamily(ref string result, string candidate, ref bool handled)
         {
             handled = false;
-            string text = MediaInfoHandle.Get(StreamKind.Video, 0, MediaInfoLib.Parameters.FormatFamily);
-            if (!string.IsNullOrEmpty(text))
+            string family = MediaInfoHandle.Get(StreamKind.Video, 0, MediaInfoLib.Parameters.FormatFamily);
+            if (!string.IsNullOrEmpty(family))
             {
-                if (text.Contains(candidate))
+                if (family.Contains(candidate))
                 {
-                    result = text;
+                    result = family;
                 }
                 else
                 {
@@ -443,12 +442,12 @@ namespace TestEngine
             bool resolved = default(bool);
             if (MediaInfoHandle != null)
             {
-                string text = MediaInfoHandle.Get(StreamKind.Video, 0, MediaInfoLib.Parameters.FormatFamily);
-                if (!string.IsNullOrEmpty(text))
+                string family = MediaInfoHandle.Get(StreamKind.Video, 0, MediaInfoLib.Parameters.FormatFamily);
+                if (!string.IsNullOrEmpty(family))
                 {
-                    if (text.Contains(candidate))
+                    if (family.Contains(candidate))
                     {
-                        result = text;
+                        result = family;
                     }
                     else
                     {

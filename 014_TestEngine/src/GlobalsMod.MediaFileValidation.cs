@@ -154,12 +154,12 @@ namespace TestEngine
 
                     ProjectData.ClearProjectError();
                 }
-                catch (Exception ex2)
+                catch (Exception ex)
                 {
-                    ProjectData.SetProjectError(ex2);
+                    ProjectData.SetProjectError(ex);
                     // Any other exception, such as an I/O or access error, is logged and
                     // classified by the same handler, so its own message is what is reported.
-                    result = HandleMediaException(ref error, ex2, ref handled);
+                    result = HandleMediaException(ref error, ex, ref handled);
                     if (handled)
                     {
                         ProjectData.ClearProjectError();
@@ -169,14 +169,13 @@ namespace TestEngine
                     ProjectData.ClearProjectError();
                 }
             }
-            catch (Exception ex4)
+            catch (Exception ex)
             {
                 // Any exception reaching here is logged with its stack trace and stored in error,
                 // but validation is not stopped; the checks below still run.
-                ProjectData.SetProjectError(ex4);
-                Exception ex5 = ex4;
-                string message = ex5.Message;
-                string stackTrace = ex5.StackTrace;
+                ProjectData.SetProjectError(ex);
+                string message = ex.Message;
+                string stackTrace = ex.StackTrace;
                 WriteIntoLog(StringResources.ResourceStrings.GetString(3220) + string.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(18090), message, StringResources.ResourceStrings.GetString(3220), StringResources.ResourceStrings.GetString(3220), stackTrace) + StringResources.ResourceStrings.GetString(3220));
                 if (Information.IsNothing(MediaInfoServices))
                 {
@@ -186,7 +185,7 @@ namespace TestEngine
                 // FatalFailure is cleared so the DirectShow-mode rejection further down does not
                 // treat this exception as fatal.
                 FatalFailure = false;
-                error = ex5;
+                error = ex;
                 ProjectData.ClearProjectError();
             }
 
@@ -337,16 +336,16 @@ namespace TestEngine
             }
 
             // The formatted message is split on '*' into two parts stored in ErrorArguments[1] and
-            // [2]; the message template must contain a '*' or reading array[1] throws.
+            // [2]; the message template must contain a '*' or reading parts[1] throws.
             if (CurrentProduct == ProductName.DMC
                 && Category.ToLower(CultureInfo.InvariantCulture).Contains(StringResources.ResourceStrings.GetString(10232)))
             {
-                string[] array = string.Format(CultureInfo.InvariantCulture,
+                string[] parts = string.Format(CultureInfo.InvariantCulture,
                     MessageCatalog.Messages.FormatNotSupported(), StringResources.ResourceStrings.GetString(18442),
                     RuntimeHelpers.GetObjectValue(ErrorArguments[0]), StringResources.ResourceStrings.GetString(3220)).Split('*');
                 LastError = ErrorMessage.FormatNotSupported;
-                ErrorArguments[1] = array[0];
-                ErrorArguments[2] = array[1];
+                ErrorArguments[1] = parts[0];
+                ErrorArguments[2] = parts[1];
                 return false;
             }
 
@@ -377,12 +376,12 @@ namespace TestEngine
                         && Operators.CompareString(Path.GetExtension(filePath).TrimStart('.').ToLower(CultureInfo.InvariantCulture),
                             StringResources.ResourceStrings.GetString(18722), false) == 0)
                     {
-                        string[] array = string.Format(CultureInfo.InvariantCulture,
+                        string[] parts = string.Format(CultureInfo.InvariantCulture,
                             MessageCatalog.Messages.FormatNotSupported(), StringResources.ResourceStrings.GetString(18740),
                             RuntimeHelpers.GetObjectValue(ErrorArguments[0]), StringResources.ResourceStrings.GetString(3220)).Split('*');
                         LastError = ErrorMessage.FormatNotSupported;
-                        ErrorArguments[1] = array[0];
-                        ErrorArguments[2] = array[1];
+                        ErrorArguments[1] = parts[0];
+                        ErrorArguments[2] = parts[1];
                         return false;
                     }
 
@@ -412,22 +411,22 @@ namespace TestEngine
         {
             // Matching is done on a lower-cased copy so the resource strings compared against it
             // must be lower case.
-            string text = ContainerFormat.ToLower(CultureInfo.InvariantCulture);
-            if (text.Trim().Contains(StringResources.ResourceStrings.GetString(19048))
+            string lowerContainerFormat = ContainerFormat.ToLower(CultureInfo.InvariantCulture);
+            if (lowerContainerFormat.Trim().Contains(StringResources.ResourceStrings.GetString(19048))
                 && !IsFormatAllowed(MediaFileFormats.ThirdGen3G2, StringResources.ResourceStrings.GetString(19058), unsupportedFormats))
             {
                 WriteIntoLog(StringResources.ResourceStrings.GetString(3220) + string.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(19068)));
                 return false;
             }
 
-            if (text.Trim().Contains(StringResources.ResourceStrings.GetString(8502))
+            if (lowerContainerFormat.Trim().Contains(StringResources.ResourceStrings.GetString(8502))
                 && !IsFormatAllowed(MediaFileFormats.ThirdGen3GP, StringResources.ResourceStrings.GetString(19192), unsupportedFormats))
             {
                 WriteIntoLog(StringResources.ResourceStrings.GetString(3220) + string.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(19202)));
                 return false;
             }
 
-            if (text.Trim().Contains(StringResources.ResourceStrings.GetString(8292))
+            if (lowerContainerFormat.Trim().Contains(StringResources.ResourceStrings.GetString(8292))
                 && !IsFormatAllowed(MediaFileFormats.MPEG4_MOV, StringResources.ResourceStrings.GetString(19326), unsupportedFormats))
             {
                 WriteIntoLog(StringResources.ResourceStrings.GetString(3220) + string.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(19356)));
@@ -436,7 +435,7 @@ namespace TestEngine
 
             // Any of three signals marks MPEG-4: the container name, a second container pattern
             // that also has a video codec, or the video codec name.
-            if (text.Contains(StringResources.ResourceStrings.GetString(10290))
+            if (lowerContainerFormat.Contains(StringResources.ResourceStrings.GetString(10290))
                 || (ContainerFormat.ToLower(CultureInfo.InvariantCulture).Contains(StringResources.ResourceStrings.GetString(10280)) && !string.IsNullOrEmpty(VideoCodec))
                 || VideoCodecName.ToLower(CultureInfo.InvariantCulture).Trim().Contains(StringResources.ResourceStrings.GetString(8248)))
             {
@@ -449,7 +448,7 @@ namespace TestEngine
 
             // This second MPEG-4 rule requires both patterns in the container name and logs the
             // same message as the rule above.
-            if (text.Trim().Contains(StringResources.ResourceStrings.GetString(19646))
+            if (lowerContainerFormat.Trim().Contains(StringResources.ResourceStrings.GetString(19646))
                 && ContainerFormat.ToLower(CultureInfo.InvariantCulture).Trim().Contains(StringResources.ResourceStrings.GetString(19664))
                 && !IsFormatAllowed(MediaFileFormats.MPEG4, StringResources.ResourceStrings.GetString(19500), unsupportedFormats))
             {

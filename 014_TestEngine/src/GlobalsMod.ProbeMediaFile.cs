@@ -46,7 +46,7 @@ namespace TestEngine
 			// Array.BinarySearch below needs the array in sorted order; without this sort, matches
 			// would be missed.
 			Array.Sort(extensions);
-			FileInfo fileInfoAnalysis1 = new FileInfo(filePath);
+			FileInfo fileInfo = new FileInfo(filePath);
 
 			fileType = String.Empty;
 			DetectFileType(filePath, ref fileType);
@@ -58,7 +58,7 @@ namespace TestEngine
 				// Non-short-circuit operators: every operand is evaluated. The extension match
 				// only counts when AllowFallbackProbe or FatalFailure is set, while a file type
 				// equal to resource string 20954 qualifies on its own.
-				if ((fileType == StringResources.ResourceStrings.GetString(20954) | (AllowFallbackProbe | FatalFailure) & Array.BinarySearch(extensions, fileInfoAnalysis1.Extension.ToLower(CultureInfo.InvariantCulture)) >= 0))
+				if ((fileType == StringResources.ResourceStrings.GetString(20954) | (AllowFallbackProbe | FatalFailure) & Array.BinarySearch(extensions, fileInfo.Extension.ToLower(CultureInfo.InvariantCulture)) >= 0))
 				{
 					// A file of type 20954 goes to the MediaInfo path only when fallback probing
 					// is off; every other case that passed the test above goes to the DirectShow
@@ -82,17 +82,17 @@ namespace TestEngine
 				{
 					try
 					{
-						string str = String.Empty;
-						str = MediaInfoHandle.Get(TestEngine.MediaInfoLib.StreamKind.General, 0, TestEngine.MediaInfoLib.Parameters.VideoCount, TestEngine.MediaInfoLib.InfoKind.Text, TestEngine.MediaInfoLib.InfoKind.Name);
-						if (!String.IsNullOrEmpty(str))
+						string countText = String.Empty;
+						countText = MediaInfoHandle.Get(TestEngine.MediaInfoLib.StreamKind.General, 0, TestEngine.MediaInfoLib.Parameters.VideoCount, TestEngine.MediaInfoLib.InfoKind.Text, TestEngine.MediaInfoLib.InfoKind.Name);
+						if (!String.IsNullOrEmpty(countText))
 						{
-							videoCount = int.Parse(str, CultureInfo.InvariantCulture);
+							videoCount = int.Parse(countText, CultureInfo.InvariantCulture);
 						}
-						str = String.Empty;
-						str = MediaInfoHandle.Get(TestEngine.MediaInfoLib.StreamKind.General, 0, TestEngine.MediaInfoLib.Parameters.AudioCount, TestEngine.MediaInfoLib.InfoKind.Text, TestEngine.MediaInfoLib.InfoKind.Name);
-						if (!String.IsNullOrEmpty(str))
+						countText = String.Empty;
+						countText = MediaInfoHandle.Get(TestEngine.MediaInfoLib.StreamKind.General, 0, TestEngine.MediaInfoLib.Parameters.AudioCount, TestEngine.MediaInfoLib.InfoKind.Text, TestEngine.MediaInfoLib.InfoKind.Name);
+						if (!String.IsNullOrEmpty(countText))
 						{
-							audioCount = int.Parse(str, CultureInfo.InvariantCulture);
+							audioCount = int.Parse(countText, CultureInfo.InvariantCulture);
 						}
 						// checked makes an overflow throw, and the catch below logs it instead of
 						// letting a wrapped count through.
@@ -135,7 +135,7 @@ namespace TestEngine
 					bool useStationCodec = false;
 					// The station name and bitrate checks apply only to the extension in resource
 					// string 16412.
-					if (fileInfoAnalysis1.Extension.ToLower(CultureInfo.InvariantCulture) == StringResources.ResourceStrings.GetString(16412))
+					if (fileInfo.Extension.ToLower(CultureInfo.InvariantCulture) == StringResources.ResourceStrings.GetString(16412))
 					{
 						FrameRate = Conversions.ToInteger(ReadMediaValue(StringResources.ResourceStrings.GetString(22538), GlobalsMod.InfoKindSelector.ByRef));
 						if (!string.IsNullOrEmpty(stationName))
@@ -165,12 +165,12 @@ namespace TestEngine
 							checked
 							{
 								LoadFrameRate();
-								bool result = ResolveVideoWidth(ref record, ref messages, fileInfoAnalysis1, ref abort);
+								bool result = ResolveVideoWidth(ref record, ref messages, fileInfo, ref abort);
 								if (abort)
 								{
 									return result;
 								}
-								result = ValidateHeight(ref record, ref messages, fileInfoAnalysis1, ref abort);
+								result = ValidateHeight(ref record, ref messages, fileInfo, ref abort);
 								if (abort)
 								{
 									return result;
@@ -218,10 +218,10 @@ namespace TestEngine
 				}
 				else if (probeMediaInfo)
 				{
-					string s2 = String.Empty;
-					// Also fills s2, which nothing here reads. The returned format string is
+					string generalCodec = String.Empty;
+					// Also fills generalCodec, which nothing here reads. The returned format string is
 					// stored as MediaFormatType only once the checks below pass.
-					string @string = ReadContainerCodec(ref record, fileInfoAnalysis1, ref s2);
+					string formatName = ReadContainerCodec(ref record, fileInfo, ref generalCodec);
 					// Fills IsPlayable and AudioPresent, which decide the two blocks that follow.
 					ScanStreamPresence(streamCount);
 					if (string.IsNullOrEmpty(record.VideoCodecName))
@@ -376,19 +376,19 @@ namespace TestEngine
 							{
 								try
 								{
-									string SampleRate = MediaInfoHandle.Get(TestEngine.MediaInfoLib.StreamKind.Audio, 0, TestEngine.MediaInfoLib.Parameters.SamplingRate);
+									string sampleRateText = MediaInfoHandle.Get(TestEngine.MediaInfoLib.StreamKind.Audio, 0, TestEngine.MediaInfoLib.Parameters.SamplingRate);
 									try
 									{
-										if (String.IsNullOrEmpty(SampleRate) == false)
+										if (String.IsNullOrEmpty(sampleRateText) == false)
 										{
 											// Values of the form "prefix<sep>value" keep only the
 											// part after the separator; the text from string 9450
 											// is then removed. A failure here is ignored and the
 											// raw text is used.
-											int Idx = SampleRate.IndexOf(StringResources.ResourceStrings.GetString(24454), StringComparison.OrdinalIgnoreCase);
-											if (Idx != -1)
+											int separatorIndex = sampleRateText.IndexOf(StringResources.ResourceStrings.GetString(24454), StringComparison.OrdinalIgnoreCase);
+											if (separatorIndex != -1)
 											{
-												SampleRate = SampleRate.Substring(Idx + 1).Replace(StringResources.ResourceStrings.GetString(9450), "");
+												sampleRateText = sampleRateText.Substring(separatorIndex + 1).Replace(StringResources.ResourceStrings.GetString(9450), "");
 											}
 										}
 									}
@@ -400,20 +400,20 @@ namespace TestEngine
 									// An empty result after trimming falls through to the other
 									// sample-rate sources, in order: SampleRate, then sample count
 									// divided by Duration, then the stream header.
-									if (string.IsNullOrEmpty(SampleRate))
+									if (string.IsNullOrEmpty(sampleRateText))
 									{
-										SampleRate = MediaInfoHandle.Get(TestEngine.MediaInfoLib.StreamKind.Audio, 0, TestEngine.MediaInfoLib.Parameters.SampleRate);
-										if (!string.IsNullOrEmpty(SampleRate) && !SampleRate.Equals(StringResources.ResourceStrings.GetString(22298)))
+										sampleRateText = MediaInfoHandle.Get(TestEngine.MediaInfoLib.StreamKind.Audio, 0, TestEngine.MediaInfoLib.Parameters.SampleRate);
+										if (!string.IsNullOrEmpty(sampleRateText) && !sampleRateText.Equals(StringResources.ResourceStrings.GetString(22298)))
 										{
 											// Rounds Hz to kHz, for example 44100 gives 44; the -1
 											// scale rebuilds AudioFrequency as kHz times 1000.
-											sampleRate = (int)Math.Round(int.Parse(SampleRate, CultureInfo.InvariantCulture) / 1000.0);
+											sampleRate = (int)Math.Round(int.Parse(sampleRateText, CultureInfo.InvariantCulture) / 1000.0);
 											sampleRateScale = -1;
 										}
 										else
 										{
-											string SampleCount = MediaInfoHandle.Get(TestEngine.MediaInfoLib.StreamKind.Audio, 0, TestEngine.MediaInfoLib.Parameters.SamplingCount);
-											if (string.IsNullOrEmpty(SampleCount))
+											string sampleCountText = MediaInfoHandle.Get(TestEngine.MediaInfoLib.StreamKind.Audio, 0, TestEngine.MediaInfoLib.Parameters.SamplingCount);
+											if (string.IsNullOrEmpty(sampleCountText))
 											{
 												if (AllowFallbackProbe & Information.IsNothing(AudioFormat) == false)
 												{
@@ -434,11 +434,11 @@ namespace TestEngine
 											}
 											else
 											{
-												int duration = int.Parse(SampleCount, CultureInfo.InvariantCulture);
+												int sampleCount = int.Parse(sampleCountText, CultureInfo.InvariantCulture);
 												// Sample count per second of Duration gives the rate
 												// in Hz. A Duration of 0 gives Infinity or NaN, and
 												// the checked cast to int then throws.
-												sampleRate = (int)Math.Round(duration / Duration);
+												sampleRate = (int)Math.Round(sampleCount / Duration);
 												if (sampleRate == 0)
 												{
 													if (AllowFallbackProbe & Information.IsNothing(AudioFormat) == false)
@@ -465,7 +465,7 @@ namespace TestEngine
 										// Also Hz to kHz, for example 48000 gives 48. The -1 scale
 										// marks that AudioFrequency is rebuilt as kHz times 1000,
 										// so 48000.
-										sampleRate = int.Parse(SampleRate, CultureInfo.InvariantCulture);
+										sampleRate = int.Parse(sampleRateText, CultureInfo.InvariantCulture);
 										sampleRate = (int)Math.Round(sampleRate / 1000.0);
 										sampleRateScale = -1;
 									}
@@ -475,8 +475,8 @@ namespace TestEngine
 									ProjectData.SetProjectError(ex5);
 									try
 									{
-										string SampleCount = MediaInfoHandle.Get(TestEngine.MediaInfoLib.StreamKind.Audio, 0, TestEngine.MediaInfoLib.Parameters.SamplingCount);
-										if (string.IsNullOrEmpty(SampleCount))
+										string sampleCountText = MediaInfoHandle.Get(TestEngine.MediaInfoLib.StreamKind.Audio, 0, TestEngine.MediaInfoLib.Parameters.SamplingCount);
+										if (string.IsNullOrEmpty(sampleCountText))
 										{
 											if (AllowFallbackProbe & Information.IsNothing(AudioFormat) == false)
 											{
@@ -496,8 +496,8 @@ namespace TestEngine
 										}
 										else
 										{
-											int duration3 = int.Parse(SampleCount, CultureInfo.InvariantCulture);
-											sampleRate = (int)Math.Round(duration3 / Duration);
+											int sampleCount = int.Parse(sampleCountText, CultureInfo.InvariantCulture);
+											sampleRate = (int)Math.Round(sampleCount / Duration);
 											if (sampleRate == 0)
 											{
 												if (AllowFallbackProbe & Information.IsNothing(AudioFormat) == false)
@@ -558,15 +558,15 @@ namespace TestEngine
 									record.AudioBitrate = audioBitrate * 1000;
 									try
 									{
-										string Channel = MediaInfoHandle.Get(TestEngine.MediaInfoLib.StreamKind.Audio, 0, TestEngine.MediaInfoLib.Parameters.Channels);
+										string channelText = MediaInfoHandle.Get(TestEngine.MediaInfoLib.StreamKind.Audio, 0, TestEngine.MediaInfoLib.Parameters.Channels);
 										try
 										{
-											if (String.IsNullOrEmpty(Channel) == false)
+											if (String.IsNullOrEmpty(channelText) == false)
 											{
-												int Idx = Channel.IndexOf(StringResources.ResourceStrings.GetString(24454), StringComparison.OrdinalIgnoreCase);
-												if (Idx != -1)
+												int separatorIndex = channelText.IndexOf(StringResources.ResourceStrings.GetString(24454), StringComparison.OrdinalIgnoreCase);
+												if (separatorIndex != -1)
 												{
-													Channel = Channel.Substring(Idx + 1).Replace(StringResources.ResourceStrings.GetString(9450), "");
+													channelText = channelText.Substring(separatorIndex + 1).Replace(StringResources.ResourceStrings.GetString(9450), "");
 												}
 											}
 										}
@@ -577,9 +577,9 @@ namespace TestEngine
 										}
 										// A count of 1 is labelled with string 22620; any other
 										// count gets string 22632.
-										if (string.IsNullOrEmpty(Channel) == false)
+										if (string.IsNullOrEmpty(channelText) == false)
 										{
-											ChannelCount = int.Parse(Channel, CultureInfo.InvariantCulture);
+											ChannelCount = int.Parse(channelText, CultureInfo.InvariantCulture);
 											if (ChannelCount == 1)
 											{
 												audioSample = StringResources.ResourceStrings.GetString(22620);
@@ -606,7 +606,7 @@ namespace TestEngine
 												audioRead = false;
 											}
 										}
-										if (audioRead & string.IsNullOrEmpty(Channel) == false)
+										if (audioRead & string.IsNullOrEmpty(channelText) == false)
 										{
 											// The count is stored only when it was parsed, not
 											// when the label came from the stream header.
@@ -679,7 +679,7 @@ namespace TestEngine
 							messages[0] = messages[0] + (StringResources.ResourceStrings.GetString(9450) + LastException.Message);
 							return false;
 						}
-						record.MediaFormatType = @string;
+						record.MediaFormatType = formatName;
 						record.IsMediaLibSucceeded = true;
 					}
 				}
@@ -740,7 +740,7 @@ namespace TestEngine
 				{
 					// The extension without its dot is used as the format; empty if the file has
 					// no extension.
-					record.CodecName = Path.GetExtension(fileInfoAnalysis1.FullName).TrimStart('.');
+					record.CodecName = Path.GetExtension(fileInfo.FullName).TrimStart('.');
 				}
 				// Rounds to whole seconds; 0 selects the placeholder text instead of the h/m/s
 				// form.
@@ -756,9 +756,9 @@ namespace TestEngine
 				}
 				record.VideoCount = VideoStreamCount;
 				record.AudioCount = AudioStreamCount;
-				record.Name = fileInfoAnalysis1.Name;
-				record.Path = fileInfoAnalysis1.FullName;
-				record.MediaType = fileInfoAnalysis1.Extension.TrimStart('.').ToUpperInvariant();
+				record.Name = fileInfo.Name;
+				record.Path = fileInfo.FullName;
+				record.MediaType = fileInfo.Extension.TrimStart('.').ToUpperInvariant();
 				record.Status = StringResources.ResourceStrings.GetString(25046);
 				record.Range = StringResources.ResourceStrings.GetString(25064);
 				record.StartTimeInLong = default;

@@ -13,23 +13,23 @@ namespace TestEngine
 	public sealed partial class GlobalsMod
 	{
 		[MethodImpl(MethodImplOptions.NoInlining)]
-		private static void ReadRotationAngle(ref MediaInfoRecord o)
+		private static void ReadRotationAngle(ref MediaInfoRecord record)
 		{
-			int s = 0;
-			string t = GetRotation();
+			int angle = 0;
+			string rotation = GetRotation();
 			// Missing rotation leaves the angle at zero.
-			if (Operators.CompareString(t, string.Empty, false) != 0)
+			if (Operators.CompareString(rotation, string.Empty, false) != 0)
 			{
 				// Only parse values that could fit in an Int32
-				if (int.MaxValue.ToString(CultureInfo.InvariantCulture).Length >= t.Length)
+				if (int.MaxValue.ToString(CultureInfo.InvariantCulture).Length >= rotation.Length)
 				{
 					// Values of up to ten characters can still exceed Int32 range (e.g.
 					// "9999999999"); the checked cast then throws OverflowException rather than
 					// wrapping.
-					s = checked((int)Math.Round(double.Parse(t, CultureInfo.InvariantCulture)));
+					angle = checked((int)Math.Round(double.Parse(rotation, CultureInfo.InvariantCulture)));
 				}
 			}
-			o.RotationAngle = s;
+			record.RotationAngle = angle;
 		}
 	}
 }

@@ -403,9 +403,9 @@ namespace TestEngine
 				}
 				else if (MediaInfoHandle != null)
 				{
-					object formatList = ReadMediaValue(StringResources.ResourceStrings.GetString(17244), GlobalsMod.InfoKindSelector.Text);
-					string text = Conversions.ToString(formatList);
-					if (string.IsNullOrEmpty(text))
+					object audioCodec = ReadMediaValue(StringResources.ResourceStrings.GetString(17244), GlobalsMod.InfoKindSelector.Text);
+					string audioCodecName = Conversions.ToString(audioCodec);
+					if (string.IsNullOrEmpty(audioCodecName))
 					{
 						ex = new Exception(StringResources.ResourceStrings.GetString(17048));
 					}
@@ -413,7 +413,7 @@ namespace TestEngine
 					{
 						ex = new Exception(string.Format(CultureInfo.InvariantCulture, MessageCatalog.Messages.VideoFormatNotSupported(), new object[]
 						{
-							text
+							audioCodecName
 						}));
 					}
 				}

@@ -178,14 +178,14 @@ namespace TestEngine
                                 break;
                             case 6:
                                 {
-                                    int minor2 = oSVersion.Version.Minor;
-                                    if (minor2 == 0)
+                                    int minor = oSVersion.Version.Minor;
+                                    if (minor == 0)
                                     {
                                         osName = StringResources.ResourceStrings.GetString(15302);
                                         result = false;
                                         return result;
                                     }
-                                    if (minor2 == 1)
+                                    if (minor == 1)
                                     {
                                         osName = StringResources.ResourceStrings.GetString(15330);
                                         if (!string.IsNullOrEmpty(oSVersion.ServicePack))
@@ -200,7 +200,7 @@ namespace TestEngine
                                         result = false;
                                         return result;
                                     }
-                                    if (minor2 != 2)
+                                    if (minor != 2)
                                     {
                                         break;
                                     }
@@ -241,8 +241,8 @@ namespace TestEngine
                                         osName = StringResources.ResourceStrings.GetString(1088);
                                         ProjectData.ClearProjectError();
                                     }
-                                    int minor3 = oSVersion.Version.Minor;
-                                    if (minor3 >= 1)
+                                    int minor = oSVersion.Version.Minor;
+                                    if (minor >= 1)
                                     {
                                         osName = StringResources.ResourceStrings.GetString(8212);
                                     }
@@ -376,17 +376,16 @@ namespace TestEngine
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                string text = StringResources.ResourceStrings.GetString(3220);
-                string text2 = text;
+                string separator = StringResources.ResourceStrings.GetString(3220);
                 string format = StringResources.ResourceStrings.GetString(15454);
-                object[] array = new object[]
+                object[] args = new object[]
                 {
                     ex.Message,
-                    text,
-                    text,
+                    separator,
+                    separator,
                     ex.StackTrace
                 };
-                GlobalsMod.WriteIntoLog(string.Concat(text2, string.Format(CultureInfo.InvariantCulture, format, array), text));
+                GlobalsMod.WriteIntoLog(string.Concat(separator, string.Format(CultureInfo.InvariantCulture, format, args), separator));
                 ProjectData.ClearProjectError();
                 result = -1;
             }
