@@ -912,13 +912,13 @@ namespace TestEngine
 		{
 			try
 			{
-				FileFindData fileInfo = default(FileFindData);
+				ShellFileInfo fileInfo = default(ShellFileInfo);
 				NativeMethods.SHGetFileInfo(ref fileName, 128, ref fileInfo, Marshal.SizeOf(fileInfo), 1409);
 				displayName = fileInfo.TypeName;
-				icon = (Icon)Icon.FromHandle((IntPtr)fileInfo.FileAttributes).Clone();
+				icon = (Icon)Icon.FromHandle((IntPtr)fileInfo.IconHandle).Clone();
 				try
 				{
-					int result = NativeMethods.DestroyIcon((IntPtr)fileInfo.FileAttributes);
+					int result = NativeMethods.DestroyIcon((IntPtr)fileInfo.IconHandle);
 					if (result < 0)
 						Marshal.ThrowExceptionForHR(result);
 				}

@@ -223,21 +223,16 @@ namespace TestEngine
 		/// Unicode Windows, so the buffer sizes in bytes depend on the platform.
 		/// </summary>
 		[StructLayout(LayoutKind.Sequential, CharSet=CharSet.Auto)]
-		internal struct FileFindData
+		internal struct ShellFileInfo
 		{
-			public int FileAttributes;
+			public int IconHandle;
 
-			/// <summary>
-			/// The full 64-bit size is (FileSizeHigh &lt;&lt; 32) | (uint)FileSizeLow. For example,
-			/// high 1 and low 0 gives 4294967296. The low part must be read as unsigned, or sizes
-			/// with its top bit set come out negative.
-			/// </summary>
-			public int FileSizeHigh;
+			public int IconIndex;
 
-			public int FileSizeLow;
+			public int Attributes;
 
 			[MarshalAs(UnmanagedType.ByValTStr, SizeConst=260)]
-			public string FileName;
+			public string DisplayName;
 
 			[MarshalAs(UnmanagedType.ByValTStr, SizeConst=80)]
 			public string TypeName;

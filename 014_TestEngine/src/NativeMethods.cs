@@ -23,7 +23,7 @@ namespace TestEngine
         /// The info struct's size must be passed explicitly; flags choose which fields are filled.
         /// </summary>
         [DllImport("shell32.dll", EntryPoint="SHGetFileInfo", SetLastError=true, CharSet=CharSet.Auto)]
-        internal static extern IntPtr SHGetFileInfo([MarshalAs(UnmanagedType.VBByRefStr)] [In, Out] ref string path, int fileAttributes, [In, Out] ref GlobalsMod.FileFindData fileInfo, int fileInfoSize, int flags);
+        internal static extern IntPtr SHGetFileInfo([MarshalAs(UnmanagedType.VBByRefStr)] [In, Out] ref string path, int fileAttributes, [In, Out] ref GlobalsMod.ShellFileInfo fileInfo, int fileInfoSize, int flags);
 
         /// <summary>
         /// The video file library must be initialised before any open call and paired with
