@@ -51,14 +51,14 @@ namespace TestEngine
             // but skips this branch.
             if (CurrentProduct == ProductName.DMC && string.Compare(Category, "cp3", StringComparison.OrdinalIgnoreCase) == 0)
             {
-                string[] sMovedDirectory;
+                string[] parts;
                 // The catalog text must contain at least one '*', because indexes 0 and 1 of the
                 // split are read. ErrorArguments must already hold at least three entries, and
                 // index 0 is read before indexes 1 and 2 are overwritten.
-                sMovedDirectory = string.Format(CultureInfo.InvariantCulture, MessageCatalog.Messages.DlnaMpeg2LocationFormat(), "MKV", ErrorArguments[0], "TranscodeValidation Failed because ").Split('*');
+                parts = string.Format(CultureInfo.InvariantCulture, MessageCatalog.Messages.DlnaMpeg2LocationFormat(), "MKV", ErrorArguments[0], "TranscodeValidation Failed because ").Split('*');
                 LastError = GlobalsMod.ErrorMessage.FormatNotSupported;
-                ErrorArguments[1] = sMovedDirectory[0];
-                ErrorArguments[2] = sMovedDirectory[1];
+                ErrorArguments[1] = parts[0];
+                ErrorArguments[2] = parts[1];
                 return false;
             }
 
@@ -91,18 +91,18 @@ namespace TestEngine
         {
             if (MediaInfoHandle != null)
             {
-                string gstrContainerType = string.Empty;
+                string containerType = string.Empty;
                 // ContainerFormat must not be null. The upper-cased value is written back, so the
                 // later comparisons with "MPEG-4" and "WMA" see upper case.
                 ContainerFormat = ContainerFormat.ToUpperInvariant();
-                gstrContainerType = ContainerFormat;
+                containerType = ContainerFormat;
                 // Both sides of & are always evaluated. The extension is used as a fallback only
                 // when ContainerFormat and Category are both empty.
-                if (string.IsNullOrEmpty(gstrContainerType) & string.IsNullOrEmpty(Category))
+                if (string.IsNullOrEmpty(containerType) & string.IsNullOrEmpty(Category))
                 {
                     // The leading dot is dropped, so "clip.mp4" gives ".mp4", which becomes
                     // "MP4"; a file with no extension gives an empty name.
-                    gstrContainerType = Path.GetExtension(FilePath).TrimStart('.').ToUpperInvariant();
+                    containerType = Path.GetExtension(FilePath).TrimStart('.').ToUpperInvariant();
                 }
 
                 // A .wtv extension takes priority over any reported container.
@@ -113,7 +113,7 @@ namespace TestEngine
 
                 // Case labels are matched ordinally against the upper-cased name, so each label
                 // has to be written in upper case to be reached.
-                switch (gstrContainerType)
+                switch (containerType)
                 {
                     case "MPEG1":
                     case "MPEG1VIDEO":

@@ -38,13 +38,12 @@ namespace TestEngine
 				catch (System.Exception ex)
 				{
 					ProjectData.SetProjectError(ex);
-					System.Exception error = ex;
 					GlobalsMod.WriteIntoLog("" + string.Format(CultureInfo.InvariantCulture, "Exception occured while verifying CanBeProssed method in Media info. : Message :{0} {1}{2} Source : {3}", new object[]
 					{
-						error.Message,
+						ex.Message,
 						"",
 						"",
-						error.StackTrace
+						ex.StackTrace
 					}) + "");
 					isSupported = false;
 					ProjectData.ClearProjectError();
@@ -100,13 +99,12 @@ namespace TestEngine
 				catch (System.Exception ex)
 				{
 					ProjectData.SetProjectError(ex);
-					System.Exception error = ex;
 					GlobalsMod.WriteIntoLog("" + string.Format(CultureInfo.InvariantCulture, "Exception occured while verifying CanBeProssed method in Media info. : Message :{0} {1}{2} Source : {3}", new object[]
 					{
-						error.Message,
+						ex.Message,
 						"",
 						"",
-						error.StackTrace
+						ex.StackTrace
 					}) + "");
 					result = false;
 					ProjectData.ClearProjectError();
@@ -192,13 +190,12 @@ namespace TestEngine
 				catch (System.Exception ex)
 				{
 					ProjectData.SetProjectError(ex);
-					System.Exception error = ex;
 					GlobalsMod.WriteIntoLog("" + string.Format(CultureInfo.InvariantCulture, "Exception occuredwhile getting the Video frame rate from DirectShow: Message :{0} {1}{2} Source : {3}", new object[]
 					{
-						error.Message,
+						ex.Message,
 						"",
 						"",
-						error.StackTrace
+						ex.StackTrace
 					}) + "");
 					GlobalsMod.LastHResult = -1;
 					ProjectData.ClearProjectError();
@@ -218,16 +215,15 @@ namespace TestEngine
 						GlobalsMod.FrameRate = Conversions.ToInteger(GlobalsMod.ReadMediaValue("FrameRate", GlobalsMod.InfoKindSelector.Video));
 					}
 				}
-				catch (System.Exception ex3)
+				catch (System.Exception ex)
 				{
-					ProjectData.SetProjectError(ex3);
-					System.Exception error = ex3;
+					ProjectData.SetProjectError(ex);
 					GlobalsMod.WriteIntoLog("" + string.Format(CultureInfo.InvariantCulture, "Exception occuredwhile getting the Video frame rate from DirectShow: Message :{0} {1}{2} Source : {3}", new object[]
 					{
-						error.Message,
+						ex.Message,
 						"",
 						"",
-						error.StackTrace
+						ex.StackTrace
 					}) + "");
 					ProjectData.ClearProjectError();
 				}
@@ -243,9 +239,9 @@ namespace TestEngine
 						}
 					}
 				}
-				catch (System.Exception ex5)
+				catch (System.Exception ex)
 				{
-					ProjectData.SetProjectError(ex5);
+					ProjectData.SetProjectError(ex);
 					ProjectData.ClearProjectError();
 				}
 			}

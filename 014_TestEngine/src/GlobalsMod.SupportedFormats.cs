@@ -27,10 +27,10 @@ namespace TestEngine
             {
                 return true;
             }
-            FileInfo FileInformationForCheckingFileExtension = new FileInfo(FilePath);
+            FileInfo fileInfo = new FileInfo(FilePath);
             // The extension is compared without its leading dot, so "Track01.CDA" matches "cda"
             // regardless of case.
-            if (string.Compare(FileInformationForCheckingFileExtension.Extension.TrimStart('.'), "cda", StringComparison.OrdinalIgnoreCase) == 0)
+            if (string.Compare(fileInfo.Extension.TrimStart('.'), "cda", StringComparison.OrdinalIgnoreCase) == 0)
             {
                 // Category is only refreshed here, for .cda files. For every other file the switch
                 // below uses whatever Category already holds.
@@ -40,11 +40,11 @@ namespace TestEngine
                     if ((CurrentProduct == ProductName.DMCP) | (CurrentProduct == ProductName.DMC))
                     {
                         // Catalog messages hold two parts separated by '*'. The message must
-                        // contain at least one '*', or reading StringArray[1] throws.
-                        string[] StringArray = MessageCatalog.Messages.CddaLoadRedirectMessage().Split('*');
+                        // contain at least one '*', or reading parts[1] throws.
+                        string[] parts = MessageCatalog.Messages.CddaLoadRedirectMessage().Split('*');
                         LastError = ErrorMessage.CDDALoadRedirect;
-                        ErrorArguments[1] = StringArray[0];
-                        ErrorArguments[2] = StringArray[1];
+                        ErrorArguments[1] = parts[0];
+                        ErrorArguments[2] = parts[1];
                         return false;
                     }
                 }
@@ -61,10 +61,10 @@ namespace TestEngine
                 }
                 if (CurrentProduct == ProductName.DMC)
                 {
-                    string[] StringArray = string.Format(CultureInfo.InvariantCulture, MessageCatalog.Messages.FormatNotSupportedMessage(), MessageCatalog.Messages.WtvFormatName(), ErrorArguments[0], "").Split('*');
+                    string[] parts = string.Format(CultureInfo.InvariantCulture, MessageCatalog.Messages.FormatNotSupportedMessage(), MessageCatalog.Messages.WtvFormatName(), ErrorArguments[0], "").Split('*');
                     LastError = ErrorMessage.FormatNotSupported;
-                    ErrorArguments[1] = StringArray[0];
-                    ErrorArguments[2] = StringArray[1];
+                    ErrorArguments[1] = parts[0];
+                    ErrorArguments[2] = parts[1];
                     return false;
                 }
             }
@@ -72,18 +72,18 @@ namespace TestEngine
             // looked at.
             if (string.Compare(System.IO.Path.GetExtension(FilePath), ".dvr-ms", StringComparison.OrdinalIgnoreCase) == 0)
             {
-                string[] StringArray = MessageCatalog.Messages.FileNotSupportedMessage().Split('*');
+                string[] parts = MessageCatalog.Messages.FileNotSupportedMessage().Split('*');
                 LastError = ErrorMessage.FileNotSupported;
-                ErrorArguments[1] = StringArray[0];
-                ErrorArguments[2] = StringArray[1];
+                ErrorArguments[1] = parts[0];
+                ErrorArguments[2] = parts[1];
                 return false;
             }
             if (string.Compare(System.IO.Path.GetExtension(FilePath), ".mod", StringComparison.OrdinalIgnoreCase) == 0)
             {
-                string[] StringArray = MessageCatalog.Messages.FileNotSupportedMessage().Split('*');
+                string[] parts = MessageCatalog.Messages.FileNotSupportedMessage().Split('*');
                 LastError = ErrorMessage.FileNotSupported;
-                ErrorArguments[1] = StringArray[0];
-                ErrorArguments[2] = StringArray[1];
+                ErrorArguments[1] = parts[0];
+                ErrorArguments[2] = parts[1];
                 return false;
             }
             // Lowercasing with the invariant culture and trimming lets detector output such as "
@@ -152,10 +152,10 @@ namespace TestEngine
                     {
                         if (CurrentProduct == ProductName.DMC)
                         {
-                            string[] StringArray = string.Format(CultureInfo.InvariantCulture, MessageCatalog.Messages.FormatNotSupportedMessage(), "au", ErrorArguments[0], "").Split('*');
+                            string[] parts = string.Format(CultureInfo.InvariantCulture, MessageCatalog.Messages.FormatNotSupportedMessage(), "au", ErrorArguments[0], "").Split('*');
                             LastError = ErrorMessage.FormatNotSupported;
-                            ErrorArguments[1] = StringArray[0];
-                            ErrorArguments[2] = StringArray[1];
+                            ErrorArguments[1] = parts[0];
+                            ErrorArguments[2] = parts[1];
                             return false;
                         }
                         else
@@ -171,10 +171,10 @@ namespace TestEngine
                     {
                         if (CurrentProduct == ProductName.DMC)
                         {
-                            string[] StringArray = string.Format(CultureInfo.InvariantCulture, MessageCatalog.Messages.FormatNotSupportedMessage(), "raw PCM", ErrorArguments[0], "").Split('*');
+                            string[] parts = string.Format(CultureInfo.InvariantCulture, MessageCatalog.Messages.FormatNotSupportedMessage(), "raw PCM", ErrorArguments[0], "").Split('*');
                             LastError = ErrorMessage.FormatNotSupported;
-                            ErrorArguments[1] = StringArray[0];
-                            ErrorArguments[2] = StringArray[1];
+                            ErrorArguments[1] = parts[0];
+                            ErrorArguments[2] = parts[1];
                             return false;
                         }
                         else
@@ -228,10 +228,10 @@ namespace TestEngine
                     {
                         // The display name fills the first placeholder of the catalog message and
                         // ErrorArguments[0] fills the second.
-                        string[] StringArray = string.Format(CultureInfo.InvariantCulture, MessageCatalog.Messages.FormatNotSupportedMessage(), formatName, ErrorArguments[0], "").Split('*');
+                        string[] parts = string.Format(CultureInfo.InvariantCulture, MessageCatalog.Messages.FormatNotSupportedMessage(), formatName, ErrorArguments[0], "").Split('*');
                         LastError = ErrorMessage.FormatNotSupported;
-                        ErrorArguments[1] = StringArray[0];
-                        ErrorArguments[2] = StringArray[1];
+                        ErrorArguments[1] = parts[0];
+                        ErrorArguments[2] = parts[1];
                         WriteIntoLog("" + string.Format(CultureInfo.InvariantCulture, "{0} format is not supported", formatName, ""));
                         return false;
                     }
@@ -255,9 +255,9 @@ namespace TestEngine
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
-        static bool HasRequiredVideo(InfoKindSelector Audio_Video)
+        static bool HasRequiredVideo(InfoKindSelector kind)
         {
-            if (Audio_Video == InfoKindSelector.Video)
+            if (kind == InfoKindSelector.Video)
             {
                 if (!MediaInfoServices.HasVideo)
                 {
@@ -274,16 +274,16 @@ namespace TestEngine
         /// counts as missing.
         /// </summary>
         [MethodImpl(MethodImplOptions.NoInlining)]
-        static bool HasVideoStreams(InfoKindSelector Audio_Video)
+        static bool HasVideoStreams(InfoKindSelector kind)
         {
-            if (Audio_Video == InfoKindSelector.Video)
+            if (kind == InfoKindSelector.Video)
             {
                 if (MediaInfoServices.HasVideo == false)
                 {
                     return false;
                 }
             }
-            else if (Audio_Video == InfoKindSelector.Audio)
+            else if (kind == InfoKindSelector.Audio)
             {
                 if (MediaInfoOpened)
                 {
@@ -291,8 +291,8 @@ namespace TestEngine
                     {
                         // MediaInfo returns text. An empty or non-numeric value makes int.Parse
                         // throw, and the catch block turns that into false.
-                        int number_Of_Audio_Channels = int.Parse(MediaInfoHandle.Get(MediaInfoLib.StreamKind.General, 0, MediaInfoLib.Parameters.VideoCount, MediaInfoLib.InfoKind.Text, MediaInfoLib.InfoKind.Name), CultureInfo.InvariantCulture);
-                        if (number_Of_Audio_Channels == 0)
+                        int videoCount = int.Parse(MediaInfoHandle.Get(MediaInfoLib.StreamKind.General, 0, MediaInfoLib.Parameters.VideoCount, MediaInfoLib.InfoKind.Text, MediaInfoLib.InfoKind.Name), CultureInfo.InvariantCulture);
+                        if (videoCount == 0)
                         {
                             return false;
                         }
