@@ -48,13 +48,13 @@ namespace TestEngine {
 			}
         }
 
-        private void AddFileForm_Load(object o, EventArgs s) {
+        private void AddFileForm_Load(object sender, EventArgs e) {
 			getDpiSetting();
 			btnCancelAddingFiles.Focus();
 			pbxMarqueeProgress.Refresh();
-			EventHandler<EventArgs> t = this.StartAddingFiles;
-			if (t != null) {
-				t(this, new EventArgs());
+			EventHandler<EventArgs> handler = this.StartAddingFiles;
+			if (handler != null) {
+				handler(this, new EventArgs());
 			}
         }
 

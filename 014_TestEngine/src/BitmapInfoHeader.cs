@@ -53,26 +53,24 @@ namespace TestEngine
 		}
 		#region Comparison Operators
 
-		public static bool operator == (BitmapInfoHeader obj1, BitmapInfoHeader obj2)
+		public static bool operator == (BitmapInfoHeader left, BitmapInfoHeader right)
 		{
-			if(obj1.Size == obj2.Size && obj1.Width == obj2.Width && obj1.Height == obj2.Height && obj1.Planes == obj2.Planes && obj1.BitCount == obj2.BitCount && obj1.Compression == obj2.Compression && obj1.SizeImage == obj2.SizeImage && obj1.XPelsPerMeter == obj2.XPelsPerMeter && obj1.YPelsPerMeter == obj2.YPelsPerMeter && obj1.ClrUsed == obj2.ClrUsed && obj1.ClrImportant == obj2.ClrImportant)
+			if(left.Size == right.Size && left.Width == right.Width && left.Height == right.Height && left.Planes == right.Planes && left.BitCount == right.BitCount && left.Compression == right.Compression && left.SizeImage == right.SizeImage && left.XPelsPerMeter == right.XPelsPerMeter && left.YPelsPerMeter == right.YPelsPerMeter && left.ClrUsed == right.ClrUsed && left.ClrImportant == right.ClrImportant)
 			{return true;} else {return false;}
 		}
 		
-		public static bool operator != (BitmapInfoHeader obj1, BitmapInfoHeader obj2)
+		public static bool operator != (BitmapInfoHeader left, BitmapInfoHeader right)
 		{
-			if(obj1.Size != obj2.Size || obj1.Width != obj2.Width || obj1.Height != obj2.Height || obj1.Planes != obj2.Planes || obj1.BitCount != obj2.BitCount || obj1.Compression != obj2.Compression || obj1.SizeImage != obj2.SizeImage || obj1.XPelsPerMeter != obj2.XPelsPerMeter || obj1.YPelsPerMeter != obj2.YPelsPerMeter || obj1.ClrUsed != obj2.ClrUsed || obj1.ClrImportant != obj2.ClrImportant)
+			if(left.Size != right.Size || left.Width != right.Width || left.Height != right.Height || left.Planes != right.Planes || left.BitCount != right.BitCount || left.Compression != right.Compression || left.SizeImage != right.SizeImage || left.XPelsPerMeter != right.XPelsPerMeter || left.YPelsPerMeter != right.YPelsPerMeter || left.ClrUsed != right.ClrUsed || left.ClrImportant != right.ClrImportant)
 			{return true;} else {return false;}
 		}
 
 		public override bool Equals(object obj)
 		{
-			BitmapInfoHeader transformVarToTemp;
 			if(obj is BitmapInfoHeader)
 			{
-				BitmapInfoHeader temp = ReferenceEquals(obj, null) ? default(BitmapInfoHeader) : (BitmapInfoHeader)obj;
-				transformVarToTemp = temp;
-				if(Size == transformVarToTemp.Size && Width == transformVarToTemp.Width && Height == transformVarToTemp.Height && Planes == transformVarToTemp.Planes && BitCount == transformVarToTemp.BitCount && Compression == transformVarToTemp.Compression && SizeImage == transformVarToTemp.SizeImage && XPelsPerMeter == transformVarToTemp.XPelsPerMeter && YPelsPerMeter == transformVarToTemp.YPelsPerMeter && ClrUsed == transformVarToTemp.ClrUsed && ClrImportant == transformVarToTemp.ClrImportant)
+				BitmapInfoHeader other = ReferenceEquals(obj, null) ? default(BitmapInfoHeader) : (BitmapInfoHeader)obj;
+				if(Size == other.Size && Width == other.Width && Height == other.Height && Planes == other.Planes && BitCount == other.BitCount && Compression == other.Compression && SizeImage == other.SizeImage && XPelsPerMeter == other.XPelsPerMeter && YPelsPerMeter == other.YPelsPerMeter && ClrUsed == other.ClrUsed && ClrImportant == other.ClrImportant)
 				{return true;}
 			}
 

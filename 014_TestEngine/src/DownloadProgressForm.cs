@@ -113,8 +113,8 @@ public partial class DownloadProgressForm
 			{
 				intCount = 0;
 				lblTransferRate.Text = Conversions.ToString(Math.Round(e.BytesReceived / 1024.0 / objConnectTimer.Elapsed.TotalSeconds, 0)) + "Kb/s";
-				double num = e.BytesReceived / 1024.0 / objConnectTimer.Elapsed.TotalSeconds;
-				int num2 = (int)Math.Round((e.TotalBytesToReceive - e.BytesReceived) / (num * 1024.0));
+				double kilobytesPerSecond = e.BytesReceived / 1024.0 / objConnectTimer.Elapsed.TotalSeconds;
+				int secondsLeft = (int)Math.Round((e.TotalBytesToReceive - e.BytesReceived) / (kilobytesPerSecond * 1024.0));
 				pbarDownloadStatus.Value = e.ProgressPercentage;
 				lblPercentComplete.Text = string.Format(CultureInfo.InvariantCulture, MessageCatalog.Messages.PercentCompleteFormat(), e.ProgressPercentage);
 				if (!blUnit)
@@ -149,7 +149,7 @@ public partial class DownloadProgressForm
 				{
 					strCopied = Conversions.ToString(e.BytesReceived) + MessageCatalog.Messages.BytesSuffix();
 				}
-				lblBytesCopied.Text = GetCountDown(num2) + "\n" + string.Format(CultureInfo.InvariantCulture, MessageCatalog.Messages.CopiedOfTotalFormat(), strCopied, strSize) + "& \n";
+				lblBytesCopied.Text = GetCountDown(secondsLeft) + "\n" + string.Format(CultureInfo.InvariantCulture, MessageCatalog.Messages.CopiedOfTotalFormat(), strCopied, strSize) + "& \n";
 			}
 			catch (ArithmeticException ex)
 			{

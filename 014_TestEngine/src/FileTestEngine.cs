@@ -210,7 +210,7 @@ namespace TestEngine
         }
         #endregion
 
-        #region Menthod
+        #region Methods
         #region Public Method
 
         /// <summary>
@@ -566,12 +566,12 @@ namespace TestEngine
 
                 notSupportedFiles.Add(Path.Combine(dlgAddFile.lblCurrentFilePath.Text, dlgAddFile.lblFileNameValue.Text));
 
-                FailureReasons f = new FailureReasons();
+                FailureReasons reasons = new FailureReasons();
 
-                f.Reason = GlobalsMod.LastError;
+                reasons.Reason = GlobalsMod.LastError;
 
                 if (this.FileSkipped != null)
-                    this.FileSkipped(null, new FileSkipEventArgs(Path.Combine(dlgAddFile.lblCurrentFilePath.Text, dlgAddFile.lblFileNameValue.Text), f.ToString()));
+                    this.FileSkipped(null, new FileSkipEventArgs(Path.Combine(dlgAddFile.lblCurrentFilePath.Text, dlgAddFile.lblFileNameValue.Text), reasons.ToString()));
             }
         }
 
@@ -625,14 +625,14 @@ namespace TestEngine
             }
             else
             {
-                object[] args0 = new object[] { mediaValidator.MediaInfo };
-                bool[] argsMasks0 = new bool[] { true };
+                object[] args = new object[] { mediaValidator.MediaInfo };
+                bool[] argsMasks = new bool[] { true };
 
-                Microsoft.VisualBasic.CompilerServices.NewLateBinding.LateCall(api, null, "Invoke", args0,
-                    null, null, argsMasks0, true);
-                if (argsMasks0[0])
+                Microsoft.VisualBasic.CompilerServices.NewLateBinding.LateCall(api, null, "Invoke", args,
+                    null, null, argsMasks, true);
+                if (argsMasks[0])
                 {
-                    mediaValidator.MediaInfo = (GlobalsMod.MediaInfoRecord)Microsoft.VisualBasic.CompilerServices.Conversions.ChangeType(args0[0], typeof(GlobalsMod.MediaInfoRecord));
+                    mediaValidator.MediaInfo = (GlobalsMod.MediaInfoRecord)Microsoft.VisualBasic.CompilerServices.Conversions.ChangeType(args[0], typeof(GlobalsMod.MediaInfoRecord));
                 }
             }
         }

@@ -111,9 +111,8 @@ namespace TestEngine {
 
 
             }
-            catch (Exception ex)
+            catch (Exception)
             {
-                Exception eX = ex;
                 throw new Exception("Fatal error encountered in XMLManager.XmlManager");
             }
         }
@@ -163,7 +162,6 @@ namespace TestEngine {
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception eX = ex;
                 ProjectData.ClearProjectError();
                 return "";
             }
@@ -234,7 +232,6 @@ namespace TestEngine {
                     catch (Exception ex)
                     {
                         ProjectData.SetProjectError(ex);
-                        Exception eX = ex;
                         ProjectData.ClearProjectError();
                         return XmlManager.CaseOutcome.InitFailed;
                     }
