@@ -159,10 +159,10 @@ namespace TestEngine
 			}
 			catch (Exception outerEx)
 			{
-				// When errors are suppressed, the method returns at once and leaves
+				// When the test run was aborted, the method returns at once and leaves
 				// AllowFallbackProbe and FatalFailure untouched.
 				ProjectData.SetProjectError(outerEx);
-				if (SuppressErrors)
+				if (TestAborted)
 				{
 					isMediaTestRequired = true;
 					ProjectData.ClearProjectError();

@@ -27,7 +27,7 @@ namespace TestEngine
             }
         }
 
-        private static bool SuppressErrors;
+        private static bool TestAborted;
         /// <summary>
         /// Whether the test run was aborted.
         /// </summary>
@@ -36,12 +36,12 @@ namespace TestEngine
             [MethodImpl(MethodImplOptions.NoInlining)]
             get
             {
-                return SuppressErrors;
+                return TestAborted;
             }
             [MethodImpl(MethodImplOptions.NoInlining)]
             set
             {
-                SuppressErrors = value;
+                TestAborted = value;
             }
         }
 

@@ -933,7 +933,7 @@ namespace TestEngine
             return true;
         }
 
-        private bool DownloadInformation(string caption, string searchLocation, ref string querry)
+        private bool DownloadInformation(string caption, string searchLocation, ref string setupPath)
         {
             bool downloadInitiated = default;
             try
@@ -964,7 +964,7 @@ namespace TestEngine
                                 Process process = null;
                                 try
                                 {
-                                    querry = Conversions.ToString(pDownloadForm.FileToSave);
+                                    setupPath = Conversions.ToString(pDownloadForm.FileToSave);
                                     var procInfo = new ProcessStartInfo("explorer.exe", string.Format(CultureInfo.InvariantCulture, "/select,\"{0}\"", pDownloadForm.FileToSave));
                                     process = new Process();
                                     process.StartInfo = procInfo;
@@ -1042,15 +1042,15 @@ namespace TestEngine
             {
                 try
                 {
-                    string querry = Path.Combine(SystemInfoHost.Application.Info.DirectoryPath, @"Setup\DAPInstallerBit_neu.EXE");
-                    if (!File.Exists(querry))
+                    string setupPath = Path.Combine(SystemInfoHost.Application.Info.DirectoryPath, @"Setup\DAPInstallerBit_neu.EXE");
+                    if (!File.Exists(setupPath))
                     {
-                        DownloadInformation(@"DAPInstallerBit_neu", "Setup.exe", ref querry);
+                        DownloadInformation(@"DAPInstallerBit_neu", "Setup.exe", ref setupPath);
                         return;
                     }
                     else
                     {
-                        g_process.StartInfo.FileName = querry;
+                        g_process.StartInfo.FileName = setupPath;
                         g_process.StartInfo.UseShellExecute = true;
                         g_process.Start();
                         g_process.WaitForExit();
