@@ -67,7 +67,7 @@ namespace MediaCompatibility
 		/// <summary>
 		/// Stores the path and the caller's unsupported-format mask, and puts a title-specific text
 		/// into ErrorArguments[0]. Later messages use that slot as a format argument. Title ids
-		/// other than 1001 to 1005 leave slot 0 as it was.
+		/// other than the five products' leave slot 0 as it was.
 		/// </summary>
 		public MediaFileValidator(string filePath, int titleId, GlobalsMod.MediaFileFormats unsupportedFormats)
 		{
@@ -78,27 +78,27 @@ namespace MediaCompatibility
 			DataInfo = default(GlobalsMod.DataInfoRecord);
 			_filePath = filePath;
 			_unsupportedFormats = unsupportedFormats;
-			if (titleId == 1001)
+			if (titleId == (int)ProductName.DMCP)
 			{
 				GlobalsMod.ErrorArguments[0] = ResourceStrings.ibDlAA8CF5(4842);
 				return;
 			}
-			if (titleId == 1002)
+			if (titleId == (int)ProductName.DAP)
 			{
 				GlobalsMod.ErrorArguments[0] = ResourceStrings.ibDlAA8CF5(4900);
 				return;
 			}
-			if (titleId == 1003)
+			if (titleId == (int)ProductName.TELVOZO)
 			{
 				GlobalsMod.ErrorArguments[0] = ResourceStrings.ibDlAA8CF5(4934);
 				return;
 			}
-			if (titleId == 1004)
+			if (titleId == (int)ProductName.DMC)
 			{
 				GlobalsMod.ErrorArguments[0] = ResourceStrings.ibDlAA8CF5(4982);
 				return;
 			}
-			if (titleId == 1005)
+			if (titleId == (int)ProductName.MSR)
 			{
 				GlobalsMod.ErrorArguments[0] = ResourceStrings.ibDlAA8CF5(5032);
 			}
