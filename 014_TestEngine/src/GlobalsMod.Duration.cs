@@ -65,7 +65,7 @@ namespace TestEngine
                                 duration = Microsoft.VisualBasic.CompilerServices.Conversions.ToDouble(
                                     GetInfoValue(
                                         "DURATION",
-                                        InfoKindSelector.MediaDetType,
+                                        InfoKindSelector.DirectShow,
                                         VideoHeader,
                                         AudioFormat));
                                 if (duration == 0d)
@@ -84,7 +84,7 @@ namespace TestEngine
                                         duration = Microsoft.VisualBasic.CompilerServices.Conversions.ToDouble(
                                             ReadMediaValue(
                                                 "DURATION",
-                                                InfoKindSelector.FileDecoderType));
+                                                InfoKindSelector.MediaInfo));
                                         if (duration == 0d)
                                         {
                                             return false;
@@ -159,7 +159,7 @@ namespace TestEngine
                                         duration = Microsoft.VisualBasic.CompilerServices.Conversions.ToDouble(
                                             GetInfoValue(
                                                 "DURATION",
-                                                InfoKindSelector.MediaDetType,
+                                                InfoKindSelector.DirectShow,
                                                 VideoHeader,
                                                 AudioFormat));
                                         if (duration == 0d)
@@ -204,7 +204,7 @@ namespace TestEngine
                                 duration = Microsoft.VisualBasic.CompilerServices.Conversions.ToDouble(
                                     GetInfoValue(
                                         "DURATION",
-                                        InfoKindSelector.MediaDetType,
+                                        InfoKindSelector.DirectShow,
                                         VideoHeader,
                                         AudioFormat));
                                 if (duration == 0d)
@@ -258,7 +258,7 @@ namespace TestEngine
                                 duration = Microsoft.VisualBasic.CompilerServices.Conversions.ToDouble(
                                     ReadMediaValue(
                                         "DURATION",
-                                        InfoKindSelector.FileDecoderType));
+                                        InfoKindSelector.MediaInfo));
                                 if (duration == 0d)
                                 {
                                     return false;
@@ -337,7 +337,7 @@ namespace TestEngine
                             double probedDuration = Microsoft.VisualBasic.CompilerServices.Conversions.ToDouble(
                                 GetInfoValue(
                                     "DURATION",
-                                    InfoKindSelector.MediaDetType,
+                                    InfoKindSelector.DirectShow,
                                     VideoHeader,
                                     AudioFormat));
 
@@ -379,7 +379,7 @@ namespace TestEngine
                         duration = Microsoft.VisualBasic.CompilerServices.Conversions.ToDouble(
                             GetInfoValue(
                                 "DURATION",
-                                InfoKindSelector.MediaDetType,
+                                InfoKindSelector.DirectShow,
                                 VideoHeader,
                                 AudioFormat));
                     }
@@ -430,7 +430,7 @@ namespace TestEngine
                     double probedDuration = Microsoft.VisualBasic.CompilerServices.Conversions.ToDouble(
                         GetInfoValue(
                             "DURATION",
-                            InfoKindSelector.MediaDetType,
+                            InfoKindSelector.DirectShow,
                             VideoHeader,
                             AudioFormat));
                     if ((duration - probedDuration) > 2000d)
@@ -493,7 +493,7 @@ namespace TestEngine
                     duration = Microsoft.VisualBasic.CompilerServices.Conversions.ToDouble(
                         GetInfoValue(
                             "DURATION",
-                            InfoKindSelector.MediaDetType,
+                            InfoKindSelector.DirectShow,
                             VideoHeader,
                             AudioFormat));
                     if (duration == 0d)
@@ -656,7 +656,7 @@ namespace TestEngine
         {
             object value = RuntimeHelpers.GetObjectValue(new object());
 
-            if (selector == InfoKindSelector.FileDecoderType)
+            if (selector == InfoKindSelector.MediaInfo)
             {
                 value = RuntimeHelpers.GetObjectValue(GetInfoValue(key, selector, null, null));
             }

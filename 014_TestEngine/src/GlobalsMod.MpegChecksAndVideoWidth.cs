@@ -205,14 +205,14 @@ namespace TestEngine
 					GlobalsMod.FrameRate = (int)System.Math.Round(System.Math.Floor(GlobalsMod.DirectShowSource.FrameRate));
 					if (GlobalsMod.FrameRate == 0 && GlobalsMod.MediaInfoOpened)
 					{
-						GlobalsMod.FrameRate = Conversions.ToInteger(GlobalsMod.ReadMediaValue("FrameRate", GlobalsMod.InfoKindSelector.Video));
+						GlobalsMod.FrameRate = Conversions.ToInteger(GlobalsMod.ReadMediaValue("FrameRate", GlobalsMod.InfoKindSelector.MediaInfo));
 					}
 				}
 				try
 				{
 					if (GlobalsMod.FrameRate == 0 && GlobalsMod.MediaInfoOpened)
 					{
-						GlobalsMod.FrameRate = Conversions.ToInteger(GlobalsMod.ReadMediaValue("FrameRate", GlobalsMod.InfoKindSelector.Video));
+						GlobalsMod.FrameRate = Conversions.ToInteger(GlobalsMod.ReadMediaValue("FrameRate", GlobalsMod.InfoKindSelector.MediaInfo));
 					}
 				}
 				catch (System.Exception ex)
@@ -229,7 +229,7 @@ namespace TestEngine
 				}
 				try
 				{
-					double mediaInfoRate = Conversions.ToDouble(GlobalsMod.ReadMediaValue("FrameRate", GlobalsMod.InfoKindSelector.Video));
+					double mediaInfoRate = Conversions.ToDouble(GlobalsMod.ReadMediaValue("FrameRate", GlobalsMod.InfoKindSelector.MediaInfo));
 					if (mediaInfoRate != 0.0)
 					{
 						int difference = (int)System.Math.Round(System.Math.Abs((double)GlobalsMod.FrameRate - mediaInfoRate));
@@ -264,7 +264,7 @@ namespace TestEngine
 				{
 					if (GlobalsMod.MediaInfoOpened)
 					{
-						int mediaInfoWidth = Conversions.ToInteger(GlobalsMod.ReadMediaValue("Width", GlobalsMod.InfoKindSelector.Video));
+						int mediaInfoWidth = Conversions.ToInteger(GlobalsMod.ReadMediaValue("Width", GlobalsMod.InfoKindSelector.MediaInfo));
 						if (mediaInfoWidth > GlobalsMod.VideoWidth & (GlobalsMod.VideoWidth == 704 | GlobalsMod.VideoWidth == 0))
 						{
 							GlobalsMod.VideoWidth = mediaInfoWidth;

@@ -99,7 +99,7 @@ namespace TestEngine
 						streamCount = checked(videoCount + audioCount);
 						// When the stream query reports more streams than MediaInfo counted, the
 						// MediaInfo path is dropped and DirectShow is used instead.
-						if (Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22662), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat)) > streamCount)
+						if (Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22662), GlobalsMod.InfoKindSelector.DirectShow, VideoHeader, AudioFormat)) > streamCount)
 						{
 							probeMediaInfo = false;
 							probeDirectShow = true;
@@ -137,7 +137,7 @@ namespace TestEngine
 					// string 16412.
 					if (fileInfo.Extension.ToLower(CultureInfo.InvariantCulture) == StringResources.ResourceStrings.GetString(16412))
 					{
-						FrameRate = Conversions.ToInteger(ReadMediaValue(StringResources.ResourceStrings.GetString(22538), GlobalsMod.InfoKindSelector.ByRef));
+						FrameRate = Conversions.ToInteger(ReadMediaValue(StringResources.ResourceStrings.GetString(22538), GlobalsMod.InfoKindSelector.MediaInfo));
 						if (!string.IsNullOrEmpty(stationName))
 						{
 							if (lowerStationName.Contains(StringResources.ResourceStrings.GetString(24570)) || lowerStationName.Contains(StringResources.ResourceStrings.GetString(24584)))
@@ -182,7 +182,7 @@ namespace TestEngine
 								}
 								if (MediaInfoOpened)
 								{
-									record.VideoCodecName = Conversions.ToString(ReadMediaValue(StringResources.ResourceStrings.GetString(17810), GlobalsMod.InfoKindSelector.ByRef));
+									record.VideoCodecName = Conversions.ToString(ReadMediaValue(StringResources.ResourceStrings.GetString(17810), GlobalsMod.InfoKindSelector.MediaInfo));
 								}
 								ReadInterlaced(ref record);
 								ReadVideoBitrate(ref record, ref bitrateText, streamIndex);
@@ -207,7 +207,7 @@ namespace TestEngine
 						ReadAudioBitrate(ref record);
 						if (MediaInfoOpened)
 						{
-							record.AudioCodecName = Conversions.ToString(ReadMediaValue(StringResources.ResourceStrings.GetString(17244), GlobalsMod.InfoKindSelector.ByRef));
+							record.AudioCodecName = Conversions.ToString(ReadMediaValue(StringResources.ResourceStrings.GetString(17244), GlobalsMod.InfoKindSelector.MediaInfo));
 						}
 						audioSummary = String.Format(CultureInfo.InvariantCulture, StringResources.ResourceStrings.GetString(24670), sampleRateKhz, channelLayout);
 						record.Audio = audioSummary;
@@ -252,7 +252,7 @@ namespace TestEngine
 								// or less counts as unread.
 								if (AllowFallbackProbe & Information.IsNothing(VideoHeader) == false)
 								{
-									VideoWidth = Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22548), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
+									VideoWidth = Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22548), GlobalsMod.InfoKindSelector.DirectShow, VideoHeader, AudioFormat));
 									if (VideoWidth <= 0)
 									{
 										dimensionsRead = false;
@@ -285,7 +285,7 @@ namespace TestEngine
 									// Same fallback rule as for the width.
 									if (AllowFallbackProbe & Information.IsNothing(VideoHeader) == false)
 									{
-										VideoHeight = Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22562), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
+										VideoHeight = Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22562), GlobalsMod.InfoKindSelector.DirectShow, VideoHeader, AudioFormat));
 										if (VideoHeight <= 0)
 										{
 											dimensionsRead = false;
@@ -417,7 +417,7 @@ namespace TestEngine
 											{
 												if (AllowFallbackProbe & Information.IsNothing(AudioFormat) == false)
 												{
-													sampleRate = Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22578), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
+													sampleRate = Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22578), GlobalsMod.InfoKindSelector.DirectShow, VideoHeader, AudioFormat));
 													sampleRateScale = -1;
 													if (sampleRate <= 0)
 													{
@@ -443,7 +443,7 @@ namespace TestEngine
 												{
 													if (AllowFallbackProbe & Information.IsNothing(AudioFormat) == false)
 													{
-														sampleRate = Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22578), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
+														sampleRate = Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22578), GlobalsMod.InfoKindSelector.DirectShow, VideoHeader, AudioFormat));
 														sampleRateScale = -1;
 														if (sampleRate <= 0)
 														{
@@ -480,7 +480,7 @@ namespace TestEngine
 										{
 											if (AllowFallbackProbe & Information.IsNothing(AudioFormat) == false)
 											{
-												sampleRate = Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22578), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
+												sampleRate = Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22578), GlobalsMod.InfoKindSelector.DirectShow, VideoHeader, AudioFormat));
 												sampleRateScale = -1;
 												if (sampleRate <= 0)
 												{
@@ -502,7 +502,7 @@ namespace TestEngine
 											{
 												if (AllowFallbackProbe & Information.IsNothing(AudioFormat) == false)
 												{
-													sampleRate = Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22578), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
+													sampleRate = Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22578), GlobalsMod.InfoKindSelector.DirectShow, VideoHeader, AudioFormat));
 													sampleRateScale = -1;
 													if (sampleRate <= 0)
 													{
@@ -523,7 +523,7 @@ namespace TestEngine
 										ProjectData.SetProjectError(ex9);
 										if (AllowFallbackProbe & Information.IsNothing(AudioFormat) == false)
 										{
-											sampleRate = Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22578), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
+											sampleRate = Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22578), GlobalsMod.InfoKindSelector.DirectShow, VideoHeader, AudioFormat));
 											sampleRateScale = -1;
 											if (sampleRate <= 0)
 											{
@@ -593,7 +593,7 @@ namespace TestEngine
 										{
 											if (AllowFallbackProbe & Information.IsNothing(AudioFormat) == false)
 											{
-												audioSample = Conversions.ToString(GetInfoValue(StringResources.ResourceStrings.GetString(22602), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
+												audioSample = Conversions.ToString(GetInfoValue(StringResources.ResourceStrings.GetString(22602), GlobalsMod.InfoKindSelector.DirectShow, VideoHeader, AudioFormat));
 												if (string.IsNullOrEmpty(audioSample))
 												{
 													AudioPresent = false;
@@ -618,7 +618,7 @@ namespace TestEngine
 										ProjectData.SetProjectError(ex8);
 										if (AllowFallbackProbe & Information.IsNothing(AudioFormat) == false)
 										{
-											audioSample = Conversions.ToString(GetInfoValue(StringResources.ResourceStrings.GetString(22602), GlobalsMod.InfoKindSelector.BypassObjProperties, VideoHeader, AudioFormat));
+											audioSample = Conversions.ToString(GetInfoValue(StringResources.ResourceStrings.GetString(22602), GlobalsMod.InfoKindSelector.DirectShow, VideoHeader, AudioFormat));
 											if (string.IsNullOrEmpty(audioSample))
 											{
 												AudioPresent = false;

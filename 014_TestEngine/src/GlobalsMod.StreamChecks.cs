@@ -301,7 +301,7 @@ namespace TestEngine
 			{
 				if (TestMode == FileTestMode.AudioOnly)
 				{
-					if (!HasRequiredVideo(GlobalsMod.InfoKindSelector.Name))
+					if (!HasRequiredVideo(GlobalsMod.InfoKindSelector.Audio))
 					{
 						if (CurrentProduct == ProductName.DAP)
 						{
@@ -316,7 +316,7 @@ namespace TestEngine
 						return false;
 					}
 				}
-				else if (TestMode == FileTestMode.VideoOnly && !HasVideoStreams(GlobalsMod.InfoKindSelector.Name))
+				else if (TestMode == FileTestMode.VideoOnly && !HasVideoStreams(GlobalsMod.InfoKindSelector.Audio))
 				{
 					if (CurrentProduct == ProductName.DAP)
 					{
@@ -384,12 +384,12 @@ namespace TestEngine
 			{
 				StringResources.ResourceStrings.GetString(3220)
 			}));
-			// A failure is reported only when the required video check by Name fails. The message
-			// then depends on whether a video stream is found by Text and whether a MediaInfo
+			// A failure is reported only when the required video check for Audio fails. The message
+			// then depends on whether a video stream is found for Video and whether a MediaInfo
 			// handle exists.
-			if (!HasRequiredVideo(GlobalsMod.InfoKindSelector.Name))
+			if (!HasRequiredVideo(GlobalsMod.InfoKindSelector.Audio))
 			{
-				if (!HasVideoStreams(GlobalsMod.InfoKindSelector.Text))
+				if (!HasVideoStreams(GlobalsMod.InfoKindSelector.Video))
 				{
 					if (CurrentProduct == ProductName.DAP)
 					{
@@ -403,7 +403,7 @@ namespace TestEngine
 				}
 				else if (MediaInfoHandle != null)
 				{
-					object audioCodec = ReadMediaValue(StringResources.ResourceStrings.GetString(17244), GlobalsMod.InfoKindSelector.Text);
+					object audioCodec = ReadMediaValue(StringResources.ResourceStrings.GetString(17244), GlobalsMod.InfoKindSelector.MediaInfo);
 					string audioCodecName = Conversions.ToString(audioCodec);
 					if (string.IsNullOrEmpty(audioCodecName))
 					{
@@ -535,9 +535,9 @@ namespace TestEngine
 					{
 						if (MediaInfoServices.HasVideo)
 						{
-							if (!HasVideoStreams(GlobalsMod.InfoKindSelector.Name))
+							if (!HasVideoStreams(GlobalsMod.InfoKindSelector.Audio))
 							{
-								if (!HasVideoStreams(GlobalsMod.InfoKindSelector.Text))
+								if (!HasVideoStreams(GlobalsMod.InfoKindSelector.Video))
 								{
 									if (CurrentProduct == ProductName.DAP)
 									{
@@ -605,7 +605,7 @@ namespace TestEngine
 			if (!Information.IsNothing(MediaInfoHandle))
 			{
 				string encodedLibrary = string.Empty;
-				encodedLibrary = Conversions.ToString(ReadMediaValue(StringResources.ResourceStrings.GetString(17810), GlobalsMod.InfoKindSelector.Text));
+				encodedLibrary = Conversions.ToString(ReadMediaValue(StringResources.ResourceStrings.GetString(17810), GlobalsMod.InfoKindSelector.MediaInfo));
 				if (string.IsNullOrEmpty(encodedLibrary))
 				{
 					result = StringResources.ResourceStrings.GetString(17048);

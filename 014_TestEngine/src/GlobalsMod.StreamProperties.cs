@@ -34,7 +34,7 @@ namespace TestEngine
 			{
 				if (MediaInfoOpened)
 				{
-					VideoHeight = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(ReadMediaValue("Height", GlobalsMod.InfoKindSelector._1_VideoStream));
+					VideoHeight = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(ReadMediaValue("Height", GlobalsMod.InfoKindSelector.MediaInfo));
 					// A probed height of zero or above 2500 counts as invalid, e.g. 2160 passes
 					// and 4320 fails.
 					if ((VideoHeight == 0 | VideoHeight > 2500))
@@ -97,7 +97,7 @@ namespace TestEngine
 				if (TestEngine.GlobalsMod.VideoHeader.BitRate == 0)
 				{
 					bitrateText = string.Empty;
-					bitrateText = Microsoft.VisualBasic.CompilerServices.Conversions.ToString(ReadMediaValue("Bitrate", GlobalsMod.InfoKindSelector._1_VideoStream));
+					bitrateText = Microsoft.VisualBasic.CompilerServices.Conversions.ToString(ReadMediaValue("Bitrate", GlobalsMod.InfoKindSelector.MediaInfo));
 					if (!string.IsNullOrEmpty(bitrateText) && int.TryParse(bitrateText, out bitrate))
 					{
 						// The probe reports bits per second and the header stores kbps, e.g.
@@ -118,12 +118,12 @@ namespace TestEngine
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		private static void ReadAspectRatio(ref GlobalsMod.MediaInfoRecord record)
 		{
-			decimal aspectRatio = Microsoft.VisualBasic.CompilerServices.Conversions.ToDecimal(ReadMediaValue("DISPLAY_ASPECT_RATIO", GlobalsMod.InfoKindSelector._1_VideoStream));
+			decimal aspectRatio = Microsoft.VisualBasic.CompilerServices.Conversions.ToDecimal(ReadMediaValue("DISPLAY_ASPECT_RATIO", GlobalsMod.InfoKindSelector.MediaInfo));
 			if (decimal.Compare(aspectRatio, decimal.Zero) == 0)
 			{
-				// Falls back to the other stream kind when the video stream yields zero for the
-				// aspect ratio.
-				aspectRatio = Microsoft.VisualBasic.CompilerServices.Conversions.ToDecimal(ReadMediaValue("DISPLAY_ASPECT_RATIO", GlobalsMod.InfoKindSelector._0_AudioStream));
+				// Falls back to the DirectShow header when MediaInfo yields zero for the aspect
+				// ratio.
+				aspectRatio = Microsoft.VisualBasic.CompilerServices.Conversions.ToDecimal(ReadMediaValue("DISPLAY_ASPECT_RATIO", GlobalsMod.InfoKindSelector.DirectShow));
 			}
 			record.DisplayAspectRatio = aspectRatio;
 		}
@@ -139,7 +139,7 @@ namespace TestEngine
 			{
 				if (MediaInfoOpened)
 				{
-					probedChannels = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(ReadMediaValue("Channel(s)", GlobalsMod.InfoKindSelector._1_VideoStream));
+					probedChannels = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(ReadMediaValue("Channel(s)", GlobalsMod.InfoKindSelector.MediaInfo));
 				}
 				if ((probedChannels != 0) && (probedChannels > ChannelCount))
 				{
@@ -166,7 +166,7 @@ namespace TestEngine
 			int sampleRate = Convert.ToInt32(Math.Round(TestEngine.GlobalsMod.AudioFormat.nSamplesPerSec / 1000.0));
 			if ((sampleRate == 0) && MediaInfoOpened)
 			{
-				sampleRate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(ReadMediaValue("SamplingRate", GlobalsMod.InfoKindSelector._1_VideoStream));
+				sampleRate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(ReadMediaValue("SamplingRate", GlobalsMod.InfoKindSelector.MediaInfo));
 			}
 			return sampleRate;
 		}
@@ -176,7 +176,7 @@ namespace TestEngine
 			int bitrate = default(int);
 			if (MediaInfoOpened)
 			{
-				bitrate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(ReadMediaValue(StringResources.ResourceStrings.ibDlAA8CF5(22808), GlobalsMod.InfoKindSelector._1_VideoStream));
+				bitrate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(ReadMediaValue(StringResources.ResourceStrings.ibDlAA8CF5(22808), GlobalsMod.InfoKindSelector.MediaInfo));
 			}
 			if (bitrate == 0)
 			{
@@ -311,7 +311,7 @@ namespace TestEngine
 			{
 				if ((AllowFallbackProbe) & (VideoHeader != null))
 				{
-					VideoWidth = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue("Width", GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
+					VideoWidth = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue("Width", GlobalsMod.InfoKindSelector.DirectShow, VideoHeader, AudioFormat));
 					if (VideoWidth <= 0)
 					{
 						failed = true;
@@ -335,7 +335,7 @@ namespace TestEngine
 				{
 					if ((AllowFallbackProbe) & (VideoHeader != null))
 					{
-						VideoWidth = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue("Width", GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
+						VideoWidth = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue("Width", GlobalsMod.InfoKindSelector.DirectShow, VideoHeader, AudioFormat));
 						if (VideoWidth <= 0)
 						{
 							failed = true;
@@ -370,7 +370,7 @@ namespace TestEngine
 			{
 				if (AllowFallbackProbe & (VideoHeader != null))
 				{
-					VideoHeight = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue("Height", GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
+					VideoHeight = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue("Height", GlobalsMod.InfoKindSelector.DirectShow, VideoHeader, AudioFormat));
 					if (VideoHeight == 0)
 					{
 						failed = true;
@@ -394,7 +394,7 @@ namespace TestEngine
 				{
 					if ((AllowFallbackProbe) & (VideoHeader != null))
 					{
-						VideoHeight = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue("Height", GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
+						VideoHeight = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue("Height", GlobalsMod.InfoKindSelector.DirectShow, VideoHeader, AudioFormat));
 						if (VideoHeight == 0)
 						{
 							failed = true;
@@ -444,7 +444,7 @@ namespace TestEngine
 						{
 							if ((AllowFallbackProbe) & (VideoHeader != null))
 							{
-								FrameRate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.ibDlAA8CF5(22538), GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
+								FrameRate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.ibDlAA8CF5(22538), GlobalsMod.InfoKindSelector.DirectShow, VideoHeader, AudioFormat));
 							}
 						}
 						else
@@ -463,7 +463,7 @@ namespace TestEngine
 								Microsoft.VisualBasic.CompilerServices.ProjectData.SetProjectError(parseError);
 								if ((AllowFallbackProbe) & (VideoHeader != null))
 								{
-									FrameRate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.ibDlAA8CF5(22538), GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
+									FrameRate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.ibDlAA8CF5(22538), GlobalsMod.InfoKindSelector.DirectShow, VideoHeader, AudioFormat));
 								}
 								Microsoft.VisualBasic.CompilerServices.ProjectData.ClearProjectError();
 							}
@@ -485,7 +485,7 @@ namespace TestEngine
 						{
 							if (AllowFallbackProbe & (VideoHeader != null))
 							{
-								FrameRate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.ibDlAA8CF5(22538), GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
+								FrameRate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.ibDlAA8CF5(22538), GlobalsMod.InfoKindSelector.DirectShow, VideoHeader, AudioFormat));
 							}
 						}
 						else
@@ -499,7 +499,7 @@ namespace TestEngine
 						Microsoft.VisualBasic.CompilerServices.ProjectData.SetProjectError(fallbackError);
 						if ((AllowFallbackProbe) & (VideoHeader != null))
 						{
-							FrameRate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.ibDlAA8CF5(22538), GlobalsMod.InfoKindSelector._0_AudioStream, VideoHeader, AudioFormat));
+							FrameRate = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.ibDlAA8CF5(22538), GlobalsMod.InfoKindSelector.DirectShow, VideoHeader, AudioFormat));
 						}
 						Microsoft.VisualBasic.CompilerServices.ProjectData.ClearProjectError();
 					}
@@ -515,7 +515,7 @@ namespace TestEngine
 				if ((VideoHeader != null) && VideoHeader.BitRate == 0)
 				{
 					bitrateText = string.Empty;
-					bitrateText = Microsoft.VisualBasic.CompilerServices.Conversions.ToString(ReadMediaValue("Bitrate", GlobalsMod.InfoKindSelector._1_VideoStream));
+					bitrateText = Microsoft.VisualBasic.CompilerServices.Conversions.ToString(ReadMediaValue("Bitrate", GlobalsMod.InfoKindSelector.MediaInfo));
 					if (!string.IsNullOrEmpty(bitrateText))
 					{
 						if (int.TryParse(bitrateText, out bitrate))
@@ -530,7 +530,7 @@ namespace TestEngine
 					// header that already has a nonzero bitrate is kept as it is.
 					VideoHeader = new DirectShowLib.VideoInfoHeader();
 					bitrateText = string.Empty;
-					bitrateText = Microsoft.VisualBasic.CompilerServices.Conversions.ToString(ReadMediaValue("Bitrate", GlobalsMod.InfoKindSelector._1_VideoStream));
+					bitrateText = Microsoft.VisualBasic.CompilerServices.Conversions.ToString(ReadMediaValue("Bitrate", GlobalsMod.InfoKindSelector.MediaInfo));
 					if (!string.IsNullOrEmpty(bitrateText) && int.TryParse(bitrateText, out bitrate))
 					{
 						VideoHeader.BitRate = Convert.ToInt32(Math.Round(bitrate / 1000.0));

@@ -635,26 +635,17 @@ namespace TestEngine
         }
 
         /// <summary>
-        /// Which reader GetInfoValue uses: 0 reads the DirectShow headers, 1 MediaInfo. Callers name
-        /// the two values under several names (the stream checks take 0 for audio and 1 for video,
-        /// also as Name and Text); PS asks InspectGraphPins for the MPEG format probe instead of the
-        /// graph.
+        /// Which reader GetInfoValue uses: 0 reads the DirectShow headers, 1 MediaInfo. The stream
+        /// checks take 0 for audio and 1 for video; PS asks InspectGraphPins for the MPEG format
+        /// probe instead of the graph.
         /// </summary>
         internal enum InfoKindSelector
         {
             DirectShow = 0,
             MediaInfo = 1,
             DirectShowLib_AM_MPEGSTREAMTYPE_PS = 2,
-            _0_AudioStream = DirectShow,
-            _1_VideoStream = MediaInfo,
-            MediaDetType = DirectShow,
-            BypassObjProperties = DirectShow,
-            FileDecoderType = MediaInfo,
-            ByRef = MediaInfo,
-            Audio = _0_AudioStream,
-            Video = _1_VideoStream,
-            Name = Audio,
-            Text = Video
+            Audio = DirectShow,
+            Video = MediaInfo
         }
     }
 }
