@@ -13,7 +13,7 @@ namespace TestEngine
 {
 	public sealed partial class GlobalsMod
 	{
-		internal struct FilterKey
+		internal struct UpdateItem
 		{
 			private int number;
 
@@ -94,7 +94,7 @@ namespace TestEngine
 			}
 
 			[MethodImpl(MethodImplOptions.NoInlining)]
-			public static bool operator ==(FilterKey left, FilterKey right)
+			public static bool operator ==(UpdateItem left, UpdateItem right)
 			{
 				if ((Operators.CompareString(left.GetNumber(), right.GetNumber(), false) == 0) & (Operators.CompareString(left.GetKey(), right.GetKey(), false) == 0) & (Operators.CompareString(left.GetLabel(), right.GetLabel(), false) == 0) & (Operators.CompareString(left.GetPath(), right.GetPath(), false) == 0))
 					return true;
@@ -102,7 +102,7 @@ namespace TestEngine
 			}
 
 			[MethodImpl(MethodImplOptions.NoInlining)]
-			public static bool operator !=(FilterKey left, FilterKey right)
+			public static bool operator !=(UpdateItem left, UpdateItem right)
 			{
 				if (!Information.IsNothing(left) & !Information.IsNothing(right))
 				{
@@ -116,9 +116,9 @@ namespace TestEngine
 			[MethodImpl(MethodImplOptions.NoInlining)]
 			public override bool Equals(object obj)
 			{
-				if (obj != null && obj is FilterKey)
+				if (obj != null && obj is UpdateItem)
 				{
-					FilterKey other = (FilterKey)obj;
+					UpdateItem other = (UpdateItem)obj;
 					if ((number == Conversions.ToDouble(other.GetNumber())) & (Operators.CompareString(key, other.GetKey(), false) == 0) & (Operators.CompareString(label, other.GetLabel(), false) == 0) & (Operators.CompareString(path, other.GetPath(), false) == 0))
 						return true;
 				}

@@ -269,7 +269,7 @@ namespace TestEngine
             }
         }
 
-        internal static GlobalsMod.FilterKey DownloadItem;
+        internal static GlobalsMod.UpdateItem DownloadItem;
 
         internal static int MaxWidth;
 
