@@ -25,47 +25,47 @@ namespace TestEngine.MediaInfoLib
 		internal static extern IntPtr MediaInfoNew();
 
 		[DllImport("MediaInfo.dll", EntryPoint="MediaInfo_Delete", CharSet=CharSet.Unicode, ExactSpelling=true, SetLastError=true)]
-		internal static extern void MediaInfoDelete(IntPtr p0);
+		internal static extern void MediaInfoDelete(IntPtr handle);
 
 		/// <summary>
 		/// VBByRefStr passes the path as a writable buffer that is copied back after the call, so
 		/// the string variable passed in can be replaced by the call.
 		/// </summary>
 		[DllImport("MediaInfo.dll", EntryPoint="MediaInfo_Open", CharSet=CharSet.Unicode, ExactSpelling=true, SetLastError=true)]
-		internal static extern UIntPtr MediaInfoOpen(IntPtr p0, [MarshalAs(UnmanagedType.VBByRefStr)] ref string p1);
+		internal static extern UIntPtr MediaInfoOpen(IntPtr handle, [MarshalAs(UnmanagedType.VBByRefStr)] ref string fileName);
 
 		[DllImport("MediaInfo.dll", EntryPoint="MediaInfo_Close", CharSet=CharSet.Unicode, ExactSpelling=true, SetLastError=true)]
-		internal static extern void MediaInfoClose(IntPtr p0);
+		internal static extern void MediaInfoClose(IntPtr handle);
 
 		/// <summary>
 		/// The returned IntPtr points to a native wide string; it must be read with
 		/// Marshal.PtrToStringUni rather than freed by the caller.
 		/// </summary>
 		[DllImport("MediaInfo.dll", EntryPoint="MediaInfo_Inform", CharSet=CharSet.Unicode, ExactSpelling=true, SetLastError=true)]
-		internal static extern IntPtr MediaInfoInform(IntPtr p0, UIntPtr p1);
+		internal static extern IntPtr MediaInfoInform(IntPtr handle, UIntPtr reserved);
 
 		[DllImport("MediaInfo.dll", EntryPoint="MediaInfo_GetI", CharSet=CharSet.Unicode, ExactSpelling=true, SetLastError=true)]
-		internal static extern IntPtr MediaInfoGetI(IntPtr p0, UIntPtr p1, UIntPtr p2, UIntPtr p3, UIntPtr p4);
+		internal static extern IntPtr MediaInfoGetI(IntPtr handle, UIntPtr streamKind, UIntPtr streamNumber, UIntPtr parameter, UIntPtr kindOfInfo);
 
 		/// <summary>
-		/// p1 selects the stream kind and p2 the stream number. The key in p3 is matched by name,
-		/// which is why the Parameters strings must match what the library expects exactly.
+		/// The key in parameter is matched by name, which is why the Parameters strings must match
+		/// what the library expects exactly.
 		/// </summary>
 		[DllImport("MediaInfo.dll", EntryPoint="MediaInfo_Get", CharSet=CharSet.Unicode, ExactSpelling=true, SetLastError=true)]
-		internal static extern IntPtr MediaInfoGet(IntPtr p0, UIntPtr p1, UIntPtr p2, [MarshalAs(UnmanagedType.VBByRefStr)] ref string p3, UIntPtr p4, UIntPtr p5);
+		internal static extern IntPtr MediaInfoGet(IntPtr handle, UIntPtr streamKind, UIntPtr streamNumber, [MarshalAs(UnmanagedType.VBByRefStr)] ref string parameter, UIntPtr kindOfInfo, UIntPtr kindOfSearch);
 
 		[DllImport("MediaInfo.dll", EntryPoint="MediaInfo_Option", CharSet=CharSet.Unicode, ExactSpelling=true, SetLastError=true)]
-		internal static extern IntPtr MediaInfoOption(IntPtr p0, [MarshalAs(UnmanagedType.VBByRefStr)] ref string p1, [MarshalAs(UnmanagedType.VBByRefStr)] ref string p2);
+		internal static extern IntPtr MediaInfoOption(IntPtr handle, [MarshalAs(UnmanagedType.VBByRefStr)] ref string option, [MarshalAs(UnmanagedType.VBByRefStr)] ref string value);
 
 		[DllImport("MediaInfo.dll", EntryPoint="MediaInfo_State_Get", CharSet=CharSet.Unicode, ExactSpelling=true, SetLastError=true)]
-		internal static extern UIntPtr MediaInfoStateGet(IntPtr p0);
+		internal static extern UIntPtr MediaInfoStateGet(IntPtr handle);
 
 		/// <summary>
-		/// Passing IntPtr.Zero as p2 requests a count of streams of kind p1 instead of a count of
-		/// fields for one stream.
+		/// Passing IntPtr.Zero as streamNumber requests a count of streams of streamKind instead of
+		/// a count of fields for one stream.
 		/// </summary>
 		[DllImport("MediaInfo.dll", EntryPoint="MediaInfo_Count_Get", CharSet=CharSet.Unicode, ExactSpelling=true, SetLastError=true)]
-		internal static extern UIntPtr MediaInfoCountGet(IntPtr p0, UIntPtr p1, IntPtr p2);
+		internal static extern UIntPtr MediaInfoCountGet(IntPtr handle, UIntPtr streamKind, IntPtr streamNumber);
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		private NativeMethods()
