@@ -97,9 +97,9 @@ public partial class DownloadProgressForm
 				GlobalsMod.IsLoaded = false;
 				ProjectData.ClearProjectError();
 			}
-			catch (Exception ex3)
+			catch (Exception ex)
 			{
-				ProjectData.SetProjectError(ex3);
+				ProjectData.SetProjectError(ex);
 				ProjectData.ClearProjectError();
 			}
 		}
@@ -156,9 +156,9 @@ public partial class DownloadProgressForm
 				ProjectData.SetProjectError(ex);
 				ProjectData.ClearProjectError();
 			}
-			catch (Exception ex3)
+			catch (Exception ex)
 			{
-				ProjectData.SetProjectError(ex3);
+				ProjectData.SetProjectError(ex);
 				ProjectData.ClearProjectError();
 			}
 		}

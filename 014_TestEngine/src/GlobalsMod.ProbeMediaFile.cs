@@ -244,9 +244,9 @@ namespace TestEngine
 									dimensionsRead = false;
 								}
 							}
-							catch(Exception ex2)
+							catch(Exception ex)
 							{
-								ProjectData.SetProjectError(ex2);
+								ProjectData.SetProjectError(ex);
 								// A failed width read falls back to the stream header only when
 								// fallback probing is on and the header exists. A result of zero
 								// or less counts as unread.
@@ -279,9 +279,9 @@ namespace TestEngine
 										dimensionsRead = false;
 									}
 								}
-								catch(Exception ex3)
+								catch(Exception ex)
 								{
-									ProjectData.SetProjectError(ex3);
+									ProjectData.SetProjectError(ex);
 									// Same fallback rule as for the width.
 									if (AllowFallbackProbe & Information.IsNothing(VideoHeader) == false)
 									{
@@ -392,9 +392,9 @@ namespace TestEngine
 											}
 										}
 									}
-									catch (Exception ex6)
+									catch (Exception ex)
 									{
-										ProjectData.SetProjectError(ex6);
+										ProjectData.SetProjectError(ex);
 										ProjectData.ClearProjectError();
 									}
 									// An empty result after trimming falls through to the other
@@ -470,9 +470,9 @@ namespace TestEngine
 										sampleRateScale = -1;
 									}
 								}
-								catch(Exception ex5)
+								catch(Exception ex)
 								{
-									ProjectData.SetProjectError(ex5);
+									ProjectData.SetProjectError(ex);
 									try
 									{
 										string sampleCountText = MediaInfoHandle.Get(TestEngine.MediaInfoLib.StreamKind.Audio, 0, TestEngine.MediaInfoLib.Parameters.SamplingCount);
@@ -518,9 +518,9 @@ namespace TestEngine
 											}
 										}
 									}
-									catch (Exception ex9)
+									catch (Exception sampleCountEx)
 									{
-										ProjectData.SetProjectError(ex9);
+										ProjectData.SetProjectError(sampleCountEx);
 										if (AllowFallbackProbe & Information.IsNothing(AudioFormat) == false)
 										{
 											sampleRate = Conversions.ToInteger(GetInfoValue(StringResources.ResourceStrings.GetString(22578), GlobalsMod.InfoKindSelector.DirectShow, VideoHeader, AudioFormat));
@@ -570,9 +570,9 @@ namespace TestEngine
 												}
 											}
 										}
-										catch (Exception ex7)
+										catch (Exception ex)
 										{
-											ProjectData.SetProjectError(ex7);
+											ProjectData.SetProjectError(ex);
 											ProjectData.ClearProjectError();
 										}
 										// A count of 1 is labelled with string 22620; any other
@@ -613,9 +613,9 @@ namespace TestEngine
 											record.Channels = ChannelCount;
 										}
 									}
-									catch (Exception ex8)
+									catch (Exception ex)
 									{
-										ProjectData.SetProjectError(ex8);
+										ProjectData.SetProjectError(ex);
 										if (AllowFallbackProbe & Information.IsNothing(AudioFormat) == false)
 										{
 											audioSample = Conversions.ToString(GetInfoValue(StringResources.ResourceStrings.GetString(22602), GlobalsMod.InfoKindSelector.DirectShow, VideoHeader, AudioFormat));
@@ -766,9 +766,9 @@ namespace TestEngine
 				record.StopTimeInLong = checked((long)Math.Round(Duration * 10000000.0));
 				return true;
 			}
-			catch (Exception ex4)
+			catch (Exception ex)
 			{
-				ProjectData.SetProjectError(ex4);
+				ProjectData.SetProjectError(ex);
 				bool result = false;
 				ProjectData.ClearProjectError();
 				return result;
@@ -801,9 +801,9 @@ namespace TestEngine
 						DirectShowLib.DsUtils.FreeAMMediaType(CurrentMediaType);
 						CurrentMediaType = null;
 					}
-					catch(Exception ex10)
+					catch(Exception ex)
 					{
-						ProjectData.SetProjectError(ex10);
+						ProjectData.SetProjectError(ex);
 						ProjectData.ClearProjectError();
 					}
 				}
@@ -815,9 +815,9 @@ namespace TestEngine
 						MediaInfoHandle.Close();
 						MediaInfoHandle = null;
 					}
-					catch(Exception ex11)
+					catch(Exception ex)
 					{
-						ProjectData.SetProjectError(ex11);
+						ProjectData.SetProjectError(ex);
 						ProjectData.ClearProjectError();
 					}
 				}
