@@ -49,7 +49,7 @@ namespace TestEngine {
         }
 
         private void AddFileForm_Load(object sender, EventArgs e) {
-			getDpiSetting();
+			GetDpiSetting();
 			btnCancelAddingFiles.Focus();
 			pbxMarqueeProgress.Refresh();
 			EventHandler<EventArgs> handler = this.StartAddingFiles;
@@ -58,7 +58,7 @@ namespace TestEngine {
 			}
         }
 
-        private void getDpiSetting() {
+        private void GetDpiSetting() {
 			//This gets the current scaling; on some systems the resolution may not be integer-divisible by 100, so we need to check explicitly.
 			//This works by taking the label width (or height) and dividing it by the baseline 200 (@100% DPI, the width of the label is 200px).
 			try {
