@@ -392,7 +392,7 @@ namespace TestEngine
 
         public void StopVerifyingFiles()
         {
-            this.DLG_FileAddingCancel();
+            this.CancelAddingFiles();
         }
 
         #endregion
@@ -575,7 +575,7 @@ namespace TestEngine
             }
         }
 
-        private void Invoke_ShowMediaInfo()
+        private void RunScanSteps()
         {
             string func = xmlMgr.GetNextFunctionName();
             GlobalsMod.WriteIntoLog(string.Format(CultureInfo.InvariantCulture, "{0}Invoked function = {1}", Environment.NewLine, func));
@@ -596,7 +596,7 @@ namespace TestEngine
 
                 if (xmlMgr.ProcessCase(result) == XmlManager.CaseOutcome.FunctionSuccess)
                 {
-                    Invoke_ShowMediaInfo();
+                    RunScanSteps();
                 }
             }
         }
@@ -662,7 +662,7 @@ namespace TestEngine
 
         private void dlgAddFile_AddingCompleteOrCanceled(object sender, System.EventArgs e)
         {
-            DLG_FileAddingCancel();
+            CancelAddingFiles();
         }
 
         private void dlgAddFile_Shown(object sender, System.EventArgs e)
@@ -674,7 +674,7 @@ namespace TestEngine
 
         private void dlgAddFile_StartAddingFiles(object sender, System.EventArgs e)
         {
-            DLG_Add_File_Start_AddingFiles();
+            StartAddingFileThread();
         }
 
         private void AddingFileThread()
@@ -775,7 +775,7 @@ namespace TestEngine
                             }
 
                             if (GlobalsMod.IsTestAborted == false)
-                                this.Invoke_ShowMediaInfo();
+                                this.RunScanSteps();
 
                             i += 1;
                             if (i > fileNames.Length)
@@ -849,12 +849,12 @@ namespace TestEngine
 
         }
 
-        private void DLG_Add_File_Start_AddingFiles()
+        private void StartAddingFileThread()
         {
             this.addFileThread.Start();
         }
 
-        private void DLG_FileAddingCancel()
+        private void CancelAddingFiles()
         {
             GlobalsMod.WriteIntoLog("DLG_FileAddingCancel Level << 190 >>");
             xmlMgr_CommandCalled(this, new CommandEventArgs("File abort"));
