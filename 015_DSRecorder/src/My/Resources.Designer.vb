@@ -1,7 +1,7 @@
 Option Strict On
 Option Explicit On
 
-Namespace NRKJiD9SSCNj4v3l9t
+Namespace My.Resources
     
     '''<summary>
     '''  A strongly-typed resource class, for looking up localized strings, etc.
