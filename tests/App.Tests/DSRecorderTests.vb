@@ -138,7 +138,7 @@ Public Class DSRecorderTests
     <Fact>
     Public Sub DateOverlayFormatShowsDayMonthAndYear()
         Dim recorder As New ScreenRecorder()
-        Dim formatString = GetType(BaseRecorder).GetMethod("getCustomTextOVerlay", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Dim formatString = GetType(BaseRecorder).GetMethod("GetDateTimeFormatString", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
 
         For Each format As DateTimeFormat In {DateTimeFormat.DATE, DateTimeFormat.DATE_AND_TIME}
             recorder.SetDateTimeFormat = format

@@ -599,7 +599,7 @@ Public MustInherit Class BaseRecorder
     End Property
 
     ''' <summary>
-    ''' ConfigureAudioVideoMuxer sends only sizes from 16 to 255. InitializeVideoSettings sends the
+    ''' ConfigureMouseHighlight sends only sizes from 16 to 255. InitializeVideoSettings sends the
     ''' raw value earlier.
     ''' </summary>
     Public Property MouseHighlightSize As Integer
@@ -614,7 +614,7 @@ Public MustInherit Class BaseRecorder
 
     ''' <summary>
     ''' The getter converts with CByte, so reading it while _mouseOpacity still holds its -1 default
-    ''' throws OverflowException. ConfigureAudioVideoMuxer checks the field's range before it reads
+    ''' throws OverflowException. ConfigureMouseHighlight checks the field's range before it reads
     ''' this property.
     ''' </summary>
     Public Property MouseOpacity() As Byte
@@ -907,7 +907,7 @@ Public MustInherit Class BaseRecorder
     End Property
 
     ''' <summary>
-    ''' Selects which format string getCustomTextOVerlay produces for the date/time overlay.
+    ''' Selects which format string GetDateTimeFormatString produces for the date/time overlay.
     ''' </summary>
     Public Property SetDateTimeFormat As DateTimeFormat
         Get
@@ -983,7 +983,7 @@ Public MustInherit Class BaseRecorder
     ''' returns the date time format string to be used by the date time overlay
     ''' </summary>
     ''' <returns></returns>
-    Private Function getCustomTextOVerlay() As IntPtr
+    Private Function GetDateTimeFormatString() As IntPtr
         ' Returns a new CoTaskMem pointer holding a format string chosen by
         ' _selectedDateTimeFormat. Any value not listed falls back to the same string as DATE.
         Dim str As String = String.Empty
@@ -1308,7 +1308,7 @@ Public MustInherit Class BaseRecorder
     ''' 255 and opacity only within 1 to 255, so the defaults of 0 and -1 leave the values
     ''' InitializeVideoSettings sent in place. Exceptions are logged and the method still returns 0.
     ''' </summary>
-    Private Function ConfigureAudioVideoMuxer() As Integer
+    Private Function ConfigureMouseHighlight() As Integer
         Try
 
 
@@ -1618,7 +1618,7 @@ Public MustInherit Class BaseRecorder
 
             ' Highlight, right-click and left-click settings follow, and each one stops this
             ' method on its first failing call.
-            hr = ConfigureAudioVideoMuxer()
+            hr = ConfigureMouseHighlight()
             If hr < 0 Then
                 RaiseEvent OnWriteLog("Failed at configure  audio video muxer options" & hr.ToString)
 
@@ -1677,7 +1677,7 @@ Public MustInherit Class BaseRecorder
             Dim text_bottom_max As Integer = 0
 
             ' Date/time formatting is sent only when the flag is exactly 1: first the format
-            ' number, then the custom format string from getCustomTextOVerlay.
+            ' number, then the custom format string from GetDateTimeFormatString.
             If IsToShowDateTimeOverlay = 1 Then
                 hr = _videoSettings.put_DateTimeFormat(DateTimeFormatNumber)
                 If hr < 0 Then
@@ -1685,7 +1685,7 @@ Public MustInherit Class BaseRecorder
                     Return hr
                 End If
 
-                hr = _videoSettings.put_DateTimeFormatString(getCustomTextOVerlay())
+                hr = _videoSettings.put_DateTimeFormatString(GetDateTimeFormatString())
                 If hr < 0 Then
                     RaiseEvent OnWriteLog("Exception in the put_DateTimeFormatString while saving recording" & hr.ToString)
                     Return hr

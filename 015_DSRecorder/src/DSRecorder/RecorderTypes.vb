@@ -92,7 +92,7 @@ Public Enum MOUSEEFFECTSHAPE
 End Enum
 
 ''' <summary>
-''' Which format string the date/time overlay gets (BaseRecorder.getCustomTextOVerlay).
+''' Which format string the date/time overlay gets (BaseRecorder.GetDateTimeFormatString).
 ''' </summary>
 Public Enum DateTimeFormat
     [DATE]
