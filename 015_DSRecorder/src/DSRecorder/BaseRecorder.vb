@@ -986,26 +986,26 @@ Public MustInherit Class BaseRecorder
     Private Function GetDateTimeFormatString() As IntPtr
         ' Returns a new CoTaskMem pointer holding a format string chosen by
         ' _selectedDateTimeFormat. Any value not listed falls back to the same string as DATE.
-        Dim str As String = String.Empty
+        Dim formatString As String = String.Empty
 
         Select Case (_selectedDateTimeFormat)
             Case DateTimeFormat.DATE
-                str = "dd'/''MM'/''yyyy"
+                formatString = "dd'/''MM'/''yyyy"
             Case DateTimeFormat.DATE_AND_TIME
-                str = "dd'/''MM'/''yyyy h:mm:ss t"
+                formatString = "dd'/''MM'/''yyyy h:mm:ss t"
 
             Case DateTimeFormat.LONG_DATE
-                str = "MM'/''dd'/''yyyy"
+                formatString = "MM'/''dd'/''yyyy"
 
             Case DateTimeFormat.LONG_DATE_AND_TIME
-                str = "MM'/''dd'/''yyyy h:mm:ss t"
+                formatString = "MM'/''dd'/''yyyy h:mm:ss t"
 
             Case Else
-                str = "dd'/''MM'/''yyyy"
+                formatString = "dd'/''MM'/''yyyy"
 
         End Select
 
-        Return StringToCoTaskMemAuto(str)
+        Return StringToCoTaskMemAuto(formatString)
     End Function
 
     ''' <summary>
@@ -1034,7 +1034,7 @@ Public MustInherit Class BaseRecorder
         End If
 
         Dim devices() As DsDevice = Nothing
-        Dim x As Integer = 0
+        Dim deviceIndex As Integer = 0
         Dim deviceType As Guid = New Guid
         Dim moduleInstance As Object = Nothing
         Dim captureDevice As IMoniker = Nothing
@@ -1051,15 +1051,15 @@ Public MustInherit Class BaseRecorder
 
             For i As Integer = 0 To _audioCaptureDevices.Count - 1
 
-                x = SearchDevice(_audioCaptureDevices(i), devices)
+                deviceIndex = SearchDevice(_audioCaptureDevices(i), devices)
 
-                If x < 0 Then
+                If deviceIndex < 0 Then
                     _isGraphBuilt = False
                     Return EC_FAIL
                 Else
                     Try
 
-                        captureDevice = devices(x).Mon
+                        captureDevice = devices(deviceIndex).Mon
                         ' Creates the filter instance for the moniker. The result replaces
                         ' _audioCaptureFilter, so after the loop that field holds only the last
                         ' device.
@@ -1129,7 +1129,7 @@ Public MustInherit Class BaseRecorder
     Private Function ConfigureCaptureAudioDeviceWin2000() As Integer
 
         Dim devices() As DsDevice = Nothing
-        Dim x As Integer = 0
+        Dim deviceIndex As Integer = 0
         Dim myMixer As IAMAudioInputMixer = Nothing
         Dim iPinEnum As IEnumPins = Nothing
         Dim deviceType As Guid = New Guid
@@ -1153,15 +1153,15 @@ Public MustInherit Class BaseRecorder
 
         For i As Integer = 0 To _audioCaptureDevices.Count - 1
 
-            x = SearchDevice(_audioCaptureDevices(i), devices)
+            deviceIndex = SearchDevice(_audioCaptureDevices(i), devices)
 
-            If x = -1 Then
+            If deviceIndex = -1 Then
                 _isGraphBuilt = False
                 Return -1
             Else
                 Try
 
-                    captureDevice = devices(x).Mon
+                    captureDevice = devices(deviceIndex).Mon
                     captureDevice.BindToObject(Nothing, Nothing, deviceType, moduleInstance)
                     _audioCaptureFilter = CType(moduleInstance, IBaseFilter)
                 Catch ex As Exception
@@ -1794,8 +1794,8 @@ Public MustInherit Class BaseRecorder
 
             ' Elapsed-time text and locale are optional; an empty string skips the call.
             If Not String.IsNullOrEmpty(_elapsedTimeString) Then
-                Dim eString As IntPtr = StringToCoTaskMemAuto(_elapsedTimeString)
-                hr = _videoSettings.put_ElapsedTimeString(eString)
+                Dim elapsedTimeText As IntPtr = StringToCoTaskMemAuto(_elapsedTimeString)
+                hr = _videoSettings.put_ElapsedTimeString(elapsedTimeText)
                 If hr < 0 Then
                     RaiseEvent OnWriteLog("error in put_elapse time string " & hr.ToString)
                     Return hr
