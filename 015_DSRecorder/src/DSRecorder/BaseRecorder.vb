@@ -2253,24 +2253,24 @@ Public MustInherit Class BaseRecorder
         Dim moduleInstance As Object = Nothing
         Dim audioRender As IBaseFilter = Nothing
         Dim defaultPlaybackFilter As IBaseFilter = Nothing
-        Dim selectedPlaybackFilter As IPin = Nothing
+        Dim rendererInputPin As IPin = Nothing
         Dim connectedPin As IPin = Nothing
         Dim deviceGuid As Guid
         Dim deviceIndex As Integer = 0
         Dim iPinEnum As IEnumPins = Nothing
-        Dim outputPin As PinInfo
+        Dim pinInfo As PinInfo
         Dim iPins(1) As IPin
         Dim isDefault As Boolean
         Dim deviceList As List(Of DeviceEnumerator.AudioDeviceInfo) = New List(Of DeviceEnumerator.AudioDeviceInfo)()
 
         deviceGuid = GetType(IBaseFilter).GUID
-        Dim audioDevicesList As DeviceEnumerator = New DeviceEnumerator()
+        Dim audioDeviceEnumerator As DeviceEnumerator = New DeviceEnumerator()
 
         ' On Vista or later, devices come from DeviceEnumerator, where each is identified by its
         ' friendly name followed by its GUID. Earlier systems use the DirectShow audio renderer
         ' category and SearchDevice.
         If IsWindowsVista() Then
-            deviceList = audioDevicesList.GetAudioDeviceInfo(AudioDeviceType.Render)
+            deviceList = audioDeviceEnumerator.GetAudioDeviceInfo(AudioDeviceType.Render)
         Else
             devices = DirectShowLib.DsDevice.GetDevicesOfCat(FilterCategory.AudioRendererCategory)
         End If
@@ -2298,7 +2298,7 @@ Public MustInherit Class BaseRecorder
         ' On Vista or later, the matched device is checked against the system's default render
         ' device; if it is the default, the file plays through the plain overload.
         If IsWindowsVista() AndAlso deviceList.Count > 0 AndAlso deviceIndex >= 0 Then
-            isDefault = audioDevicesList.IsDefaultAudioDevice(AudioDeviceType.Render, deviceList(deviceIndex).DeviceGuid)
+            isDefault = audioDeviceEnumerator.IsDefaultAudioDevice(AudioDeviceType.Render, deviceList(deviceIndex).DeviceGuid)
         Else
             ' Before Vista, both index 0 and the negative EC_FAIL count as default, so an unknown
             ' name also plays through the plain overload.
@@ -2361,12 +2361,12 @@ Public MustInherit Class BaseRecorder
             iPinEnum.Next(1, iPins, 0)
 
             If iPins(0) Is Nothing Then Exit Do
-            iPins(0).QueryPinInfo(outputPin)
+            iPins(0).QueryPinInfo(pinInfo)
 
             '1 is output 0 is input
-            If outputPin.dir = PinDirection.Input Then
+            If pinInfo.dir = PinDirection.Input Then
 
-                selectedPlaybackFilter = iPins(0)
+                rendererInputPin = iPins(0)
                 Exit Do
 
             End If
@@ -2374,11 +2374,11 @@ Public MustInherit Class BaseRecorder
 
         Loop
 
-        If selectedPlaybackFilter IsNot Nothing Then
+        If rendererInputPin IsNot Nothing Then
 
             ' ConnectedTo returns the upstream output pin that feeds the default renderer. It is
             ' kept so it can be rendered again after the swap.
-            hr = selectedPlaybackFilter.ConnectedTo(connectedPin)
+            hr = rendererInputPin.ConnectedTo(connectedPin)
 
             If hr < 0 Then
                 RaiseEvent OnWriteLog("Failed to connect pin " & hr.ToString)
@@ -2445,9 +2445,9 @@ Public MustInherit Class BaseRecorder
             iPins(0) = Nothing
         End If
 
-        If selectedPlaybackFilter IsNot Nothing Then
-            hr = Marshal.ReleaseComObject(selectedPlaybackFilter)
-            selectedPlaybackFilter = Nothing
+        If rendererInputPin IsNot Nothing Then
+            hr = Marshal.ReleaseComObject(rendererInputPin)
+            rendererInputPin = Nothing
         End If
 
         If connectedPin IsNot Nothing Then
