@@ -1038,7 +1038,6 @@ Public MustInherit Class BaseRecorder
         Dim deviceType As Guid = New Guid
         Dim moduleInstance As Object = Nothing
         Dim captureDevice As IMoniker = Nothing
-        Dim audioCaptureDeviceList As List(Of DeviceEnumerator.AudioDeviceInfo) = New List(Of DeviceEnumerator.AudioDeviceInfo)()
         Dim myMixer As IAMAudioInputMixer = Nothing
 
         Try
@@ -1498,13 +1497,7 @@ Public MustInherit Class BaseRecorder
     ''' </summary>
     Private Function ConfigureVideoSettings(ByVal iFilter As IBaseFilter) As Integer
         Dim emptyRectangle As Rectangle
-        Dim xOffset As Integer
-        Dim yOffset As Integer
-
-        Dim IsTimeLapseVariable As Boolean = False
         Dim byteIsCaptureLayeredWindow As Byte = 0
-
-        Dim channelBuffer As Integer = 0
 
         Try
 
@@ -1668,9 +1661,6 @@ Public MustInherit Class BaseRecorder
 
             hr = _videoSettings.put_EnableTextOverlays(IsToShowTextOverlays)
 
-            yOffset = 10
-            xOffset = 0 - yOffset
-
             Dim position_x As Integer = 0
             Dim position_y As Integer = 0
             Dim text_right_max As Integer = 0
@@ -1705,7 +1695,6 @@ Public MustInherit Class BaseRecorder
                     position_x = CInt(_struDateTimeOverlay.rcTextPosition.Left)
                     position_y = CInt(_struDateTimeOverlay.rcTextPosition.Top)
                     GetCalculatedBottomRightCoordinates(position_x, position_y, text_right_max, text_bottom_max, _struDateTimeOverlay, True)
-                    Dim unknownConstantTime As Integer = 50
                     ' Passes the whole structure field by field, ending with the face name pointer
                     ' set up in DateTimeOverlayPtr.
                     hr = _videoSettings.put_DateTimeOverlay(_struDateTimeOverlay.strText, _struDateTimeOverlay.lDuration, position_x, position_y, text_right_max, text_bottom_max, _
@@ -1734,7 +1723,6 @@ Public MustInherit Class BaseRecorder
                     Next
                     If textOverlayCount > 0 Then
                         hr = _videoSettings.put_TextOverlayCount(textOverlayCount)
-                        Dim uFlag As UInteger = &H40110UI
                         ' Reset so the counter now numbers the slots being sent. Example: entries
                         ' checked, unchecked, checked give a count of 2 and are sent as slots 0
                         ' and 1.
@@ -1829,8 +1817,6 @@ Public MustInherit Class BaseRecorder
     ''' </summary>
     Private Function ConfigureCaptureVideoDevice() As Integer
         Dim filterGuid As Guid = Nothing
-        Dim retValue As Integer = 0
-        Dim isConfigured As Boolean = False
         Dim filterObject As Object
         Dim filterType As Type
 
@@ -2742,7 +2728,7 @@ Public MustInherit Class BaseRecorder
             _recordingRegion.Width = rect.Width
             _recordingRegion.Height = rect.Height
 
-            Dim result As Integer = _videoSettings.put_Region(_recordingRegion.X, _recordingRegion.Y, _recordingRegion.Width, _recordingRegion.Height)
+            _videoSettings.put_Region(_recordingRegion.X, _recordingRegion.Y, _recordingRegion.Width, _recordingRegion.Height)
         End If
     End Sub
 
