@@ -1692,8 +1692,8 @@ Public MustInherit Class BaseRecorder
                     ' rcTextPosition holds percentages of the region here.
                     ' GetCalculatedBottomRightCoordinates turns them into pixels and fills the
                     ' right and bottom limits in place.
-                    position_x = CInt(_struDateTimeOverlay.rcTextPosition.Left)
-                    position_y = CInt(_struDateTimeOverlay.rcTextPosition.Top)
+                    position_x = _struDateTimeOverlay.rcTextPosition.Left
+                    position_y = _struDateTimeOverlay.rcTextPosition.Top
                     GetCalculatedBottomRightCoordinates(position_x, position_y, text_right_max, text_bottom_max, _struDateTimeOverlay, True)
                     ' Passes the whole structure field by field, ending with the face name pointer
                     ' set up in DateTimeOverlayPtr.
@@ -1731,8 +1731,8 @@ Public MustInherit Class BaseRecorder
                         For i = 0 To _struTextOverlay.Length - 1
 
 
-                            position_x = CInt(_struTextOverlay(i).rcTextPosition.Left)
-                            position_y = CInt(_struTextOverlay(i).rcTextPosition.Top)
+                            position_x = _struTextOverlay(i).rcTextPosition.Left
+                            position_y = _struTextOverlay(i).rcTextPosition.Top
                             ' Placement is computed for every entry, checked or not, and the ByRef
                             ' position values are overwritten each time.
                             GetCalculatedBottomRightCoordinates(position_x, position_y, text_right_max, text_bottom_max, _struTextOverlay(i), False)
@@ -1946,7 +1946,7 @@ Public MustInherit Class BaseRecorder
             ' to rectList before hr is checked, so a failed slot still sits in the list when the
             ' method returns.
             rect = GetCalculatedBoxPositions(OverlayImages(iCount).Height, OverlayImages(iCount).Width, OverlayImages(iCount))
-            hr = _videoSettings.put_ImageOverlay(iCount, imageName, OverlayImages(iCount).Duration, CInt(rect.Left), CInt(rect.Top), CInt(rect.Right), CInt(rect.Bottom),
+            hr = _videoSettings.put_ImageOverlay(iCount, imageName, OverlayImages(iCount).Duration, rect.Left, rect.Top, rect.Right, rect.Bottom,
                                                  OverlayImages(iCount).TransparencyLevel)
 
             rectList.Add(rect)
@@ -1961,7 +1961,7 @@ Public MustInherit Class BaseRecorder
         TotalOverlayRectangleArea = GetTotalRectangleArea(rectList)
 
         ' The union box is sent in the same region-relative pixels as each slot.
-        hr = _videoSettings.put_ImageOverlayTotalRectangleArea(CInt(TotalOverlayRectangleArea.Left), CInt(TotalOverlayRectangleArea.Top), CInt(TotalOverlayRectangleArea.Right), CInt(TotalOverlayRectangleArea.Bottom))
+        hr = _videoSettings.put_ImageOverlayTotalRectangleArea(TotalOverlayRectangleArea.Left, TotalOverlayRectangleArea.Top, TotalOverlayRectangleArea.Right, TotalOverlayRectangleArea.Bottom)
         If hr < 0 Then
             RaiseEvent OnWriteLog("Failed to set image total rectangle overlay area " & hr.ToString)
             Return hr
@@ -2288,7 +2288,7 @@ Public MustInherit Class BaseRecorder
         Else
             ' Before Vista, both index 0 and the negative EC_FAIL count as default, so an unknown
             ' name also plays through the plain overload.
-            isDefault = CBool(IIf(deviceIndex <= 0, True, False))
+            isDefault = deviceIndex <= 0
         End If
         'if the default audiorenderer
         If isDefault OrElse nameOfRenderer = String.Empty Then
@@ -2612,7 +2612,7 @@ Public MustInherit Class BaseRecorder
 
         ' IMediaSeeking reports duration in 100-nanosecond units by default, hence the division by
         ' 10,000,000; for example, 125,000,000 becomes 12.5 seconds.
-        Return CDbl(duration / 10000000)
+        Return duration / 10000000
     End Function
     ''' <summary>
     ''' Cancels recording
