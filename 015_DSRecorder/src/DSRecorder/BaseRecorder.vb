@@ -408,7 +408,7 @@ Public MustInherit Class BaseRecorder
     ''' <summary>
     ''' E_FAIL as a signed Integer. It is negative, so every hr &lt; 0 check treats it as a failure.
     ''' </summary>
-    Protected Const EC_FAIL As Integer = &H80004005
+    Protected Const E_FAIL As Integer = &H80004005
     Protected Const REGDB_E_CLASSNOTREG As Integer = &H80040154
 
 
@@ -938,19 +938,19 @@ Public MustInherit Class BaseRecorder
 
     ''' <summary>
     ''' Returns the index of the first device whose name equals nameVal or appears inside it.
-    ''' Returns EC_FAIL, a negative value, when nothing matches or an input is missing. Because
+    ''' Returns E_FAIL, a negative value, when nothing matches or an input is missing. Because
     ''' containment counts, a stored name such as Microphone 2 matches a device named Microphone if
     ''' that device comes first in the array.
     ''' </summary>
     Private Function SearchDevice(ByVal nameVal As String, ByVal devices As DsDevice()) As Integer
 
-        If String.IsNullOrEmpty(nameVal) OrElse devices Is Nothing Then Return EC_FAIL
+        If String.IsNullOrEmpty(nameVal) OrElse devices Is Nothing Then Return E_FAIL
 
         For i As Integer = 0 To devices.Length - 1
             If (nameVal.Contains(devices(i).Name) OrElse nameVal.Equals(devices(i).Name)) Then Return i
         Next
 
-        Return EC_FAIL
+        Return E_FAIL
     End Function
 
     ''' <summary>
@@ -1054,7 +1054,7 @@ Public MustInherit Class BaseRecorder
 
                 If deviceIndex < 0 Then
                     _isGraphBuilt = False
-                    Return EC_FAIL
+                    Return E_FAIL
                 Else
                     Try
 
@@ -1066,7 +1066,7 @@ Public MustInherit Class BaseRecorder
                         _audioCaptureFilter = CType(moduleInstance, IBaseFilter)
                     Catch ex As Exception
                         RaiseEvent OnWriteLog("Exception while searching devices" & ex.ToString)
-                        Return EC_FAIL
+                        Return E_FAIL
                     End Try
 
                     ' The filter's name in the graph is the device string as the caller gave it.
@@ -1115,7 +1115,7 @@ Public MustInherit Class BaseRecorder
             Return 0
         Catch ex As Exception
             RaiseEvent OnWriteLog("Exception while searching devices" & ex.ToString)
-            Return EC_FAIL
+            Return E_FAIL
 
         End Try
     End Function 'ConfigureCaptureAudioDevice
@@ -1493,7 +1493,7 @@ Public MustInherit Class BaseRecorder
     ''' Defaults come first, then the licence tag, pausing, frame rate, layered windows, cursor and
     ''' mouse effects. After those come the region, date/time and text overlays, time lapse, boost,
     ''' elapsed-time text and locale. Most failures are logged and returned at once, leaving later
-    ''' settings unsent, and any exception returns EC_FAIL.
+    ''' settings unsent, and any exception returns E_FAIL.
     ''' </summary>
     Private Function ConfigureVideoSettings(ByVal iFilter As IBaseFilter) As Integer
         Dim emptyRectangle As Rectangle
@@ -1801,7 +1801,7 @@ Public MustInherit Class BaseRecorder
 
         Catch ex As Exception
             RaiseEvent OnWriteLog("exception in ConfigureVideoSettings" & ex.ToString)
-            Return EC_FAIL
+            Return E_FAIL
         End Try
 
 
@@ -1813,7 +1813,7 @@ Public MustInherit Class BaseRecorder
     ''' casts it to IBaseFilter and IDSScreenCaptureSettings. It then sets up image overlays, adds
     ''' the filter to the graph under _videoCaptureDevice, and applies ConfigureVideoSettings. Each
     ''' step writes a log line whose text comes from the same lookup. Returns the first failing
-    ''' HRESULT, or EC_FAIL on an exception.
+    ''' HRESULT, or E_FAIL on an exception.
     ''' </summary>
     Private Function ConfigureCaptureVideoDevice() As Integer
         Dim filterGuid As Guid = Nothing
@@ -1826,7 +1826,7 @@ Public MustInherit Class BaseRecorder
 
             ' Type.GetTypeFromCLSID plus Activator.CreateInstance creates the COM object. An
             ' unregistered class shows up as an exception, which is caught below and returned as
-            ' EC_FAIL.
+            ' E_FAIL.
             filterType = Type.GetTypeFromCLSID(filterGuid)
             RaiseEvent OnWriteLog(CryptoUtilities.Protector.DecryptLookupString(6418))
 
@@ -1873,7 +1873,7 @@ Public MustInherit Class BaseRecorder
             Return 0
         Catch ex As Exception
             RaiseEvent OnWriteLog(CryptoUtilities.Protector.DecryptLookupString(7198) & ex.ToString)
-            Return EC_FAIL
+            Return E_FAIL
         End Try
 
     End Function
@@ -1995,7 +1995,7 @@ Public MustInherit Class BaseRecorder
 
         ' Takes IMediaControl from the current graph, runs it, and reports the output path;
         ' nothing happens if recording is already on. ConstructCaptureGraph must have built
-        ' _graphBuilder first. Exceptions are logged and EC_FAIL is returned.
+        ' _graphBuilder first. Exceptions are logged and E_FAIL is returned.
         Try
 
             If Not _isRecording Then
@@ -2031,7 +2031,7 @@ Public MustInherit Class BaseRecorder
         Catch ex As Exception
 
             RaiseEvent OnWriteLog("Exception while starting recording" & ex.ToString)
-            Return EC_FAIL
+            Return E_FAIL
         End Try
         Return 0
     End Function
@@ -2286,7 +2286,7 @@ Public MustInherit Class BaseRecorder
         If IsWindowsVista() AndAlso deviceList.Count > 0 AndAlso deviceIndex >= 0 Then
             isDefault = audioDeviceEnumerator.IsDefaultAudioDevice(AudioDeviceType.Render, deviceList(deviceIndex).DeviceGuid)
         Else
-            ' Before Vista, both index 0 and the negative EC_FAIL count as default, so an unknown
+            ' Before Vista, both index 0 and the negative E_FAIL count as default, so an unknown
             ' name also plays through the plain overload.
             isDefault = deviceIndex <= 0
         End If
@@ -2944,7 +2944,7 @@ Public MustInherit Class BaseRecorder
     Protected Function ConfigureAsfWriter(ByRef configureAsfWriterObj As WindowsMediaLib.IConfigAsfWriter, ByVal prxPath As String) As Integer
         ' Loads a Windows Media profile from a .prx file and applies it to an ASF writer. The file
         ' is read whole and decoded as UTF-16, so the profile must be stored in that encoding.
-        ' Profile manager failures are returned, and exceptions return EC_FAIL.
+        ' Profile manager failures are returned, and exceptions return E_FAIL.
         Dim singleProfileManagerInstance As WindowsMediaLib.IWMProfileManager = Nothing
         Dim noOfBytes As Integer = 0
         Dim wmProfileData As String = ""
@@ -3001,7 +3001,7 @@ Public MustInherit Class BaseRecorder
         Catch ex As Exception
             RaiseEvent OnWriteLog("Configure asf writer failed" & ex.ToString())
 
-            Return EC_FAIL
+            Return E_FAIL
         End Try
 
 

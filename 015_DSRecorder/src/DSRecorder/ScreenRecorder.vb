@@ -23,7 +23,7 @@ Public Class ScreenRecorder
     ''' <summary>
     ''' Returns the base's failure as it is, or the first failing step of the writer. An exception,
     ''' such as a graph object that cannot be created without DirectShow, is logged and gives
-    ''' EC_FAIL, since callers take the result and catch nothing.
+    ''' E_FAIL, since callers take the result and catch nothing.
     ''' </summary>
     Public Overrides Function ConstructCaptureGraph() As Integer
         Try
@@ -51,7 +51,7 @@ Public Class ScreenRecorder
             Return AddAsfWriter(outputFile, _prxFilePath, If(_enableVideoCapturing, _videoCaptureFilter, Nothing), If(_enableAudioCapturing, firstAudio, Nothing), _audioVideoMuxer)
         Catch ex As Exception
             WriteLog("Exception while constructing capture graph " & ex.ToString)
-            Return EC_FAIL
+            Return E_FAIL
         End Try
     End Function
 
