@@ -3096,7 +3096,7 @@ Public MustInherit Class BaseRecorder
     End Sub
 
     ''' <summary>
-    ''' Measures the overlay text with Form1, built from the overlay and the recording region, and
+    ''' Measures the overlay text with TextMeasureForm, built from the overlay and the recording region, and
     ''' stores the measured height and width in the shared fields. On an exception, the previous
     ''' overlay's measurements stay in those fields.
     ''' </summary>
@@ -3104,7 +3104,7 @@ Public MustInherit Class BaseRecorder
         Try
 
 
-            Dim tempForm = New Form1(textOverlay, _recordingRegion)
+            Dim tempForm = New TextMeasureForm(textOverlay, _recordingRegion)
             tempForm.inputpFont = textOverlay.FontName
             tempForm.inputpText = textOverlay.actualString
             tempForm.CreateLogFont()

@@ -2,7 +2,7 @@ Imports System.Runtime.InteropServices
 
 Namespace DSRecorder.GdiNative
 ''' <summary>
-''' The GDI and desktop-composition calls of Form1 and BaseRecorder.
+''' The GDI and desktop-composition calls of TextMeasureForm and BaseRecorder.
 ''' </summary>
 Friend NotInheritable Class Gdi
     Private Sub New()

@@ -1,6 +1,6 @@
 Namespace DSRecorder
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
-Partial Class Form1
+Partial Class TextMeasureForm
     Inherits System.Windows.Forms.Form
 
     'Form overrides dispose to clean up the component list.
@@ -31,13 +31,13 @@ Partial Class Form1
         Me.pnlOutputText.Size = New System.Drawing.Size(200, 364)
         Me.pnlOutputText.TabIndex = 0
         '
-        'Form1
+        'TextMeasureForm
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(227, 439)
         Me.Controls.Add(Me.pnlOutputText)
-        Me.Name = "Form1"
+        Me.Name = "TextMeasureForm"
         Me.Text = "Form1"
         Me.ResumeLayout(False)
 

@@ -2,7 +2,7 @@ Imports System.Runtime.InteropServices
 Imports Microsoft.Win32
 
 Namespace DSRecorder
-Public Class Form1
+Public Class TextMeasureForm
 #Region "PInvokes"
     ''' <summary>
     ''' Builds a GDI font from a LOGFONT and returns its handle. CreateLogFont frees that handle
