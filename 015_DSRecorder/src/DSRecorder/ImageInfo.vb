@@ -59,16 +59,16 @@ Public Structure ImageInfo
                 Return False
             End If
 
-            Dim p As ImageInfo = DirectCast(obj, ImageInfo)
+            Dim other As ImageInfo = DirectCast(obj, ImageInfo)
 
-            If Path.Equals(p.Path) Then
-                If Position.Equals(p.Position) Then
-                    If TransparencyLevel.Equals(p.TransparencyLevel) Then
-                        If Duration.Equals(p.Duration) Then
-                            If Width.Equals(p.Width) Then
-                                If Height.Equals(p.Height) Then
-                                    If LockAspectRatio.Equals(p.LockAspectRatio) Then
-                                        If IsImageSelected.Equals(p.IsImageSelected) Then
+            If Path.Equals(other.Path) Then
+                If Position.Equals(other.Position) Then
+                    If TransparencyLevel.Equals(other.TransparencyLevel) Then
+                        If Duration.Equals(other.Duration) Then
+                            If Width.Equals(other.Width) Then
+                                If Height.Equals(other.Height) Then
+                                    If LockAspectRatio.Equals(other.LockAspectRatio) Then
+                                        If IsImageSelected.Equals(other.IsImageSelected) Then
                                             Return True
                                         Else
                                             Return False

@@ -72,27 +72,27 @@ Public Class MP3EncoderSettings
         Dim cProperties As Integer
         Dim ppvData As IntPtr = IntPtr.Zero
         Dim ppPropArray As IntPtr = IntPtr.Zero
-        Dim actFilter As DirectShowLib.DES.DexterValue() = Nothing
+        Dim propertyValues As DirectShowLib.DES.DexterValue() = Nothing
 
 
         ' GetProps gives a count and a pointer to a packed DexterValue array. The loop advances
         ' a copy of the pointer by the marshalled struct size for each entry; FreeProps then frees
         ' both arrays.
         hr = propertySetterIface.GetProps(cProperties, ppvData, ppPropArray)
-        ReDim actFilter(cProperties - 1)
+        ReDim propertyValues(cProperties - 1)
         Dim valuePtr As IntPtr = ppPropArray
         For i As Integer = 0 To cProperties - 1 Step 1
-            actFilter(i) = CType(Marshal.PtrToStructure(valuePtr, GetType(DirectShowLib.DES.DexterValue)), DirectShowLib.DES.DexterValue)
-            valuePtr = New IntPtr(valuePtr.ToInt64() + Marshal.SizeOf(actFilter(i)))
+            propertyValues(i) = CType(Marshal.PtrToStructure(valuePtr, GetType(DirectShowLib.DES.DexterValue)), DirectShowLib.DES.DexterValue)
+            valuePtr = New IntPtr(valuePtr.ToInt64() + Marshal.SizeOf(propertyValues(i)))
         Next
         propertySetterIface.FreeProps(cProperties, ppvData, ppPropArray)
 
 
         ' The properties are read by position: index 0 is bitrate, 2 is sample rate and 3 is
         ' channel mode, so at least four entries are needed.
-        bitRate = CType(actFilter(0).v, ULong)
-        sampleRate = getSampleRate(CType(actFilter(2).v, ULong))
-        channelModeValue = getChannelMode(CType(actFilter(3).v, Integer))
+        bitRate = CType(propertyValues(0).v, ULong)
+        sampleRate = getSampleRate(CType(propertyValues(2).v, ULong))
+        channelModeValue = getChannelMode(CType(propertyValues(3).v, Integer))
     End Sub
 
     ''' <summary>
