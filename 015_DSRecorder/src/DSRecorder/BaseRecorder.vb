@@ -3105,8 +3105,8 @@ Public MustInherit Class BaseRecorder
 
 
             Dim tempForm = New TextMeasureForm(textOverlay, _recordingRegion)
-            tempForm.inputpFont = textOverlay.FontName
-            tempForm.inputpText = textOverlay.actualString
+            tempForm.inputFont = textOverlay.FontName
+            tempForm.inputText = textOverlay.actualString
             tempForm.CreateLogFont()
             textOverlayHeight = tempForm.CalculatedHeight
             textOverlayWidth = tempForm.CalculatedWidth

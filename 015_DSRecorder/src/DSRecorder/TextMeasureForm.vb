@@ -43,12 +43,12 @@ Public Class TextMeasureForm
         End Sub
     End Structure
     ''' <summary>
-    ''' Both must be set before CreateLogFont runs. If inputpText is Nothing, the Length call
+    ''' Both must be set before CreateLogFont runs. If inputText is Nothing, the Length call
     ''' throws, the empty Catch swallows the error, and the calculated sizes keep their previous
     ''' values.
     ''' </summary>
-    Public inputpText As String
-    Public inputpFont As String
+    Public inputText As String
+    Public inputFont As String
     Private objTextOverlay As tagTextOverlay
     ''' <summary>
     ''' Its Width and Height set the wrap width and starting height of the measuring rectangle.
@@ -101,14 +101,14 @@ Public Class TextMeasureForm
     ''' InitializeComponent must run first, because CreateLogFont draws through pnlOutputText. The
     ''' overlay and region are kept for measuring.
     ''' </summary>
-    Public Sub New(ByRef overlay As tagTextOverlay, ByVal _recordingRegion As Rectangle)
+    Public Sub New(ByRef overlay As tagTextOverlay, ByVal recordingRegion As Rectangle)
         ' This call is required by the designer.
 
         InitializeComponent()
 
         ' Add any initialization after the InitializeComponent() call.
         objTextOverlay = overlay
-        objRecordingRegion = _recordingRegion
+        objRecordingRegion = recordingRegion
     End Sub
 
     ''' <summary>
@@ -129,7 +129,7 @@ Public Class TextMeasureForm
         End Get
     End Property
     ''' <summary>
-    ''' Gets the panel's device context, builds a font from inputpFont and the overlay's height, and
+    ''' Gets the panel's device context, builds a font from inputFont and the overlay's height, and
     ''' selects it. DrawText with DT_CALCRECT then only measures the text. The Finally block selects
     ''' the old font back, deletes the font, releases the HDC and then disposes the Graphics, in that
     ''' order.
@@ -150,7 +150,7 @@ Public Class TextMeasureForm
             objLogFont.lfClipPrecision = 0 'fdwClipPrecision
             objLogFont.lfEscapement = 0
 
-            objLogFont.lfFaceName = inputpFont 'lpszFace
+            objLogFont.lfFaceName = inputFont 'lpszFace
             ' Only the height comes from the overlay. An lfWidth of 0 lets GDI pick a width that
             ' matches the height.
             objLogFont.lfHeight = objTextOverlay.objLogFont.lfHeight
@@ -192,7 +192,7 @@ Public Class TextMeasureForm
 
                     objRECT.Right = objRecordingRegion.Width
                     objRECT.Bottom = objRecordingRegion.Height
-                    intReturnValue = DrawText(hdc, inputpText, inputpText.Length, objRECT, uFormat)
+                    intReturnValue = DrawText(hdc, inputText, inputText.Length, objRECT, uFormat)
                     ' Left and Top are 0, so Bottom and Right are the measured height and width.
                     CheckHeight = objRECT.Bottom
                     CheckWidth = objRECT.Right
