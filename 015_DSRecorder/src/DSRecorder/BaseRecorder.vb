@@ -533,8 +533,7 @@ Public MustInherit Class BaseRecorder
         Get
             ' Enumerates the audio input category anew on every read, so the array reflects the
             ' devices present at that moment.
-            Dim listOfDevices() As DsDevice = DsDevice.GetDevicesOfCat(FilterCategory.AudioInputDevice)
-            Return listOfDevices
+            Return DsDevice.GetDevicesOfCat(FilterCategory.AudioInputDevice)
         End Get
     End Property
 
@@ -975,8 +974,7 @@ Public MustInherit Class BaseRecorder
 
         ' Example: with no storage path and a default name of rec.wmv, the result is the temp
         ' folder joined with rec.wmv.
-        Dim finalPath As String = Path.Combine(storagePathString, _outputFileName)
-        Return finalPath
+        Return Path.Combine(storagePathString, _outputFileName)
     End Function
 
     ''' <summary>
